@@ -1,0 +1,321 @@
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using Autodesk.Civil.DatabaseServices;
+using System;
+using System.Linq;
+
+namespace QUATALIA.CorridorData
+{
+    /// <summary>
+    /// The link code is passed through as text. Precision is stored but does not affect the output.
+    /// </summary>
+    class LinkCodeClass : CorridorPropertyClass
+    {
+        internal string Precision;
+
+        internal LinkCodeClass(int _id, string _name, CodeTypeEnum _codetype, bool _isdouble) : 
+            base(_id, _name, SubassemblyElementEnum.Link, _codetype, _isdouble)
+        {
+        }
+
+        internal void SetSelectedData(Object _precision)
+        {
+            this.Precision = _precision.ToString();
+        }
+
+        /// <summary>
+        /// Returns the code unchanged; null stays null.
+        /// </summary>
+        internal string Value( string _code)
+        {
+            try
+            {
+                return _code;
+            }
+            catch
+            {
+                return "";
+            }
+        }
+    }
+
+    /// <summary>
+    /// Plan length of a link, taken between its first and last calculated points after both are
+    /// placed in world coordinates.
+    /// </summary>
+    class LinkLengthClass : CorridorPropertyClass
+    {
+        internal string Precision;
+
+        internal LinkLengthClass(int _id, string _name, CodeTypeEnum _codetype, bool _isdouble) : 
+            base(_id, _name, SubassemblyElementEnum.Link, _codetype, _isdouble)
+        {
+        }
+
+        internal void SetSelectedData(Object _precision)
+        {
+            this.Precision = _precision.ToString();
+        }
+
+        /// <summary>
+        /// An empty string means the subassembly or link is missing at this station, or the link
+        /// has no points (First throws, and the catch handles it).
+        /// </summary>
+        internal string Value(Baseline _baseline, double _station, Object _subassemblyname, Object _code)
+        {
+            try
+            {
+                AppliedSubassembly appsub = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
+                if (appsub != null)
+                {
+                    CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
+                    if (calclink != null)
+                    {
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
+                        Double easting1 = 0.0;
+                        Double easting2 = 0.0;
+                        // Only the end points are used, so intermediate points of a multi-point
+                        // link do not add to the length.
+                        Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
+                        Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
+                        ObjectId alignmentID = _baseline.AlignmentId;
+                        Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
+                        // Both ends are projected at the same station using their own offsets.
+                        // Their station values and Z are ignored, so the result is a horizontal
+                        // distance.
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
+                        // Northing and easting are stored in swapped axes, but both points are
+                        // treated alike, so the distance is unaffected.
+                        Point2d point1 = new Point2d(northing1, easting1);
+                        Point2d point2 = new Point2d(northing2, easting2);
+                        Double theslope = point1.GetDistanceTo(point2);
+                        return theslope.ToString(this.Precision);
+                    }
+                }
+            }
+            catch
+            {
+                return "";
+            }
+            return "";
+        }
+
+        /// <summary>
+        /// Numeric twin of Value; NaN replaces the empty string.
+        /// </summary>
+        internal double ValueD(Baseline _baseline, double _station, Object _subassemblyname, Object _code)
+        {
+            try
+            {
+                AppliedSubassembly appsub = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
+                if (appsub != null)
+                {
+                    CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
+                    if (calclink != null)
+                    {
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
+                        Double easting1 = 0.0;
+                        Double easting2 = 0.0;
+                        Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
+                        Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
+                        ObjectId alignmentID = _baseline.AlignmentId;
+                        Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
+                        Point2d point1 = new Point2d(northing1, easting1);
+                        Point2d point2 = new Point2d(northing2, easting2);
+                        Double theslope = point1.GetDistanceTo(point2);
+                        return theslope;
+                    }
+                }
+            }
+            catch
+            {
+                return double.NaN;
+            }
+            return double.NaN;
+        }
+    }
+
+    /// <summary>
+    /// Same plan distance as LinkLengthClass, but measured through
+    /// GeneralCommonClass.TwoPointDistance instead of Point2d.GetDistanceTo.
+    /// </summary>
+    class LinkHLengthClass : CorridorPropertyClass
+    {
+        internal string Precision;
+
+        internal LinkHLengthClass(int _id, string _name, CodeTypeEnum _codetype, bool _isdouble) : 
+            base(_id, _name, SubassemblyElementEnum.Link, _codetype, _isdouble)
+        {
+        }
+
+        internal void SetSelectedData(Object _precision)
+        {
+            this.Precision = _precision.ToString();
+        }
+
+        /// <summary>
+        /// An empty string means the subassembly or link is missing at this station, or a lookup
+        /// failed.
+        /// </summary>
+        internal string Value(Baseline _baseline, double _station, Object _subassemblyname, Object _code)
+        {
+            try
+            {
+                AppliedSubassembly appsub = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
+                if (appsub != null)
+                {
+                    CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
+                    if (calclink != null)
+                    {
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
+                        Double easting1 = 0.0;
+                        Double easting2 = 0.0;
+                        Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
+                        Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
+                        ObjectId alignmentID = _baseline.AlignmentId;
+                        Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
+                        Point2d point1 = new Point2d(northing1, easting1);
+                        Point2d point2 = new Point2d(northing2, easting2);
+                        Double theslope = GeneralCommonClass.TwoPointDistance(point1, point2);
+                        return theslope.ToString(this.Precision);
+                    }
+                }
+            }
+            catch
+            {
+                return "";
+            }
+            return "";
+        }
+
+        /// <summary>
+        /// Numeric twin of Value; NaN replaces the empty string.
+        /// </summary>
+        internal double ValueD(Baseline _baseline, double _station, Object _subassemblyname, Object _code)
+        {
+            try
+            {
+                AppliedSubassembly appsub = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
+                if (appsub != null)
+                {
+                    CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
+                    if (calclink != null)
+                    {
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
+                        Double easting1 = 0.0;
+                        Double easting2 = 0.0;
+                        Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
+                        Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
+                        ObjectId alignmentID = _baseline.AlignmentId;
+                        Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
+                        Point2d point1 = new Point2d(northing1, easting1);
+                        Point2d point2 = new Point2d(northing2, easting2);
+                        Double theslope = GeneralCommonClass.TwoPointDistance(point1, point2);
+                        return theslope;
+                    }
+                }
+            }
+            catch
+            {
+                return double.NaN;
+            }
+            return double.NaN;
+        }
+    }
+
+    /// <summary>
+    /// Link slope in per mille: the rise over the offset change between the link's first and last
+    /// points, times 1000.
+    /// </summary>
+    class LinkSlopeClass : CorridorPropertyClass
+    {
+        internal string Precision;
+
+        internal LinkSlopeClass(int _id, string _name, CodeTypeEnum _codetype, bool _isdouble) : 
+            base(_id, _name, SubassemblyElementEnum.Link, _codetype, _isdouble)
+        {
+        }
+
+        internal void SetSelectedData(Object _precision)
+        {
+            this.Precision = _precision.ToString();
+        }
+
+        /// <summary>
+        /// An empty string means the subassembly or link is missing at this station, or a lookup
+        /// failed.
+        /// </summary>
+        internal string Value(Baseline _baseline, double _station, Object _subassemblyname, Object _code)
+        {
+            try
+            {
+                Double distance = 0.0;
+                AppliedSubassembly appsub = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
+                if (appsub != null)
+                {
+                    CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
+                    if (calclink != null)
+                    {
+                        Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
+                        Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
+                        // The sign follows point order. A link falling from its first to its last
+                        // point gives a negative slope when the offset grows.
+                        Double deltaZ = pointinbase2.Z - pointinbase1.Z;
+                        distance = pointinbase2.Y - pointinbase1.Y;
+                        // For a rise of -0.2 over an offset change of 10 the result is -20. A
+                        // vertical link has zero offset change, and double division then gives
+                        // infinity or NaN, not an exception, so the catch does not trigger.
+                        Double theslope = deltaZ * 1000.0 / distance;
+                        return theslope.ToString(this.Precision);
+                    }
+                }
+            }
+            catch
+            {
+                return "";
+            }
+            return "";
+        }
+
+        /// <summary>
+        /// Numeric twin of Value. It can return infinity for vertical links in addition to NaN.
+        /// </summary>
+        internal double ValueD(Baseline _baseline, double _station, Object _subassemblyname, Object _code)
+        {
+            try
+            {
+                Double distance = 0.0;
+                AppliedSubassembly appsub = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
+                if (appsub != null)
+                {
+                    CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
+                    if (calclink != null)
+                    {
+                        Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
+                        Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
+                        Double deltaZ = pointinbase2.Z - pointinbase1.Z;
+                        distance = pointinbase2.Y - pointinbase1.Y;
+                        Double theslope = deltaZ * 1000.0 / distance;                       
+                        return theslope;
+                    }
+                }
+            }
+            catch
+            {
+                return double.NaN;
+            }
+            return double.NaN;
+        }
+    }
+}
