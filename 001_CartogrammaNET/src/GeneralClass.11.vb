@@ -7,7 +7,6 @@ Imports Autodesk.AutoCAD.Interop
 Imports Autodesk.AutoCAD.Interop.Common
 Imports CartogrammaNET.ConstantModule
 Imports System.Windows.Input
-Imports Microsoft.VisualBasic
 Imports System.Collections
 Partial Friend Class GeneralClass
     ''' <summary>

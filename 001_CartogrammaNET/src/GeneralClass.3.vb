@@ -267,8 +267,8 @@ Partial Friend Class GeneralClass
         Dim TinSurf As AeccTinVolumeSurface = CreateCOMVolSurface(Cart)
         Cart.AllBorders = extractallborders(TinSurf, Trans, ModelSpace)
 
-        ' Shapes builds the final cells from triangles, and every other method uses squares.
-        If Cart.CalcMeth = CalculationMethodEnum.Shapes Then
+        ' Triangles builds the final cells from triangles, and every other method uses squares.
+        If Cart.CalcMeth = CalculationMethodEnum.Triangles Then
             getfinalcells_triangles(land1, Trans, ModelSpace, Cart, TinSurf, TinVolumeSurf, _statusdialog)
 
         Else

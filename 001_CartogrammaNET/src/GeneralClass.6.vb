@@ -4,7 +4,6 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Colors
 Imports Autodesk.AutoCAD.Geometry
 
-Imports Cartogramma
 
 Partial Friend Class GeneralClass
     Friend Shared Sub FindingPointLocations(ByRef Cart As CartogrammClass, ByVal _surf As Autodesk.Civil.DatabaseServices.TinVolumeSurface, ByRef btr As Object, ByRef trans As Object, ByRef _statusdialog As StatusDialog)

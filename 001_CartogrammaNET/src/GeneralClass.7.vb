@@ -211,7 +211,7 @@ Partial Class GeneralClass
                     b.Rotation = A
 
                     For Each ID As ObjectId In BTR_Blck
-                        If CType(trans.GetObject(ID, OpenMode.ForRead), Entity).GetType.ToString.ToLower = "autodesk.autocad.databaseservices.attributedefinition" Then
+                        If CType(trans.GetObject(ID, OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.Entity).GetType.ToString.ToLower = "autodesk.autocad.databaseservices.attributedefinition" Then
                             Dim attributeid As ObjectId = ID
 
                             Dim p As AttributeDefinition = trans.GetObject(attributeid, OpenMode.ForRead)

@@ -207,6 +207,14 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
         ' On cancel this returns ObjectId.Null.
         Return Nothing
     End Function
+    Friend Shared Function PickSurfaceNameFromDrawing(ByVal ED As Editor, ByVal Trans As Transaction) As String
+        Dim usersurfaceOptions As New PromptEntityOptions(CurrentLanguage.Messages.CommandLine.PickSurface)
+        usersurfaceOptions.SetRejectMessage(CurrentLanguage.Messages.CommandLine.PickSurfaceRejectMessage)
+        usersurfaceOptions.AddAllowedClass(GetType(Autodesk.Civil.DatabaseServices.Surface), False)
+        Dim usersurfaceResult As PromptEntityResult = ED.GetEntity(usersurfaceOptions)
+        If usersurfaceResult.Status = PromptStatus.OK Then Return DirectCast(Trans.GetObject(usersurfaceResult.ObjectId, OpenMode.ForRead), Autodesk.Civil.DatabaseServices.Surface).Name
+        Return ""
+    End Function
     Friend Shared Function IsPointInsideBoundary(ByRef Boundary As Polyline, ByVal Point As Point3d, ByRef btr As Object, ByRef trans As Object) As Boolean
         Dim ptcoll As Point3dCollection = New Point3dCollection
         Dim ptcoll2 As Point3dCollection = New Point3dCollection

@@ -36,6 +36,8 @@ Public Class ImplementClass
         ' Must run before any ribbon method, because they all read their captions from
         ' CurrentLanguage.
         CurrentLanguage = New LanguageClass(TempC, TempS, TempSL)
+        ' The ribbon is built only when the program has one.
+        If ComponentManager.Ribbon IsNot Nothing Then RibbonTabCreate() : RibbonPanelCreate() : RibbonButton1Create() : RibbonButton2Create() : RibbonButton3Create()
 
 
         g_DocumentManager = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager

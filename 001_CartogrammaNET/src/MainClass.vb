@@ -101,7 +101,7 @@ Public Class MainClass
                     ' The name is built from local time, day down to second, joined with no
                     ' separators or padding, so two runs within the same second give the same
                     ' name.
-                    NewStyleName = Day(Now).ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
+                    NewStyleName = Now.Day.ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
 
                     'Generate ID for new cartogramm
                     NewCart.ID = CartIDGenerate(TR)
@@ -426,7 +426,7 @@ Public Class MainClass
                                     R = WTF.Cartogramm
 
                                     'Create name for a new style
-                                    NewStyleName = Day(Now).ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
+                                    NewStyleName = Now.Day.ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
 
                                     ' The old map entities are removed and the boundary XData
                                     ' cleared in this transaction. The new map is built only after
@@ -536,7 +536,7 @@ Public Class MainClass
 
                 ' The name is stamped again here, after the first transaction, just before the
                 ' mesh is rebuilt.
-                NewStyleName = Day(Now).ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
+                NewStyleName = Now.Day.ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
 
                 'Mesh and hatch creation and write R to Nod
                 MeshDefinition(acDB, TransAct, R, InProgressDialog, civdoc)
@@ -666,7 +666,7 @@ Public Class MainClass
                             ' from the settings read from its NOD record.
                             If R.ID <> "" Then
 
-                                NewStyleName = Day(Now).ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
+                                NewStyleName = Now.Day.ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
 
                                 ' The old entities are removed in this transaction, and the new
                                 ' ones are built in the next one after this commit.
@@ -764,7 +764,7 @@ Public Class MainClass
 
                 ' The name is stamped again here, after the first transaction, just before the
                 ' mesh is rebuilt.
-                NewStyleName = Day(Now).ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
+                NewStyleName = Now.Day.ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString
 
                 'Mesh creation and write NewCart to Nod
                 MeshDefinition(acDB, TransAct, R, InProgressDialog, civdoc)

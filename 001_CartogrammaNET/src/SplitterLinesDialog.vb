@@ -72,7 +72,7 @@ Public Class SplitterLinesDialog
         ' Определение текущего редактора
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
         ' Запросить выбор разделительных линий
-        Dim oid As ObjectId = PickSplitterLine(ed, Transaction)
+        Dim oid As ObjectId = GeneralClass.PickSplitterLine(ed, Transaction)
         ' Выйти если объект не выбран
         If oid = Nothing Then
             CartDialog.Show()

@@ -157,6 +157,9 @@ Partial Friend Class GeneralClass
         Next
         Return Nothing
     End Function
+    Friend Shared Function IsLineTypeExist(ByVal DB As Database, ByVal Name As String) As Boolean
+        Return DirectCast(DB.LinetypeTableId.GetObject(OpenMode.ForRead), LinetypeTable).Has(Name)
+    End Function
     ''' <summary>
     ''' Erases every object whose XData holds Cart.ID. Original boundaries carrying the BNDRORG key
     ''' are skipped on the entity-type pass.

@@ -457,7 +457,7 @@ namespace QUATALIA
                         {
                             switch (ent.SubEntityType)
                             {
-                                case AlignmentSubEntityType.Tangent:
+                                case AlignmentSubEntityType.Line:
                                     // Inside a switch, continue moves on to the next sub-entity,
                                     // so straight segments add nothing.
                                     continue;
@@ -549,8 +549,8 @@ namespace QUATALIA
             //далее создаем элемет данного типа
             for (int i = 0; i < subents.Count - 1; i++)
             {
-                if (subents[i].SubEntityType == AlignmentSubEntityType.Tangent &&
-                    subents[i + 1].SubEntityType == AlignmentSubEntityType.Tangent)
+                if (subents[i].SubEntityType == AlignmentSubEntityType.Line &&
+                    subents[i + 1].SubEntityType == AlignmentSubEntityType.Line)
                 {
                     pis.Add(new QUATALIA.AlignmentData.AlignmentPIClass((AlignmentSubEntityLine)subents[i], (AlignmentSubEntityLine)subents[i + 1]));
                 }

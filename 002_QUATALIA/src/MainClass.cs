@@ -10,9 +10,23 @@ using Autodesk.Civil.DatabaseServices.Styles;
 namespace QUATALIA
 {
     /// <summary>
-    /// Command entry class; it has no members yet.
+    /// Command entry class.
     /// </summary>
     public class MainClass
     {
+        [CommandMethod("QUATALIA")]
+        public void Quatalia()
+        {
+            Document doc = Application.DocumentManager.MdiActiveDocument;
+            using (Transaction trans = doc.Database.TransactionManager.StartTransaction())
+            {
+                MainDialog md = new MainDialog();
+                md.ed = doc.Editor;
+                md.trans = trans;
+                md.ms = (BlockTableRecord)trans.GetObject(doc.Database.CurrentSpaceId, OpenMode.ForWrite);
+                Application.ShowModalDialog(md);
+                trans.Commit();
+            }
+        }
     }
 }

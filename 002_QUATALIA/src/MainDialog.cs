@@ -281,6 +281,7 @@ namespace QUATALIA
                                     else 
                                     {
                                         this.t = new Table();
+                                        OutputClass.AutoCADOutput(ptc, prfents, out t, ref ss_pb);
                                         t.Position = this.tablepoint;
                                         ms.AppendEntity(t);
                                         trans.AddNewlyCreatedDBObject(t,true);
@@ -303,6 +304,7 @@ namespace QUATALIA
                                     else
                                     {
                                         this.t = new Table();
+                                        OutputClass.AutoCADOutput(ptc, prfpvis, out t, ref ss_pb);
                                         t.Position = this.tablepoint;
                                         ms.AppendEntity(t);
                                         trans.AddNewlyCreatedDBObject(t, true);

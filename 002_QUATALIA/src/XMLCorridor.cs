@@ -2,8 +2,6 @@ using System.Xml.Serialization;
 using System.IO;
 using System.Windows.Forms;
 using System.Collections.Generic;
-using static QUATALIA.Commands;
-using static QUATALIA.Tools;
 
 namespace QUATALIA
 {

@@ -82,4 +82,22 @@ namespace QUATALIA
         ToExcel,
         ToAutoCAD
     }
+
+    internal enum FormulaObjectEnum
+    {
+        Alignment,
+        Profile,
+        Corridor
+    }
+
+    // FormulaDialog's combo indexes, passed to FormulaCollectionClass.AddFormula.
+    internal static class Elements
+    {
+        internal const int Alignment = (int)FormulaObjectEnum.Alignment, Profile = (int)FormulaObjectEnum.Profile, Corridor = (int)FormulaObjectEnum.Corridor;
+    }
+
+    internal static class Points
+    {
+        internal const int Elements = 0, BreakPoints = 1, Integer = 2;
+    }
 }

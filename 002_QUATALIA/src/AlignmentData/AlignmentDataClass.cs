@@ -150,10 +150,10 @@ namespace QUATALIA.AlignmentData
                 // вычисление функций и подставление вместо них значений
                 for( int i = 0 ; i < items.Count ; i++ )
                 {
-                    // An Unknow item is a reference to an element property by ID. IDs with no case
+                    // A Property item is a reference to an element property by ID. IDs with no case
                     // here keep the type they were cloned with, so they are never resolved to a
                     // value.
-                    if( ( items[i].ItemType == FormulaItemEnum.Unknow ) ) // если тип значения не задан, значит это его нужно вычислить
+                    if( ( items[i].ItemType == FormulaItemEnum.Property ) ) // если тип значения не задан, значит это его нужно вычислить
                     {
                         switch( items[i].ItemID )
                         {
@@ -1484,7 +1484,7 @@ namespace QUATALIA.AlignmentData
                 // вычисление функций и подставление вместо них значений
                 for( int i = 0 ; i < items.Count ; i++ )
                 {
-                    if( ( items[i].ItemType == FormulaItemEnum.Unknow ) ) // если тип значения не задан, значит это его нужно вычислить
+                    if( ( items[i].ItemType == FormulaItemEnum.Property ) ) // если тип значения не задан, значит это его нужно вычислить
                     {
                         switch( items[i].ItemID )
                         {
@@ -1874,7 +1874,7 @@ namespace QUATALIA.AlignmentData
                 // вычисление функций и подставление вместо них значений
                 for( int i = 0 ; i < items.Count ; i++ )
                 {
-                    if( ( items[i].ItemType == FormulaItemEnum.Unknow ) ) // если тип значения не задан, значит это его нужно вычислить
+                    if( ( items[i].ItemType == FormulaItemEnum.Property ) ) // если тип значения не задан, значит это его нужно вычислить
                     {
                         switch( items[i].ItemID )
                         {

@@ -82,8 +82,8 @@ namespace QUATALIA.CorridorData
                 return;
             }
             CorridorStationsClass ps = new CorridorStationsClass();
-            // A code is required only for properties whose CodeType is not ctNone.
-            if (ps.GetProperty(cb_property.SelectedItem).CodeType != CodeTypeEnum.ctNone && cb_code.SelectedItem == null)
+            // A code is required only for properties whose CodeType is not None.
+            if (ps.GetProperty(cb_property.SelectedItem).CodeType != CodeTypeEnum.None && cb_code.SelectedItem == null)
             {
                 TaskDialogClass.SimpleTaskDialog("Код не определен!", "");
                 return;

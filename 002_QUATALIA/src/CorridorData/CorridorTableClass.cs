@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using Autodesk.Civil.DatabaseServices;
 using System.Windows.Forms;
 
@@ -42,21 +43,11 @@ namespace QUATALIA.CorridorData
             this.p_alignment = _control.selectedalignment;
             this.p_profile = _control.selectedprofile;
 
-            // The grid columns are walked in display order, not index order. Passing None as a
-            // filter state includes every column, hidden ones too.
-            DataGridViewColumn column_first = _control.dgv_table.Columns.GetFirstColumn(DataGridViewElementStates.None);
-
-            this.p_columns.Add(new CorridorTableDataClass(column_first));
-
-            // The loop runs Count-1 times after the first column, so every column gets one entry.
-            // GetNextColumn returning null here would throw and abort construction.
-            for(int i = 1; i < _control.dgv_table.Columns.Count; i++)
+            // The grid columns are walked in display order, not index order, hidden ones too.
+            // (Mono's GetFirstColumn/GetNextColumn always return null.)
+            foreach (DataGridViewColumn column in _control.dgv_table.Columns.Cast<DataGridViewColumn>().OrderBy(c => c.DisplayIndex))
             {
-                DataGridViewColumn column_next = _control.dgv_table.Columns.GetNextColumn(column_first, DataGridViewElementStates.None, DataGridViewElementStates.None);
-
-                this.p_columns.Add(new CorridorTableDataClass(column_next));
-
-                column_first = column_next;
+                this.p_columns.Add(new CorridorTableDataClass(column));
             }
 
             this.ReportName = _reportname;

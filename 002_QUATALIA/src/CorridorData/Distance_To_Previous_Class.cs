@@ -149,7 +149,7 @@ namespace QUATALIA.CorridorData
     }
 
     /// <summary>
-    /// Holds only the chosen precision. This class has no value method of its own.
+    /// Reports the profile grade at a station from the given profile.
     /// </summary>
     class ProfileTangentGradeClass : CorridorPropertyClass
     {
@@ -163,6 +163,30 @@ namespace QUATALIA.CorridorData
         internal void SetSelectedData(Object _precision)
         {
             this.Precision = _precision.ToString();
+        }
+
+        internal string Value(double _station, Profile _profile)
+        {
+            try
+            {
+                return _profile.GradeAt(_station).ToString(this.Precision);
+            }
+            catch
+            {
+                return "";
+            }
+        }
+
+        internal double ValueD(double _station, Profile _profile)
+        {
+            try
+            {
+                return _profile.GradeAt(_station);
+            }
+            catch
+            {
+                return double.NaN;
+            }
         }
     }
 

@@ -152,12 +152,12 @@ namespace QUATALIA.ProfileData
                 //Value items
                 for (int i = 0; i < items1.Count; i++)
                 {
-                    // Tokens of type None are property references, and their ItemID uses the same
+                    // Tokens of type Property are property references, and their ItemID uses the same
                     // numbering as GetData. IDs 1 and 19 are text-only properties and have no case
                     // here, so such a token keeps whatever Value it already had. An entity the
                     // property does not apply to gives NaN, and NaN carries through the rest of
                     // the arithmetic.
-                    if (items1[i].ItemType == FormulaItemEnum.None)
+                    if (items1[i].ItemType == FormulaItemEnum.Property)
                     {
                         switch (items1[i].ItemID)
                         {
@@ -1077,7 +1077,7 @@ namespace QUATALIA.ProfileData
                 {
                     // ID 1, the point type, is text and has no case here, so such a token keeps
                     // its stored Value.
-                    if (items1[i].ItemType == FormulaItemEnum.None)
+                    if (items1[i].ItemType == FormulaItemEnum.Property)
                     {
                         switch (items1[i].ItemID)
                         {
