@@ -470,11 +470,11 @@ Friend Class CartogrammClass
         Dim cartid As String = datalist(0)
         Dim bsurface As Autodesk.Civil.DatabaseServices.Surface = GeneralClass.GetSurfaceByName(datalist(1), CivilDoc)
         Dim csurface As Autodesk.Civil.DatabaseServices.Surface = GeneralClass.GetSurfaceByName(datalist(2), CivilDoc)
-        ' Dots are turned into commas before conversion to Double, so the text is read as if the
-        ' current culture uses a comma as its decimal separator.
-        Dim maxdistance As Double = datalist(3).Replace(".", ",")
-        Dim angleval As Double = datalist(4).Replace(".", ",")
-        Dim origin As New Point3d(datalist(5).Replace(".", ","), datalist(6).Replace(".", ","), 0)
+        ' Commas are turned into dots and Val reads a dot in any culture, so numbers written with
+        ' either decimal mark read back as written.
+        Dim maxdistance As Double = Val(datalist(3).Replace(",", "."))
+        Dim angleval As Double = Val(datalist(4).Replace(",", "."))
+        Dim origin As New Point3d(Val(datalist(5).Replace(",", ".")), Val(datalist(6).Replace(",", ".")), 0)
         ' The stored integer converts straight to the enum. No range check is made here.
         Dim method As CalculationMethodEnum = datalist(7)
         Dim cuthatch As New HatchClass

@@ -76,14 +76,14 @@ Partial Friend Class GeneralClass
                         If cart.HatchCut.Enabled And Not erroroccured Then
                             Try
                                 hatch = New Hatch()
-                                hatch.PatternScale = Settings.FillHatch.HatchScale
+                                hatch.PatternScale = Settings.CutHatch.HatchScale
                                 hatch.SetHatchPattern(HatchPatternType.PreDefined, cart.HatchCut.Name)
                                 hatch.Color = Color.FromRgb(cart.HatchCut.Color_R, cart.HatchCut.Color_G, cart.HatchCut.Color_B)
                                 hatch.Layer = NameLayerHatchCut
                                 BTR.AppendEntity(hatch)
                                 trans.AddNewlyCreatedDBObject(hatch, True)
                                 XDataClass.WriteCartIDToEntity(hatch, cart.ID, 0, trans, BTR)
-                                hatch.PatternAngle = Settings.FillHatch.HatchAngle * Math.PI / 180.0
+                                hatch.PatternAngle = Settings.CutHatch.HatchAngle * Math.PI / 180.0
                                 outerobjectids.Clear()
                                 InnerTextObjectIds.Clear()
                                 InnerHoleObjectIds.Clear()

@@ -386,11 +386,6 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
     End Function
     Friend Shared Function IsPLineInsideBoundary4(ByVal Boundary As Polyline, ByVal PLine As Polyline, ByRef btr As Object, ByRef trans As Object) As Boolean
 
-        Dim newpolarea As Integer = 0
-        If PLine.Area > 44.97 And PLine.Area < 44.98 Then
-            newpolarea = 1
-        End If
-
         Dim PtNotInside As Integer = 0
         Dim pt1, pt2, pt As Point3d
         For i = 0 To PLine.NumberOfVertices - 1
@@ -420,8 +415,6 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
                 End If
 
                 pt = New Point3d((pt1.X + pt2.X) / 2, (pt1.Y + pt2.Y) / 2, (pt1.Z + pt2.Z) / 2)
-
-                If newpolarea = 1 Then AppendNewPoint(pt, btr, trans, i)
 
                 If Not IsPointOnPolyline(Boundary, pt, 0.0001) Then
 

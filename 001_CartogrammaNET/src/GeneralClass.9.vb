@@ -328,12 +328,12 @@ NewLoop:
 
                 Else
                     ' With exactly one intersection, PLine2's first and last vertices are added
-                    ' when IsPointOnPolyline accepts them within 0.0001.
-                    If IsPointOnPolyline(PLine2, PLine2.GetPoint3dAt(0), 0.0001) Then
-                        ptcol.Insert(PLine2.NumberOfVertices, PLine2.GetPoint3dAt(0))
+                    ' when they lie on PLine1 within 0.0001.
+                    If IsPointOnPolyline(PLine1, PLine2.GetPoint3dAt(0), 0.0001) Then
+                        ptcol.Add(PLine2.GetPoint3dAt(0))
                     End If
-                    If IsPointOnPolyline(PLine2, PLine2.GetPoint3dAt(PLine2.NumberOfVertices - 1), 0.0001) Then
-                        ptcol.Insert(PLine2.NumberOfVertices, PLine2.GetPoint3dAt(PLine2.NumberOfVertices - 1))
+                    If IsPointOnPolyline(PLine1, PLine2.GetPoint3dAt(PLine2.NumberOfVertices - 1), 0.0001) Then
+                        ptcol.Add(PLine2.GetPoint3dAt(PLine2.NumberOfVertices - 1))
                     End If
                 End If
 

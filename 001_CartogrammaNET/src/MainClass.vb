@@ -28,6 +28,7 @@ Public Class MainClass
         ' This flag is set for the length of the command and set back to False only after the
         ' hatches are drawn.
         InternalProcess = True
+        Try
 
         ' The settings file is read again on every command, so changes to it apply from the next
         ' run.
@@ -132,6 +133,9 @@ Public Class MainClass
             InternalProcess = False
 
         End If
+        Finally
+            InternalProcess = False
+        End Try
 
     End Sub
 
@@ -146,6 +150,7 @@ Public Class MainClass
         EntsToDeleteCOM = New List(Of Autodesk.AutoCAD.DatabaseServices.Entity)
 
         InternalProcess = True
+        Try
 
 
         Dim civdoc As CivilDocument = Nothing
@@ -261,6 +266,9 @@ Public Class MainClass
             InternalProcess = False
 
         End If
+        Finally
+            InternalProcess = False
+        End Try
 
     End Sub
 
@@ -276,6 +284,7 @@ Public Class MainClass
         EntsToDeleteCOM = New List(Of Autodesk.AutoCAD.DatabaseServices.Entity)
 
         InternalProcess = True
+        Try
 
         Settings.ReadFromFile()
 
@@ -349,7 +358,7 @@ Public Class MainClass
                                     'если selEnt символ Circle
                                     R = ReadCartFromNOD(TR, XDataEntity(0), civdoc)
 
-                                Case "autodesk.autocad.databaseservices.polyline"
+                                Case "autodesk.autocad.databaseservices.polyline", "autodesk.autocad.databaseservices.table"
                                     'если selEnt это Polyline
                                     R = ReadCartFromNOD(TR, XDataEntity(0), civdoc)
 
@@ -562,6 +571,9 @@ Public Class MainClass
             InProgressDialog.Close()
 
         End If
+        Finally
+            InternalProcess = False
+        End Try
 
     End Sub
 
@@ -577,6 +589,7 @@ Public Class MainClass
         EntsToDeleteCOM = New List(Of Autodesk.AutoCAD.DatabaseServices.Entity)
 
         InternalProcess = True
+        Try
 
         Settings.ReadFromFile()
 
@@ -648,7 +661,7 @@ Public Class MainClass
                                     'если selEnt символ Circle
                                     R = ReadCartFromNOD(TR, XDataEntity(0), civdoc)
 
-                                Case "autodesk.autocad.databaseservices.polyline"
+                                Case "autodesk.autocad.databaseservices.polyline", "autodesk.autocad.databaseservices.table"
                                     'если selEnt это Polyline
                                     R = ReadCartFromNOD(TR, XDataEntity(0), civdoc)
 
@@ -790,6 +803,9 @@ Public Class MainClass
             InProgressDialog.Close()
 
         End If
+        Finally
+            InternalProcess = False
+        End Try
 
     End Sub
 

@@ -118,7 +118,7 @@ Public Class SplitterLinesDialog
             Case "Autodesk.Civil.DatabaseServices.FeatureLine"
                 For Each fline In CartDialog.Cartogramm.Splitters.FeatureLines
                     If oid = fline.ObjectId Then
-                        ed.WriteMessage(vbLf & CurrentLanguage.Messages.CommandLine.SelectSplittersExistAlignment)
+                        ed.WriteMessage(vbLf & CurrentLanguage.Messages.CommandLine.SelectSplittersExistFeatLine)
                         GoTo ExitToDialog
                     End If
                 Next
@@ -317,6 +317,11 @@ ExitToDialog:
             End If
             lvitem.Group = LV_Splitters.Groups(1)
             lvitem.Tag = CartDialog.Cartogramm.Splitters.FeatureLines(objCount).ObjectId.ToString
+
+            Dim fline As AeccLandFeatureLine = CartDialog.Cartogramm.Splitters.FeatureLines(objCount).AcadObject
+            LVSubItem = New ListViewItem.ListViewSubItem
+            LVSubItem.Text = Format(fline.Length3D, "0.0")
+            lvitem.SubItems.Add(LVSubItem)
 
             ' Добавить строку в таблицу
             Me.LV_Splitters.Items.Add(lvitem)

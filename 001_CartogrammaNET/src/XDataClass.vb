@@ -62,7 +62,7 @@ TryAgain:
             Do While rBuff.MoveNext()
                 Dim TV As TypedValue = rBuff.Current
                 'is there already a cart with the same id
-                If TV.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) AndAlso TV.Value = s Then
+                If TV.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) AndAlso TV.Value.ToString.Split("|")(0) = s Then
                     i += 1
                     ' The counter is appended to the already extended string, not to the base ID.
                     ' Successive clashes give s, then s & "1", then s & "12", then s & "123".
@@ -376,9 +376,9 @@ AAssign:
                     Dim cRb As ResultBufferEnumerator = rb.GetEnumerator
                     While cRb.MoveNext
                         tv = cRb.Current
-                        ' Ends the Sub early only on an entry whose type code prints as "1" and
+                        ' Ends the Sub early only on an entry that is an ID string (code 1000) and
                         ' whose value equals cart.ID. Otherwise cart.ID is appended.
-                        If tv.TypeCode.ToString = "1" AndAlso tv.Value.ToString = cart.ID Then
+                        If tv.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) AndAlso tv.Value.ToString = cart.ID Then
                             Exit Sub
                         End If
                     End While
@@ -404,8 +404,8 @@ AAssign:
     End Sub
 
     ''' <summary>
-    ''' Removes the XDataKeyBndrOriginal key from every LWPOLYLINE and 3DPOLYLINE in the drawing,
-    ''' whatever cart IDs it holds.
+    ''' Removes _cartid from the XDataKeyBndrOriginal entry of every LWPOLYLINE and 3DPOLYLINE in the
+    ''' drawing; the IDs of other carts stay.
     ''' </summary>
     Friend Shared Sub ClearXDataBoundary(_cartid As String, _trans As Transaction)
         Dim Ent2Move As Entity
@@ -432,10 +432,7 @@ AAssign:
                     Ent2Move = CType(_trans.GetObject(obj, OpenMode.ForWrite), Entity)
                     If Not Ent2Move.ExtensionDictionary.IsNull Then
                         Dim curDict As DBDictionary = _trans.GetObject(Ent2Move.ExtensionDictionary, OpenMode.ForWrite)
-                        If curDict.Contains(XDataKeyBndrOriginal) Then
-                            curDict.Remove(XDataKeyBndrOriginal)
-                            Ent2Move.ReleaseExtensionDictionary()
-                        End If
+                        If curDict.Contains(XDataKeyBndrOriginal) Then DeleteCartIDFromBoundary(Ent2Move, _cartid, _trans, XDataKeyBndrOriginal)
                     End If
                 Next
             Catch ex As System.Exception
@@ -696,7 +693,7 @@ AAssign:
     End Function
 
     ''' <summary>
-    ''' Lists the values stored under XDataKey whose type code prints as "1". If an error occurs,
+    ''' Lists the values stored under XDataKey that are ID strings (code 1000). If an error occurs,
     ''' the values gathered so far are returned instead of raising.
     ''' </summary>
     Friend Shared Function GetEntityXDataValue(ByRef ent As Entity, ByRef trans As Transaction) As List(Of String)
@@ -713,7 +710,7 @@ AAssign:
                 Dim RBEN As ResultBufferEnumerator = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord).Data.GetEnumerator
                 Do While RBEN.MoveNext
                     Dim TV As TypedValue = RBEN.Current
-                    If TV.TypeCode.ToString = "1" Then Val.Add(TV.Value.ToString)
+                    If TV.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) Then Val.Add(TV.Value.ToString)
                 Loop
             End If
         Catch ex As System.Exception
@@ -739,7 +736,7 @@ AAssign:
             Dim RBEN As ResultBufferEnumerator = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord).Data.GetEnumerator
             Do While RBEN.MoveNext
                 Dim TV As TypedValue = RBEN.Current
-                If TV.TypeCode.ToString = "1" Then Val.Add(TV.Value.ToString)
+                If TV.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) Then Val.Add(TV.Value.ToString)
             Loop
         End If
         Return Val
@@ -764,7 +761,7 @@ AAssign:
                 Dim RBEN As ResultBufferEnumerator = xrecord.Data.GetEnumerator
                 Do While RBEN.MoveNext
                     Dim TV As TypedValue = RBEN.Current
-                    If TV.TypeCode.ToString = "1" Then Val.Add(TV.Value.ToString)
+                    If TV.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) Then Val.Add(TV.Value.ToString)
                 Loop
             End If
         End If
@@ -790,7 +787,7 @@ AAssign:
                 Dim RBEN As ResultBufferEnumerator = xrecord.Data.GetEnumerator
                 Do While RBEN.MoveNext
                     Dim TV As TypedValue = RBEN.Current
-                    If TV.TypeCode.ToString = "1" Then Val.Add(TV.Value.ToString)
+                    If TV.TypeCode = CInt(DxfCode.ExtendedDataAsciiString) Then Val.Add(TV.Value.ToString)
                 Loop
             End If
         End If

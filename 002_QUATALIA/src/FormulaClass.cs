@@ -712,8 +712,8 @@ namespace QUATALIA
         }
 
         /// <summary>
-        /// Recursive deep copy. A null SubItem list stays null in the copy, and an empty list stays
-        /// empty.
+        /// Recursive deep copy. A null SubItem list stays null in the copy, and so does an empty
+        /// SubItem2 (XmlSerializer reads a missing list back as an empty one).
         /// </summary>
         public FormulaItemClass Clone()
         {
@@ -728,7 +728,7 @@ namespace QUATALIA
                     _itm.SubItem1.Add(_item.Clone());
                 }
             }
-            if (this.SubItem2 != null) {
+            if (this.SubItem2 != null && this.SubItem2.Count > 0) {
                 _itm.SubItem2 = new List<FormulaItemClass>();
                 foreach (FormulaItemClass _item in this.SubItem2) {
                     _itm.SubItem2.Add(_item.Clone());

@@ -198,14 +198,17 @@ namespace QUATALIA
             foreach (string s in list1)
             {
                 FormulaItemClass item = new FormulaItemClass();
-                // Pieces that getitem rejects are left out, so the item list can be shorter than
-                // the list of pieces.
-                if (getitem(s, out item))
+                // Only the empty pieces that getitem rejects (around a leading sign) are left out;
+                // any other rejected piece, or one that gives no item, fails the whole text.
+                if (getitem(s, out item) && item != null)
                 {
                     _items.Add(item);
                 }
+                else if (s != "")
+                {
+                    return false;
+                }
             }
-            // Always returns true once the pieces have been turned into items.
             return true;
         }
         //--------------------------------------------------------------------------------------------------
@@ -288,14 +291,17 @@ namespace QUATALIA
                             {
                                 case 0:
                                     p = AlignmentData.AlignmentPropertiesClass.GetPropertyByName(s, AlignmentReportTypeEnum.ByElements);
+                                    if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
                                 case 1:
                                     p = AlignmentData.AlignmentPropertiesClass.GetPropertyByName(s, AlignmentReportTypeEnum.ByPoints);
+                                    if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
                                 case 2:
                                     p = AlignmentData.AlignmentPropertiesClass.GetPropertyByName(s, AlignmentReportTypeEnum.ByPIs);
+                                    if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
                             }
@@ -308,10 +314,12 @@ namespace QUATALIA
                             {
                                 case 0:
                                     p = ProfileData.ProfilePropertiesClass.GetPropertyByName(s, ProfileReportTypeEnum.ByElements);
+                                    if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
                                 case 1:
-                                    p = ProfileData.ProfilePropertiesClass.GetPropertyByName(s, ProfileReportTypeEnum.ByElements);
+                                    p = ProfileData.ProfilePropertiesClass.GetPropertyByName(s, ProfileReportTypeEnum.ByPVIs);
+                                    if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
                             }
@@ -493,8 +501,8 @@ namespace QUATALIA
                 _item.SubItem1 = items;
                 return true;
             }
-            // Text before "(" that matches no known function is rejected, and the piece is dropped
-            // by the caller.
+            // Text before "(" that matches no known function is rejected, and the caller refuses
+            // the text.
             return false;
         }
         //--------------------------------------------------------------------------------------------------

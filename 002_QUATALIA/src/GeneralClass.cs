@@ -562,6 +562,8 @@ namespace QUATALIA
             {
                 return a.Station.CompareTo(b.Station);
             });
+            // PIs are numbered in station order, the start of the alignment being 0.
+            for (int i = 0; i < pis.Count; i++) pis[i].Number = i;
             return pis;
         }
 

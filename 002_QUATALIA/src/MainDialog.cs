@@ -344,13 +344,13 @@ namespace QUATALIA
                         double endsta = cc.stations[cc.endstation];
                         List<double> stationList = new List<double>();
                         // Both bounds are inclusive. Stations are gathered region by region in the
-                        // order of selectedregions and are not de-duplicated, so a station
-                        // returned by two regions is listed twice.
+                        // order of selectedregions; a station shared by two regions (a region
+                        // boundary) is listed once.
                         foreach (BaselineRegion region in cc.selectedregions)
                         {
                             foreach (double station in region.SortedStations())
                             {
-                                if (startsta <= station && station <= endsta)
+                                if (startsta <= station && station <= endsta && !stationList.Contains(station))
                                 {
                                     stationList.Add(station);
                                 }

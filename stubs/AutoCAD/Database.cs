@@ -121,8 +121,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public virtual void Erase(bool erasing)
         {
             CheckWrite();
+            EraseOwned(erasing);
+        }
+        // an object's sub-objects and its extension dictionary with its entries go with it
+        void EraseOwned(bool erasing)
+        {
             IsErased = erasing;
             foreach (var sub in SubObjects) sub.IsErased = erasing;
+            if (this is DBDictionary dict) foreach (var e in dict) e.Value.Target?.EraseOwned(erasing);
+            ExtensionDictionary.Target?.EraseOwned(erasing);
         }
         // open/close style: closing an object opened for write outside any transaction notifies ObjectModified
         public void Close()

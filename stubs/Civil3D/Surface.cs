@@ -106,14 +106,14 @@ namespace Autodesk.Civil.DatabaseServices
             return new SurfaceVolumeInfo(cut, fill);
         }
 
-        // Border polylines in model space: 3D polylines at the surface's elevations (Model) or flat (Plan).
+        // Border polylines in model space: 3D polylines at the surface's elevations (Model) or flat (Plan), ending on their first vertex (a 2D copy made from the vertices alone closes).
         public ObjectIdCollection ExtractBorder(SurfaceExtractionSettingsType settingsType)
         {
             var ids = new ObjectIdCollection();
             foreach (var ring in Model.BorderRings())
             {
                 var pts = new Point3dCollection();
-                for (int i = 0; i + 1 < ring.Length; i++)
+                for (int i = 0; i < ring.Length; i++)
                 {
                     double z = 0;
                     if (settingsType == SurfaceExtractionSettingsType.Model) Model.TryElevation(ring[i].X, ring[i].Y, out z);

@@ -211,13 +211,14 @@ namespace Autodesk.Civil.DatabaseServices
 
         public bool TryElevation(double x, double y, out double z)
         {
-            var env = new Envelope(x - 1e-7, x + 1e-7, y - 1e-7, y + 1e-7);
+            // within 1e-6: parcel vertices and breakline points are snapped to a 1e-6 grid, so a point on a boundary may lie just off it
+            var env = new Envelope(x - 1e-6, x + 1e-6, y - 1e-6, y + 1e-6);
             var cands = index.Query(env);
             var pt = GF.CreatePoint(new Coordinate(x, y));
             foreach (var f in cands)
                 if (f.Poly.Covers(pt)) { z = f.Z(x, y); return true; }
             foreach (var f in cands)
-                if (f.Poly.Distance(pt) < 1e-7) { z = f.Z(x, y); return true; }
+                if (f.Poly.Distance(pt) < 1e-6) { z = f.Z(x, y); return true; }
             z = 0;
             return false;
         }

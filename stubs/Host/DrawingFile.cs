@@ -11,10 +11,10 @@
 //   PLINE [closed] [elevation=z]              (body: x,y [bulge])       2D polyline
 //   PLINE3D [closed]                          (body: x,y,z; SURFACE and FEATURELINE bodies too, one or more a line)
 //   HATCH [pattern=SOLID] [scale=1] [angle=0] (body: LOOP [External,Polyline,..], then x,y [bulge] lines of that loop)
-//   TABLE x,y,z rows cols [rowheight=h,h,..] [colwidth=w,w,..] [merge=r0,c0,r1,c1/..]   (body: row col "text" [rotation=deg] [style=] [height=] [align=MiddleCenter])
+//   TABLE x,y,z rows cols [rotation=deg] [rowheight=h,h,..] [colwidth=w,w,..] [merge=r0,c0,r1,c1/..]   (body: row col "text" [rotation=deg] [style=] [height=] [align=MiddleCenter])
 //   BLOCK name [base=x,y,z] ... ENDBLOCK      records inside go into the block definition
 //   ATTDEF x,y,z height tag ["prompt"] ["default"] [text options as TEXT]   (inside a BLOCK)
-//   INSERT name x,y,z [rotation=deg] [scale=s] [@TAG=value ...]
+//   INSERT name x,y,z [rotation=deg] [scale=s] [@TAG=value ...] [attrs=HEX,..]  (attrs: the attributes' handles)
 //   SURFACE name [style=name]                 (body: x,y,z | BOUNDARY outer|hide|show x,y,z ...)   TIN surface
 //   SURFACESTYLE name                         surface style (SURFACE style= adds a missing one too)
 //   SITE name
@@ -333,7 +333,7 @@ namespace Host
                         }
                     case "TABLE":
                         {
-                            var t = new Table { Position = P3(r.A(0)) };
+                            var t = new Table { Position = P3(r.A(0)), Rotation = Rad(r.D("rotation", 0)) };
                             t.SetSize(int.Parse(r.A(1)), int.Parse(r.A(2)));
                             var rh = (r.O("rowheight") ?? "").Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
                             var cw = (r.O("colwidth") ?? "").Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
@@ -379,6 +379,7 @@ namespace Host
                             br.ScaleFactors = new Scale3d(s, s, s);
                             Add(owner, br, r);
                             var def = (BlockTableRecord)tr.GetObject(bid, OpenMode.ForRead);
+                            var saved = new Queue<string>((r.O("attrs") ?? "").Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries));
                             foreach (ObjectId id in def)
                             {
                                 var ad = tr.GetObject(id, OpenMode.ForRead) as AttributeDefinition;
@@ -386,6 +387,8 @@ namespace Host
                                 var ar = new AttributeReference();
                                 ar.SetAttributeFromBlock(ad, br.BlockTransform);
                                 ar.TextString = r.O("@" + ad.Tag, ad.TextString);
+                                long h; // the saved handle, when free
+                                if (saved.Count > 0 && long.TryParse(saved.Dequeue(), NumberStyles.HexNumber, IC, out h) && db.GetObjectByHandle(h) == null) db.AddDBObject(ar, h);
                                 br.AttributeCollection.AppendAttribute(ar);
                                 tr.AddNewlyCreatedDBObject(ar, true);
                             }

@@ -154,7 +154,7 @@ namespace Host
                 {
                     var t = (Table)e;
                     int rows = t.Rows.Count, cols = t.Columns.Count;
-                    sb.Append("TABLE " + F(t.Position) + " " + rows + " " + cols + Opts(e));
+                    sb.Append("TABLE " + F(t.Position) + " " + rows + " " + cols + (t.Rotation != 0 ? " rotation=" + Deg(t.Rotation) : "") + Opts(e));
                     sb.Append(" rowheight=" + string.Join(",", Enumerable.Range(0, rows).Select(i => F(t.Rows[i].Height))));
                     sb.Append(" colwidth=" + string.Join(",", Enumerable.Range(0, cols).Select(i => F(t.Columns[i].Width))));
                     var merges = new List<string>();
@@ -183,11 +183,13 @@ namespace Host
                     sb.Append("INSERT " + Q(def.Name) + " " + F(br.Position));
                     if (br.Rotation != 0) sb.Append(" rotation=" + Deg(br.Rotation));
                     if (br.ScaleFactors.X != 1) sb.Append(" scale=" + F(br.ScaleFactors.X));
+                    var handles = new List<string>();
                     foreach (ObjectId aid in br.AttributeCollection)
                     {
                         var a = Get<AttributeReference>(aid);
-                        if (a != null) sb.Append(" @" + a.Tag + "=" + Q(a.TextString));
+                        if (a != null) { sb.Append(" @" + a.Tag + "=" + Q(a.TextString)); handles.Add(a.Handle.ToString()); }
                     }
+                    if (handles.Count > 0) sb.Append(" attrs=" + string.Join(",", handles));
                     return sb.Append(Opts(e)).ToString();
                 }
                 return null;

@@ -90,20 +90,20 @@ namespace QUATALIA.AlignmentData
 		internal bool Check()
 		{
 			geometry = chb_aligngeometry.Checked;
-			if (!Double.TryParse(tb_interval.Text.Replace(s1, s2), out interval))
+			if (!Double.TryParse(tb_interval.Text.Replace(s1, s2), out interval) || interval <= 0)
 			{
 				TaskDialogClass.SimpleTaskDialog("Значение интервала имеет неверный формат, введите число!", "", Autodesk.Windows.TaskDialogIcon.Warning, 200);
 				return false;
 			};
 			if (rb_stationauto.Checked) { stationrange = 0; }
 			else { stationrange = 1; }
-			if (!(Double.TryParse(tb_startstation.Text.Replace("+", "").Replace(s1, s2), out startstation) ||
+			if (stationrange == 1 && !(Double.TryParse(tb_startstation.Text.Replace("+", "").Replace(s1, s2), out startstation) ||
 				Double.TryParse(tb_startstation.Text.Replace("+", ""), out startstation)))
 			{
 				TaskDialogClass.SimpleTaskDialog("Значение начального пикета имеет неверный формат, введите число!", "", Autodesk.Windows.TaskDialogIcon.Warning, 200);
 				return false;
 			};
-			if (!(Double.TryParse(tb_endstation.Text.Replace("+", "").Replace(s1, s2), out endstation) ||
+			if (stationrange == 1 && !(Double.TryParse(tb_endstation.Text.Replace("+", "").Replace(s1, s2), out endstation) ||
 				Double.TryParse(tb_endstation.Text.Replace("+", ""), out endstation)))
 			{
 				TaskDialogClass.SimpleTaskDialog("Значение конечного пикета имеет неверный формат, введите число!", "", Autodesk.Windows.TaskDialogIcon.Warning, 200);
@@ -439,8 +439,10 @@ namespace QUATALIA.AlignmentData
 				else
 				{
 					align = aligns[sd.selectedindex];
+					st = null; // the list holds the siteless alignments
 				}
 			}
+			Alignment _align = align; // the site combo's handler puts the site's first alignment into align
 			if (st != null)
 			{
 				cb_sites.SelectedItem = st.Name;
@@ -451,7 +453,7 @@ namespace QUATALIA.AlignmentData
 			}
 			if (align != null)
 			{
-				cb_alignments.SelectedItem = align.Name;
+				cb_alignments.SelectedItem = _align.Name;
 			}
 			switch (_xml.ReportType)
 			{

@@ -1657,11 +1657,16 @@ namespace QUATALIA.AlignmentData
 
             internal static string ProfileElevation( AlignmentPointClass _station, string _precision, Autodesk.Civil.DatabaseServices.Profile _prof )
             {
-                var alignel = 0.0 ;
+                var alignel = "" ;
                 // The profile is sampled at the point's raw station. A station outside the
-                // profile's range is not guarded here.
-                alignel = _prof.ElevationAt( _station.Station ) ;
-                return alignel.ToString( _precision ) ;
+                // profile's range gives an empty cell.
+                try
+                {
+                    alignel = _prof.ElevationAt( _station.Station ).ToString( _precision ) ;
+                }
+                catch
+                { }
+                return alignel ;
             }
             internal static double ProfileElevation( AlignmentPointClass _station, Autodesk.Civil.DatabaseServices.Profile _prof )
             {
@@ -2109,24 +2114,39 @@ namespace QUATALIA.AlignmentData
             }
 
             /// <summary>
-            /// Both PI coordinate columns are always blank, and NaN in formulas.
+            /// A curve's PI lies T1 from the start of the curve along its start direction; the
+            /// other PIs lie on the alignment at their station.
             /// </summary>
             internal static string PIEasting( AlignmentPIClass _pi, string _precision, Autodesk.Civil.DatabaseServices.Alignment _align )
             {
-                return "" ;
+                return PIPoint( _pi, _align ).X.ToString( _precision ) ;
             }
             internal static double PIEasting( AlignmentPIClass _pi, Autodesk.Civil.DatabaseServices.Alignment _align )
             {
-                return double.NaN ;
+                return PIPoint( _pi, _align ).X ;
             }
 
             internal static string PINorthing( AlignmentPIClass _pi, string _precision, Autodesk.Civil.DatabaseServices.Alignment _align )
             {
-                return "" ;
+                return PIPoint( _pi, _align ).Y.ToString( _precision ) ;
             }
             internal static double PINorthing( AlignmentPIClass _pi, Autodesk.Civil.DatabaseServices.Alignment _align )
             {
-                return double.NaN ;
+                return PIPoint( _pi, _align ).Y ;
+            }
+
+            static Point2d PIPoint( AlignmentPIClass _pi, Autodesk.Civil.DatabaseServices.Alignment _align )
+            {
+                var x = 0.0 ;
+                var y = 0.0 ;
+                if( _pi.PIType != AlignmentPIEnum.Curve )
+                {
+                    _align.PointLocation( _pi.Station, 0.0, ref x, ref y ) ;
+                    return new Point2d( x, y ) ;
+                }
+                var start = _pi.Spiral1 != null ? _pi.Spiral1.StartPoint : _pi.Arc.StartPoint ;
+                var dir = _pi.Spiral1 != null ? _pi.Spiral1.StartDirection : _pi.Arc.StartDirection ;
+                return new Point2d( start.X + _pi.T1 * Math.Cos( dir ), start.Y + _pi.T1 * Math.Sin( dir ) ) ;
             }
 
             /// <summary>
@@ -2209,7 +2229,8 @@ namespace QUATALIA.AlignmentData
             }
 
             /// <summary>
-            /// The sign of the total deflection picks the side. Zero counts as "право".
+            /// A curve turns right ("право") when its arc is clockwise. For two lines the sign of
+            /// the direction change picks the side, and zero counts as "право".
             /// </summary>
             internal static string Side( AlignmentPIClass _pi )
             {
@@ -2226,7 +2247,7 @@ namespace QUATALIA.AlignmentData
                         {
                             delta = delta + _pi.Spiral2.Delta ;
                         }
-                        if( delta >= 0 )
+                        if( _pi.Arc.Clockwise )
                         {
                             return "право" ;
                         }
@@ -2542,14 +2563,18 @@ namespace QUATALIA.AlignmentData
             }
 
             /// <summary>
-            /// Sums the lengths of the tangents just before the arc that contains the point
-            /// Arc.StartStation + T1. All sub-entities are gathered and sorted by start station,
-            /// then the scan walks backward from that arc. It stops at the previous arc, and
-            /// spirals are skipped without adding length. A total of zero gives a blank cell.
+            /// Sums the lengths of the tangents just before the PI's arc. All sub-entities are
+            /// gathered and sorted by start station, then the scan walks backward from that arc.
+            /// It stops at the previous arc, and spirals are skipped without adding length. A total
+            /// of zero, or a PI that is not a curve, gives a blank cell.
             /// </summary>
             internal static string LenPIs( AlignmentPIClass _pi, string _precision, Autodesk.Civil.DatabaseServices.Alignment _align )
             {
                 var total = 0.0 ;
+                if( _pi.PIType != AlignmentPIEnum.Curve )
+                {
+                    return "" ;
+                }
                 var subents = new List<Autodesk.Civil.DatabaseServices.AlignmentSubEntity>();
                 foreach( Autodesk.Civil.DatabaseServices.AlignmentEntity entity in _align.Entities )
                 {
@@ -2564,11 +2589,11 @@ namespace QUATALIA.AlignmentData
                 {
                     if( subents[i].SubEntityType == Autodesk.Civil.DatabaseServices.AlignmentSubEntityType.Arc )
                     {
-                        if( subents[i].StartStation <= _pi.Arc.StartStation + _pi.T1 && _pi.Arc.StartStation + _pi.T1 <= subents[i].EndStation )
+                        if( subents[i].StartStation == _pi.Arc.StartStation )
                         {
                             if( i > 0 )
                             {
-                                for( int j = i - 1 ; j > 0 ; j-- )
+                                for( int j = i - 1 ; j >= 0 ; j-- )
                                 {
                                     switch( subents[j].SubEntityType )
                                     {

@@ -190,8 +190,7 @@ namespace QUATALIA.AlignmentData
                     AlignmentSubEntity _subent2 = _subents[i + 1];
                     if (_subent1.SubEntityType == AlignmentSubEntityType.Spiral) Spiral1 = (AlignmentSubEntitySpiral)_subent1;
                     if (_subent2.SubEntityType == AlignmentSubEntityType.Spiral) Spiral2 = (AlignmentSubEntitySpiral)_subent2;
-                    // Number starts at 2 and becomes 3 only when the arc is found with neighbours
-                    // on both sides.
+                    // GetAlignmentPIs numbers the PIs in station order afterwards.
                     number++;
                     break;
                 }
@@ -215,9 +214,9 @@ namespace QUATALIA.AlignmentData
             }
             else l = 0.00000001;
 
-            // The spiral formulas run only when both spiral lengths are 0.1 or less; longer
-            // spirals use the plain circular formulas below.
-            if (L1 <= 0.1 && l <= 0.1)
+            // The spiral formulas run when either spiral is longer than 0.1; a curve without
+            // spirals uses the plain circular formulas below.
+            if (L1 > 0.1 || l > 0.1)
             {
                 A1 = Lc / L1;
                 A2 = l / L1;
@@ -228,15 +227,15 @@ namespace QUATALIA.AlignmentData
                 // T21 and P11 are series forms of the spiral tangent offset and shift at angle
                 // aL1.
                 T21 = Rc * ((2.0 * aL1) - ((Math.Pow(aL1, 3)) / 5.0) + ((Math.Pow(aL1, 5)) / 108.0) - Math.Sin(aL1));
-                P11 = Rc * ((2.0 / 3.0 * aL1) - ((Math.Pow(aL1, 4)) / 21.0) + ((Math.Pow(aL1, 6)) / 660.0) + Math.Cos(aL1) - 1);
+                P11 = Rc * ((2.0 / 3.0 * Math.Pow(aL1, 2)) - ((Math.Pow(aL1, 4)) / 21.0) + ((Math.Pow(aL1, 6)) / 660.0) + Math.Cos(aL1) - 1);
 
                 T22 = Rc * ((2.0 * aL2) - ((Math.Pow(aL2, 3)) / 5.0) + ((Math.Pow(aL2, 5)) / 108.0) - Math.Sin(aL2));
-                P12 = Rc * ((2.0 / 3.0 * aL2) - ((Math.Pow(aL2, 4)) / 21.0) + ((Math.Pow(aL2, 6)) / 660.0) + Math.Cos(aL2) - 1);
+                P12 = Rc * ((2.0 / 3.0 * Math.Pow(aL2, 2)) - ((Math.Pow(aL2, 4)) / 21.0) + ((Math.Pow(aL2, 6)) / 660.0) + Math.Cos(aL2) - 1);
 
                 // The two tangents differ when the spiral shifts P11 and P12 differ; with equal
                 // shifts both reduce to (Rc + P11)·tan(delta/2) + spiral offset.
                 T1 = (Rc + P11) * Math.Tan(delta / 2.0) + (P12 - P11) / (Math.Sin(delta)) + T21;
-                T2 = (Rc + P11) * Math.Tan(delta / 2.0) + (P12 - P11) / (Math.Tan(delta)) + T22;
+                T2 = (Rc + P11) * Math.Tan(delta / 2.0) - (P12 - P11) / (Math.Tan(delta)) + T22;
                 D = T1 + T2 - Lc - L1 - l;
                 B = Math.Sqrt(Math.Pow((T1 - T21), 2) + Math.Pow((Rc + P11), 2)) - Rc;
             }
@@ -244,8 +243,7 @@ namespace QUATALIA.AlignmentData
             {
                 T1 = Rc * Math.Tan(delta / 2.0);
                 T2 = Rc * Math.Tan(delta / 2.0);
-                // This treats delta as degrees: Rc = 100 and delta = 90 give dD ≈ 157.08.
-                dD = 3.1415926535897931 * Rc * delta / 180.0;
+                dD = Rc * delta;
                 // External distance of a simple curve: Rc = 100 and delta = 1.0 give B ≈ 13.95.
                 B = Rc / Math.Cos(delta / 2.0) - Rc;
                 D = (2.0 * T1) - dD;

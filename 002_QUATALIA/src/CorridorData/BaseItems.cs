@@ -396,7 +396,7 @@ namespace QUATALIA.CorridorData
                 // with the precision string, so the precision must be a valid numeric format.
                 default:
                     FormulaClass formula = new FormulaClass();
-                    formula = MainDialog.formulas.GetFormulaByID(_property.ID, AlignmentReportTypeEnum.ByPIs);
+                    formula = MainDialog.formulas.GetFormulaByID(_property.ID);
                     return GetFormulaValue(_propertyname, _precision, _station_pre, _station, _code, _subassemblyname, _baseline, _alignment, _profile, formula.Items).ToString(_precision.ToString());
             }
         }
@@ -427,10 +427,11 @@ namespace QUATALIA.CorridorData
             }
             for (int i = 0; i < _items_module.Count; i++)
             {
-                // A property item is replaced by a number taken from the property named by
-                // _propertyname at this station, and it becomes a Value item.
+                // A property item is replaced by a number taken from the property its ItemID names,
+                // at this station, and it becomes a Value item.
                 if (_items_module[i].ItemType == FormulaItemEnum.Property)
                 {
+                    _property = corridor.GetProperty(_items_module[i].ItemID);
                     switch (_property.ID)
                     {
                         // (1) Пикет
@@ -652,7 +653,7 @@ namespace QUATALIA.CorridorData
                                 _baseline,
                                 _alignment,
                                 _profile,
-                                _items);
+                                _items_module[i].SubItem1);
                         _items_module[i].SubItem1[0].ItemType = FormulaItemEnum.Value;
                     }
                     if (_items_module[i].SubItem2 != null)
@@ -667,7 +668,7 @@ namespace QUATALIA.CorridorData
                                 _baseline,
                                 _alignment,
                                 _profile,
-                                _items);
+                                _items_module[i].SubItem2);
                         _items_module[i].SubItem2[0].ItemType = FormulaItemEnum.Value;
                     }
                     // Trigonometric functions work in radians. Sqrt of a negative number, and Asin
@@ -751,6 +752,7 @@ namespace QUATALIA.CorridorData
                             case 3: //"*"
                                 _items_module[i - 1].Value = _items_module[i - 1].Value * _items_module[i + 1].Value;
                                 _items_module.RemoveAt(i + 1);
+                                _items_module.RemoveAt(i);
                                 scanning_on = true;
                                 break;
                             case 4: // "/"
@@ -758,6 +760,7 @@ namespace QUATALIA.CorridorData
                                 // or NaN, and that value carries into the result.
                                 _items_module[i - 1].Value = _items_module[i - 1].Value / _items_module[i + 1].Value;
                                 _items_module.RemoveAt(i + 1);
+                                _items_module.RemoveAt(i);
                                 scanning_on = true;
                                 break;
                         }
@@ -898,7 +901,7 @@ namespace QUATALIA.CorridorData
                 double _northing = 0;
                 double _easting = 0;
                 // Offset 0 places the point on the alignment itself at this station.
-                _alignment.PointLocation(_station, 0, ref _northing, ref _easting);
+                _alignment.PointLocation(_station, 0, ref _easting, ref _northing);
                 return _northing.ToString(this.Precision);
             }
             catch
@@ -913,7 +916,7 @@ namespace QUATALIA.CorridorData
             {
                 double _northing = 0;
                 double _easting = 0;
-                _alignment.PointLocation(_station, 0, ref _northing, ref _easting);
+                _alignment.PointLocation(_station, 0, ref _easting, ref _northing);
                 return _northing;
             }
             catch
@@ -941,7 +944,7 @@ namespace QUATALIA.CorridorData
             {
                 double _northing = 0;
                 double _easting = 0;
-                _alignment.PointLocation(_station, 0, ref _northing, ref _easting);
+                _alignment.PointLocation(_station, 0, ref _easting, ref _northing);
                 return _easting.ToString(this.Precision);
             }
             catch
@@ -956,7 +959,7 @@ namespace QUATALIA.CorridorData
             {
                 double _northing = 0;
                 double _easting = 0;
-                _alignment.PointLocation(_station, 0, ref _northing, ref _easting);
+                _alignment.PointLocation(_station, 0, ref _easting, ref _northing);
                 return _easting;
             }
             catch

@@ -441,6 +441,8 @@ namespace QUATALIA.CorridorData
                 }
                 selectedcorridor = corridors[cdialog.selectedindex];
             }
+            // The corridor is shown first, so the baseline is looked up among its own baselines
+            cb_corridors.SelectedItem = selectedcorridor.Name;
             // Baseline
             if (cb_baselines.Items.Contains(_xml.BaselineName))
             {
@@ -463,7 +465,6 @@ namespace QUATALIA.CorridorData
                 selectedbaseline = baselines[bdialog.selectedindex];
             }
 
-            cb_corridors.SelectedItem = selectedcorridor.Name;
             cb_baselines.SelectedItem = selectedbaseline.Name;
             GeneralClass.FillRegions(ref chlb_regions, selectedbaseline);
             // Stations

@@ -290,7 +290,7 @@ namespace QUATALIA.CorridorData
 
         internal void SetSelectedData( Object _precision)
         {
-            this.Precision = _precision.ToString();
+            this.Precision = Convert.ToString(_precision);
         }
 
         /// <summary>
@@ -426,7 +426,7 @@ namespace QUATALIA.CorridorData
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
                         // PointLocation fills both coordinates. Only the northing is kept here;
                         // the easting class repeats the same call.
-                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref northing, ref easting);
+                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref easting, ref northing);
                         return northing.ToString(this.Precision);
                     }
                 }
@@ -455,7 +455,7 @@ namespace QUATALIA.CorridorData
                     {
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref northing, ref easting);
+                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref easting, ref northing);
                         return northing;
                     }
                 }
@@ -500,7 +500,7 @@ namespace QUATALIA.CorridorData
                     {
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref northing, ref easting);
+                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref easting, ref northing);
                         return easting.ToString(this.Precision);
                     }
                 }
@@ -529,7 +529,7 @@ namespace QUATALIA.CorridorData
                     {
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref northing, ref easting);
+                        thealignment.PointLocation(_station, calcpoint.StationOffsetElevationToBaseline.Y, ref easting, ref northing);
                         return easting;
                     }
                 }
@@ -569,14 +569,8 @@ namespace QUATALIA.CorridorData
                     CalculatedPoint calcpoint = GeneralAutoCADClass.GetSubassemblyPoint(appsub, _code.ToString());
                     if (calcpoint != null)
                     {
-                        // The sign is taken from the baseline-relative offset, so points with
-                        // negative Y scale the second point by -1 before the distance is measured.
-                        int side = 1;
-                        if (calcpoint.StationOffsetElevationToBaseline.Y < 0.0)
-                        {
-                            side = -1;
-                        }
-                        Double offset = GeneralCommonClass.TwoPointDistance(new Autodesk.AutoCAD.Geometry.Point2d(Convert.ToInt32(_station), 0.0), new Autodesk.AutoCAD.Geometry.Point2d(calcpoint.StationOffsetElevationToBaseline.X, calcpoint.StationOffsetElevationToBaseline.Y) * (Double)side );
+                        // Y of StationOffsetElevationToBaseline is the signed offset (negative = left).
+                        Double offset = calcpoint.StationOffsetElevationToBaseline.Y;
                         return offset.ToString(this.Precision); 
                     }
                 }
@@ -601,12 +595,7 @@ namespace QUATALIA.CorridorData
                     CalculatedPoint calcpoint = GeneralAutoCADClass.GetSubassemblyPoint(appsub, _code.ToString());
                     if (calcpoint != null)
                     {
-                        int side = 1;
-                        if (calcpoint.StationOffsetElevationToBaseline.Y < 0.0)
-                        {
-                            side = -1;
-                        }
-                        Double offset = GeneralCommonClass.TwoPointDistance(new Autodesk.AutoCAD.Geometry.Point2d(Convert.ToInt32(_station), 0.0), new Autodesk.AutoCAD.Geometry.Point2d(calcpoint.StationOffsetElevationToBaseline.X, calcpoint.StationOffsetElevationToBaseline.Y) * (Double)side);
+                        Double offset = calcpoint.StationOffsetElevationToBaseline.Y;
                         return offset;
                     }
                 }

@@ -20,7 +20,7 @@ namespace QUATALIA.CorridorData
 
         internal void SetSelectedData(Object _precision)
         {
-            this.Precision = _precision.ToString();
+            this.Precision = Convert.ToString(_precision);
         }
 
         /// <summary>
@@ -40,8 +40,8 @@ namespace QUATALIA.CorridorData
     }
 
     /// <summary>
-    /// Plan length of a link, taken between its first and last calculated points after both are
-    /// placed in world coordinates.
+    /// Length of a link, taken between its first and last calculated points after both are
+    /// placed in world coordinates, with their elevation difference.
     /// </summary>
     class LinkLengthClass : CorridorPropertyClass
     {
@@ -81,16 +81,15 @@ namespace QUATALIA.CorridorData
                         Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        // Both ends are projected at the same station using their own offsets.
-                        // Their station values and Z are ignored, so the result is a horizontal
-                        // distance.
+                        // Both ends are projected at the same station using their own offsets;
+                        // their station values are ignored and their Z difference is added below.
                         thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
                         thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
                         // Northing and easting are stored in swapped axes, but both points are
                         // treated alike, so the distance is unaffected.
                         Point2d point1 = new Point2d(northing1, easting1);
                         Point2d point2 = new Point2d(northing2, easting2);
-                        Double theslope = point1.GetDistanceTo(point2);
+                        Double theslope = Math.Sqrt(Math.Pow(point1.GetDistanceTo(point2), 2) + Math.Pow(pointinbase2.Z - pointinbase1.Z, 2));
                         return theslope.ToString(this.Precision);
                     }
                 }
@@ -127,7 +126,7 @@ namespace QUATALIA.CorridorData
                         thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
                         Point2d point1 = new Point2d(northing1, easting1);
                         Point2d point2 = new Point2d(northing2, easting2);
-                        Double theslope = point1.GetDistanceTo(point2);
+                        Double theslope = Math.Sqrt(Math.Pow(point1.GetDistanceTo(point2), 2) + Math.Pow(pointinbase2.Z - pointinbase1.Z, 2));
                         return theslope;
                     }
                 }
@@ -141,8 +140,7 @@ namespace QUATALIA.CorridorData
     }
 
     /// <summary>
-    /// Same plan distance as LinkLengthClass, but measured through
-    /// GeneralCommonClass.TwoPointDistance instead of Point2d.GetDistanceTo.
+    /// Plan distance of a link, measured through GeneralCommonClass.TwoPointDistance.
     /// </summary>
     class LinkHLengthClass : CorridorPropertyClass
     {

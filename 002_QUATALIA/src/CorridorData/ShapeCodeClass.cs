@@ -16,7 +16,7 @@ namespace QUATALIA.CorridorData
 
         internal void SetSelectedData(Object _precision)
         {
-            this.Precision = _precision.ToString();
+            this.Precision = Convert.ToString(_precision);
         }
 
         /// <summary>

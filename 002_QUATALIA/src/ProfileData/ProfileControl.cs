@@ -387,7 +387,10 @@ namespace QUATALIA.ProfileData {
             // Setting the combo selections below fires their SelectedIndexChanged handlers, which
             // null and then re-fetch selectedsite, selectedalignment and selectedprofile by name
             // and reload the dependent lists. Site must be set before alignment, and alignment
-            // before profile. If a combo already shows that item, its handler does not fire.
+            // before profile. If a combo already shows that item, its handler does not fire. The
+            // handlers select the first alignment and profile, so the restored ones are kept here.
+            Alignment _restoredalignment = selectedalignment;
+            Profile _restoredprofile = selectedprofile;
             if (selectedsite != null) {
                 cb_site.SelectedItem = selectedsite.Name;
             }
@@ -395,10 +398,10 @@ namespace QUATALIA.ProfileData {
                 cb_site.SelectedIndex= 0;
             }
             if (selectedalignment != null) {
-                cb_alignment.SelectedItem = selectedalignment.Name;
+                cb_alignment.SelectedItem = _restoredalignment.Name;
             }
             if (selectedprofile != null) {
-                cb_profile.SelectedItem = selectedprofile.Name;
+                cb_profile.SelectedItem = _restoredprofile.Name;
             }
             switch (_xml.ReportType) {
                 case 0:

@@ -254,12 +254,12 @@ namespace QUATALIA.ProfileData
                     {
                         if (items1[i].SubItem1 != null)
                         {
-                            items1[i].SubItem1[0].Value = GetFormulaValue(_align, _prop, _ent, _items);
+                            items1[i].SubItem1[0].Value = GetFormulaValue(_align, _prop, _ent, items1[i].SubItem1);
                             items1[i].SubItem1[0].ItemType = FormulaItemEnum.Value;
                         }
                         if (items1[i].SubItem2 != null)
                         {
-                            items1[i].SubItem2[0].Value = GetFormulaValue(_align, _prop, _ent, _items);
+                            items1[i].SubItem2[0].Value = GetFormulaValue(_align, _prop, _ent, items1[i].SubItem2);
                             items1[i].SubItem2[0].ItemType = FormulaItemEnum.Value;
                         }
                         // Function IDs: 0 ABS, 1 SIN, 2 COS, 3 TAN, 5 ASIN, 6 ACOS, 7 ATAN, 8 MAX,
@@ -636,13 +636,15 @@ namespace QUATALIA.ProfileData
             }
 
             /// <summary>
-            /// Only circular entities produce a value here, and the value reported is the curve's
-            /// GradeIn. Every other type gives "" or NaN.
+            /// A tangent gives its grade and a circular entity the curve's GradeIn. Every other type
+            /// gives "" (NaN in the double overload, which has no tangent case).
             /// </summary>
             internal static string Grade(ProfileEntity _ent, string _precision)
             {
                 switch (_ent.EntityType)
                 {
+                    case ProfileEntityType.Tangent:
+                        return ((ProfileTangent)_ent).Grade.ToString(_precision);
                     case ProfileEntityType.Circular:
                         ProfileCircular _arc = (ProfileCircular)_ent;
                         return _arc.GradeIn.ToString(_precision);
@@ -1014,7 +1016,7 @@ namespace QUATALIA.ProfileData
 
             /// <summary>
             /// Maps a property ID to a point value. IDs 1 to 15 are built-in properties. Other IDs
-            /// are looked up as formulas of the ByPIs report type. _prepi defaults to null for the
+            /// are looked up as formulas of the ByPVIs report type. _prepi defaults to null for the
             /// first point, and then the distance to the previous point gives "".
             /// </summary>
             internal static string GetData(Alignment _align, ProfilePropertyClass _prop, ProfilePointClass _pnt, string _precision, Profile _prf, Profile _prf2, ProfilePointClass _prepi = null)
@@ -1053,7 +1055,7 @@ namespace QUATALIA.ProfileData
                         return DistToPre(_pnt, _precision, _prepi, _prf);
                     default://produce by formula
                         FormulaClass formula = new FormulaClass();
-                        formula = MainDialog.formulas.GetFormulaByID(_prop.ID, AlignmentReportTypeEnum.ByPIs);
+                        formula = MainDialog.formulas.GetFormulaByID(_prop.ID, ProfileReportTypeEnum.ByPVIs);
                         double rslt = GetFormulaValue(_align, _prop, _pnt, _prf,_prf2,_prepi, formula.Items);
                         return rslt.ToString(_precision);
                 }
@@ -1144,12 +1146,12 @@ namespace QUATALIA.ProfileData
                     {
                         if (items1[i].SubItem1 != null)
                         {
-                            items1[i].SubItem1[0].Value = GetFormulaValue(_align, _prop, _pnt,_prf,_prf2,_prepi, _items);
+                            items1[i].SubItem1[0].Value = GetFormulaValue(_align, _prop, _pnt,_prf,_prf2,_prepi, items1[i].SubItem1);
                             items1[i].SubItem1[0].ItemType = FormulaItemEnum.Value;
                         }
                         if (items1[i].SubItem2 != null)
                         {
-                            items1[i].SubItem2[0].Value = GetFormulaValue(_align, _prop, _pnt,_prf,_prf2,_prepi, _items);
+                            items1[i].SubItem2[0].Value = GetFormulaValue(_align, _prop, _pnt,_prf,_prf2,_prepi, items1[i].SubItem2);
                             items1[i].SubItem2[0].ItemType = FormulaItemEnum.Value;
                         }
                         switch (items1[i].ItemID)
@@ -1648,8 +1650,8 @@ namespace QUATALIA.ProfileData
             }
 
             /// <summary>
-            /// The station is taken from the PVI found by GetPVI and not from _pnt directly, then
-            /// placed on the alignment at offset 0 to get plan coordinates.
+            /// The point's station is placed on the alignment at offset 0 to get plan coordinates
+            /// (the double overloads still take the station of the PVI nearest the point).
             /// </summary>
             internal static string PVIEast(ProfilePointClass _pnt, string _precision, Alignment _align ,Profile _prf)
             {
@@ -1657,8 +1659,7 @@ namespace QUATALIA.ProfileData
                 {
                     double _nort = 0;
                     double _east = 0;
-                    ProfilePVI _pvi = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf);
-                    _align.PointLocation(_pvi.Station, 0, ref _east, ref _nort);
+                    _align.PointLocation(_pnt.Station, 0, ref _east, ref _nort);
                     return _east.ToString(_precision);
                 }
                 catch
@@ -1689,8 +1690,7 @@ namespace QUATALIA.ProfileData
                 {
                     double _nort = 0;
                     double _east = 0;
-                    ProfilePVI _pvi = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf);
-                    _align.PointLocation(_pvi.Station, 0, ref _east, ref _nort);
+                    _align.PointLocation(_pnt.Station, 0, ref _east, ref _nort);
                     return _nort.ToString(_precision);
                 }
                 catch
