@@ -421,6 +421,8 @@ Public Class MainClass
 
                                 WTF.TB_HatchFill_Name.Text = R.HatchFill.Name
                                 WTF.TB_HatchCut_Name.Text = R.HatchCut.Name
+                                WTF.Label_HatchFill_Color.BackColor = System.Drawing.Color.FromArgb(R.HatchFill.Color_R, R.HatchFill.Color_G, R.HatchFill.Color_B)
+                                WTF.Label_HatchCut_Color.BackColor = System.Drawing.Color.FromArgb(R.HatchCut.Color_R, R.HatchCut.Color_G, R.HatchCut.Color_B)
 
                                 WTF.ChB_HatchCut.Checked = R.HatchCut.Enabled
                                 WTF.ChB_HatchFill.Checked = R.HatchFill.Enabled

@@ -106,6 +106,27 @@ Public Class EditTests
     End Sub
 
     <Fact>
+    Public Sub EditWithoutChangesKeepsTheRecordAndItsHatchColours()
+        Dim h As New HostDriver(Drawing)
+        h.Run("C3D_NewCartogram_Create", {"A1", "10,10", "0"},
+              Sub(f)
+                  Dim d = DirectCast(f, CartogrammaDialog)
+                  d.CB_SurfaceEG.SelectedItem = "EG"
+                  d.CB_SurfaceFG.SelectedItem = "FG"
+                  d.Button_SelectBoundary.PerformClick()
+                  d.Button_PickStartPoint.PerformClick()
+                  d.Button_GetDirection.PerformClick()
+                  d.Label_HatchFill_Color.BackColor = System.Drawing.Color.FromArgb(10, 200, 30)
+                  d.OK_Button.PerformClick()
+              End Sub)
+        Dim record = NodRecord(h)(0)
+        Assert.Contains("|10|200|30|", record)
+        h.Run("C3D_NewCartogram_Edit", {Tagged(h, CartIds(h)(0)).OfType(Of DBText).First().Handle.ToString()},
+              Sub(f) DirectCast(f, CartogrammaDialog).OK_Button.PerformClick())
+        Assert.Equal(record, NodRecord(h)(0))
+    End Sub
+
+    <Fact>
     Public Sub UpdateAfterTheCompareSurfaceRoseGivesTheNewVolumesOnTheSameGrid()
         Dim h = TwoCartograms()
         Dim ids = CartIds(h), record = NodRecord(h)(1)

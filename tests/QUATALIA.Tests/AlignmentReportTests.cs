@@ -22,7 +22,6 @@ namespace QUATALIA.Tests
         static readonly double A = R * Math.PI / 2;                               // each arc of Trace turns 90 degrees
         static readonly double[] Ends = { 0, 100, 100 + A, 200 + A, 200 + 2 * A, 300 + 2 * A };   // element bounds of Trace
 
-        static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
 
         // Runs QUATALIA with the alignment panel set (report type 0/1/2, columns added from the property list, step,
         // output) and OK; returns the data rows the stand-in Excel printed or the drawing table holds.

@@ -35,48 +35,35 @@ namespace QUATALIA.Tests
         static string Sta(double s) => Math.Floor(s / 100) + "+" + (s % 100).ToString("00.00", CultureInfo.InvariantCulture);
         static string F(double v) => v.ToString("0.00");
 
-        static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
 
         // QUATALIA -> corridor panel -> corridor, baseline, both regions, assembly, subassembly -> columns ("property" or
         // "property@code") -> more -> output -> OK (a table is placed at 0,0). Returns the report as the output holds it:
         // the Excel sheet's printed grid or the drawing table's cells, title row first.
         static List<string[]> Report(HostDriver h, bool excel, Action<Control> more, params string[] columns)
         {
-            var console = Console.Out; var sw = new StringWriter();
-            Console.SetOut(sw);
-            try
+            return h.Report(excel, f =>
             {
-                h.Run("QUATALIA", new[] { "0,0" }, f =>
+                Call(f, "linklabel_corridor_LinkClicked", null, null);
+                var p = Panel(f);
+                Get<ComboBox>(p, "cb_corridors").SelectedItem = "Road";
+                Get<ComboBox>(p, "cb_baselines").SelectedIndex = 0;
+                var regions = Get<CheckedListBox>(p, "chlb_regions");
+                for (int i = 0; i < regions.Items.Count; i++) regions.SetItemChecked(i, true);
+                Get<ComboBox>(p, "cb_assembly").SelectedItem = "Lane";
+                Get<ComboBox>(p, "cb_subassembly").SelectedItem = "LaneRight";
+                foreach (var c in columns)
                 {
-                    Call(f, "linklabel_corridor_LinkClicked", null, null);
-                    var p = Panel(f);
-                    Get<ComboBox>(p, "cb_corridors").SelectedItem = "Road";
-                    Get<ComboBox>(p, "cb_baselines").SelectedIndex = 0;
-                    var regions = Get<CheckedListBox>(p, "chlb_regions");
-                    for (int i = 0; i < regions.Items.Count; i++) regions.SetItemChecked(i, true);
-                    Get<ComboBox>(p, "cb_assembly").SelectedItem = "Lane";
-                    Get<ComboBox>(p, "cb_subassembly").SelectedItem = "LaneRight";
-                    foreach (var c in columns)
-                    {
-                        var parts = c.Split('@');
-                        Get<ComboBox>(p, "cb_property").SelectedItem = parts[0];
-                        if (parts.Length > 1) Get<ComboBox>(p, "cb_code").SelectedItem = parts[1];
-                        Call(p, "button_add_Click", null, null);
-                    }
-                    more?.Invoke(p);
-                    Get<RadioButton>(p, excel ? "rb_outexcel" : "rb_outacad").Checked = true;
-                    Get<TextBox>(f, "tb_reportname").Text = "Коридор";
-                    Get<Button>(f, "btn_ok").PerformClick();
-                    f.Close();
-                });
-            }
-            finally { Console.SetOut(console); }
-            if (excel)
-                return sw.ToString().Split('\n').Where(l => l.StartsWith("|"))
-                    .Select(l => l.Trim().Trim('|').Split('|').Select(x => x.Trim()).ToArray()).ToList();
-            var t = h.Session.Database.AllObjects.OfType<Table>().LastOrDefault();
-            return t == null ? new List<string[]>() : Enumerable.Range(0, t.Rows.Count)
-                .Select(r => Enumerable.Range(0, t.Columns.Count).Select(c => t.Cells[r, c].TextString).ToArray()).ToList();
+                    var parts = c.Split('@');
+                    Get<ComboBox>(p, "cb_property").SelectedItem = parts[0];
+                    if (parts.Length > 1) Get<ComboBox>(p, "cb_code").SelectedItem = parts[1];
+                    Call(p, "button_add_Click", null, null);
+                }
+                more?.Invoke(p);
+                Get<RadioButton>(p, excel ? "rb_outexcel" : "rb_outacad").Checked = true;
+                Get<TextBox>(f, "tb_reportname").Text = "Коридор";
+                Get<Button>(f, "btn_ok").PerformClick();
+                f.Close();
+            });
         }
 
         // Title, header names, then the rows.

@@ -23,7 +23,6 @@ namespace QUATALIA.Tests
         static double Z(double s) => s <= Bvc ? 100 + G1 * s : s >= Evc ? 106 + G2 * (s - 150) : 100 + G1 * s + (G2 - G1) * (s - Bvc) * (s - Bvc) / (2 * L);
         static string F(double v) => v.ToString("0.0000", CultureInfo.InvariantCulture);
 
-        static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
 
         // A fresh shared collection, as after a new start of the host.
         static void Restart() => typeof(MainClass).Assembly.GetType("QUATALIA.MainDialog").GetField("formulas", BindingFlags.Static | BindingFlags.NonPublic)

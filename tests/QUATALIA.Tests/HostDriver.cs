@@ -51,6 +51,25 @@ namespace QUATALIA.Tests
             }
         }
 
+        // Runs the report command, the dialog answered by step, and returns the report as its output holds it: the stand-in
+        // Excel's printed grid (excel) or the newest drawing table's cells, a row a string[], title row first.
+        public List<string[]> Report(bool excel, Action<Form> step)
+        {
+            var console = Console.Out; var sw = new StringWriter();
+            Console.SetOut(sw);
+            try { Run("QUATALIA", new[] { "0,0" }, step); }
+            finally { Console.SetOut(console); }
+            if (excel)
+                return sw.ToString().Split('\n').Where(l => l.StartsWith("|"))
+                    .Select(l => l.Trim().Trim('|').Split('|').Select(x => x.Trim()).ToArray()).ToList();
+            var t = Session.Database.AllObjects.OfType<Autodesk.AutoCAD.DatabaseServices.Table>().LastOrDefault();
+            return t == null ? new List<string[]>() : Enumerable.Range(0, t.Rows.Count)
+                .Select(r => Enumerable.Range(0, t.Columns.Count).Select(c => t.Cells[r, c].TextString).ToArray()).ToList();
+        }
+
+        // The report panel: the last control of the dialog's layout.
+        public static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
+
         static string Text(Control c) => string.Join(" | ", c.Controls.Cast<Control>().Select(x => x.Text + " " + Text(x)));
 
         // A designer field or a handler of a form or control, found by name.

@@ -22,45 +22,32 @@ namespace QUATALIA.Tests
         static string Sta(double s) => Math.Floor(s / 100) + "+" + (s % 100).ToString("00.00", CultureInfo.InvariantCulture);
         static string F(double v) => v.ToString("0.0000");
 
-        static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
 
         // QUATALIA -> profile panel -> site, alignment, profile -> report type (0 by elements, 1 by PVIs) -> columns
         // ("property" or "property@precision") -> output -> OK (a table is placed at 0,0). Returns the report as the output
         // holds it: the Excel sheet's printed grid or the drawing table's cells, title row first.
         static List<string[]> Report(HostDriver h, int type, bool excel, Action<Control> more, params string[] columns)
         {
-            var console = Console.Out; var sw = new StringWriter();
-            Console.SetOut(sw);
-            try
+            return h.Report(excel, f =>
             {
-                h.Run("QUATALIA", new[] { "0,0" }, f =>
+                Call(f, "linklabel_profile_LinkClicked", null, null);
+                var p = Panel(f);
+                Get<ComboBox>(p, "cb_site").SelectedItem = "Site P";
+                Get<ComboBox>(p, "cb_reporttype").SelectedIndex = type;
+                var dgv = Get<DataGridView>(p, "dgv_table");
+                foreach (var c in columns)
                 {
-                    Call(f, "linklabel_profile_LinkClicked", null, null);
-                    var p = Panel(f);
-                    Get<ComboBox>(p, "cb_site").SelectedItem = "Site P";
-                    Get<ComboBox>(p, "cb_reporttype").SelectedIndex = type;
-                    var dgv = Get<DataGridView>(p, "dgv_table");
-                    foreach (var c in columns)
-                    {
-                        var parts = c.Split('@');
-                        Get<ComboBox>(p, "cb_properties").SelectedItem = parts[0];
-                        Call(p, "button_add_Click", null, null);
-                        if (parts.Length > 1) dgv.Rows[type == 0 ? 2 : 3].Cells[dgv.ColumnCount - 1].Value = parts[1];
-                    }
-                    more?.Invoke(p);
-                    Get<RadioButton>(p, excel ? "rb_outexcel" : "rb_outacad").Checked = true;
-                    Get<TextBox>(f, "tb_reportname").Text = "Профиль";
-                    Get<Button>(f, "btn_ok").PerformClick();
-                    f.Close();
-                });
-            }
-            finally { Console.SetOut(console); }
-            if (excel)
-                return sw.ToString().Split('\n').Where(l => l.StartsWith("|"))
-                    .Select(l => l.Trim().Trim('|').Split('|').Select(x => x.Trim()).ToArray()).ToList();
-            var t = h.Session.Database.AllObjects.OfType<Table>().LastOrDefault();
-            return t == null ? new List<string[]>() : Enumerable.Range(0, t.Rows.Count)
-                .Select(r => Enumerable.Range(0, t.Columns.Count).Select(c => t.Cells[r, c].TextString).ToArray()).ToList();
+                    var parts = c.Split('@');
+                    Get<ComboBox>(p, "cb_properties").SelectedItem = parts[0];
+                    Call(p, "button_add_Click", null, null);
+                    if (parts.Length > 1) dgv.Rows[type == 0 ? 2 : 3].Cells[dgv.ColumnCount - 1].Value = parts[1];
+                }
+                more?.Invoke(p);
+                Get<RadioButton>(p, excel ? "rb_outexcel" : "rb_outacad").Checked = true;
+                Get<TextBox>(f, "tb_reportname").Text = "Профиль";
+                Get<Button>(f, "btn_ok").PerformClick();
+                f.Close();
+            });
         }
 
         // Title, header names, then the rows; a null expected cell is not checked.

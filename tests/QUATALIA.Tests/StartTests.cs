@@ -8,8 +8,6 @@ namespace QUATALIA.Tests
     [Collection("Windows")]
     public class StartTests
     {
-        // The report panel is the last control of the dialog's layout.
-        static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
 
         [Fact]
         public void StartCommandOpensTheReportBuilderWithTheDrawingsSitesAndAlignments()

@@ -22,7 +22,6 @@ namespace QUATALIA.Tests
         public TemplateTests() => Directory.CreateDirectory(dir);
         public void Dispose() => Directory.Delete(dir, true);
 
-        static Control Panel(Form f) => Get<TableLayoutPanel>(f, "tlp_dialog").Controls.Cast<Control>().Last();
 
         // Answers a Save/OpenFileDialog: under Mono its window is a form whose owner is the FileDialog; the file name is set
         // and the window closed with OK (Mono's closing handler, which would turn a plain close into Cancel, told to stand by).
