@@ -18,25 +18,18 @@ Public Class AutoUpdateTests
     ''' <summary>A host session on Drawing with a cartogram on A0 (start point 20,20, angle 0, square size 20).</summary>
     Private Shared Function Create(autoUpdate As Boolean, Optional splitter As String = Nothing) As HostDriver
         Dim h As New HostDriver(Drawing & splitter)
-        Dim steps As New List(Of Action(Of Form)) From {
-            Sub(f)
-                Dim d = DirectCast(f, CartogrammaDialog)
-                d.CB_SurfaceEG.SelectedItem = "EG"
-                d.CB_SurfaceFG.SelectedItem = "FG"
-                d.Button_SelectBoundary.PerformClick()
-                d.Button_PickStartPoint.PerformClick()
-                d.Button_GetDirection.PerformClick()
-                d.TB_SquareSize.Text = "20"
-                d.chb_autoupdate.Checked = autoUpdate
-                If splitter IsNot Nothing Then d.btn_splitterlines.PerformClick()
-                d.OK_Button.PerformClick()
-            End Sub}
         ' The splitter B0 is picked in the splitter lines window the main window opens.
-        If splitter IsNot Nothing Then steps.Add(Sub(f)
-                                                     DirectCast(f, SplitterLinesDialog).Button_Add.PerformClick()
-                                                     DirectCast(f, SplitterLinesDialog).OK_Button.PerformClick()
-                                                 End Sub)
-        h.Run("C3D_NewCartogram_Create", If(splitter Is Nothing, {"A0", "20,20", "0"}, {"A0", "20,20", "0", "B0"}), steps.ToArray())
+        Dim more As New List(Of Action(Of Form))
+        If splitter IsNot Nothing Then more.Add(Sub(f)
+                                                    DirectCast(f, SplitterLinesDialog).Button_Add.PerformClick()
+                                                    DirectCast(f, SplitterLinesDialog).OK_Button.PerformClick()
+                                                End Sub)
+        h.CreateCartogram(If(splitter Is Nothing, {"A0", "20,20", "0"}, {"A0", "20,20", "0", "B0"}),
+                          Sub(d)
+                              d.TB_SquareSize.Text = "20"
+                              d.chb_autoupdate.Checked = autoUpdate
+                              If splitter IsNot Nothing Then d.btn_splitterlines.PerformClick()
+                          End Sub, more.ToArray())
         Return h
     End Function
 

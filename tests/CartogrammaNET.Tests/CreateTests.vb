@@ -39,22 +39,14 @@ Public Class CreateTests
         Dim r As New Result With {.H = New HostDriver(Planes)}
         Dim bnd = r.H.Session.Database.AllObjects.OfType(Of Polyline)().Single(Function(p) p.Layer = "B")
         r.BoundaryId = bnd.ObjectId
-        Dim steps As New List(Of Action(Of Form)) From {
-            Sub(f)
-                Dim d = DirectCast(f, CartogrammaDialog)
-                d.CB_SurfaceEG.SelectedItem = If(swap, "FG", "EG")
-                d.CB_SurfaceFG.SelectedItem = If(swap, "EG", "FG")
-                d.Button_SelectBoundary.PerformClick()
-                d.Button_PickStartPoint.PerformClick()
-                d.Button_GetDirection.PerformClick()
-                d.TB_SquareSize.Text = size
-                d.CB_CalcMeth.SelectedIndex = method
-                d.ChB_BoundaryPointsTable.Checked = pointsTable
-                If settings IsNot Nothing Then d.btn_settings.PerformClick()
-                d.OK_Button.PerformClick()
-            End Sub}
-        If settings IsNot Nothing Then steps.Add(settings)
-        r.H.Run("C3D_NewCartogram_Create", {bnd.Handle.ToString(), "12,10", angle}, steps.ToArray())
+        r.H.CreateCartogram({bnd.Handle.ToString(), "12,10", angle},
+                            Sub(d)
+                                If swap Then d.CB_SurfaceEG.SelectedItem = "FG" : d.CB_SurfaceFG.SelectedItem = "EG"
+                                d.TB_SquareSize.Text = size
+                                d.CB_CalcMeth.SelectedIndex = method
+                                d.ChB_BoundaryPointsTable.Checked = pointsTable
+                                If settings IsNot Nothing Then d.btn_settings.PerformClick()
+                            End Sub, If(settings Is Nothing, New Action(Of Form)() {}, {settings}))
         For Each o In r.H.Session.Database.AllObjects
             Dim pl = TryCast(o, Polyline)
             If pl IsNot Nothing AndAlso pl.Layer = "CARTOGRAM_MESH" AndAlso pl.Closed AndAlso pl.ObjectId <> r.BoundaryId Then

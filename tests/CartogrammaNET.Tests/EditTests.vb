@@ -12,18 +12,10 @@ Public Class EditTests
 
     ''' <summary>Runs Create on the boundary with this handle: EG/FG, start point, angle in degrees, square size, method.</summary>
     Friend Shared Sub Create(h As HostDriver, boundary As String, origin As String, angle As String, size As String, Optional method As Integer = 0)
-        h.Run("C3D_NewCartogram_Create", {boundary, origin, angle},
-              Sub(f)
-                  Dim d = DirectCast(f, CartogrammaDialog)
-                  d.CB_SurfaceEG.SelectedItem = "EG"
-                  d.CB_SurfaceFG.SelectedItem = "FG"
-                  d.Button_SelectBoundary.PerformClick()
-                  d.Button_PickStartPoint.PerformClick()
-                  d.Button_GetDirection.PerformClick()
-                  d.TB_SquareSize.Text = size
-                  d.CB_CalcMeth.SelectedIndex = method
-                  d.OK_Button.PerformClick()
-              End Sub)
+        h.CreateCartogram({boundary, origin, angle}, Sub(d)
+                                                        d.TB_SquareSize.Text = size
+                                                        d.CB_CalcMeth.SelectedIndex = method
+                                                    End Sub)
     End Sub
 
     ''' <summary>The NOD record's entries (one string per cartogram).</summary>
@@ -108,17 +100,7 @@ Public Class EditTests
     <Fact>
     Public Sub EditWithoutChangesKeepsTheRecordAndItsHatchColours()
         Dim h As New HostDriver(Drawing)
-        h.Run("C3D_NewCartogram_Create", {"A1", "10,10", "0"},
-              Sub(f)
-                  Dim d = DirectCast(f, CartogrammaDialog)
-                  d.CB_SurfaceEG.SelectedItem = "EG"
-                  d.CB_SurfaceFG.SelectedItem = "FG"
-                  d.Button_SelectBoundary.PerformClick()
-                  d.Button_PickStartPoint.PerformClick()
-                  d.Button_GetDirection.PerformClick()
-                  d.Label_HatchFill_Color.BackColor = System.Drawing.Color.FromArgb(10, 200, 30)
-                  d.OK_Button.PerformClick()
-              End Sub)
+        h.CreateCartogram({"A1", "10,10", "0"}, Sub(d) d.Label_HatchFill_Color.BackColor = System.Drawing.Color.FromArgb(10, 200, 30))
         Dim record = NodRecord(h)(0)
         Assert.Contains("|10|200|30|", record)
         h.Run("C3D_NewCartogram_Edit", {Tagged(h, CartIds(h)(0)).OfType(Of DBText).First().Handle.ToString()},

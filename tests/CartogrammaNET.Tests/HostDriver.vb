@@ -42,6 +42,24 @@ Public Class HostDriver
         End Using
     End Sub
 
+    ''' <summary>Runs C3D_NewCartogram_Create through its dialog: surfaces EG and FG, the boundary, start point and direction
+    ''' buttons (answered by the first lines), then setup (whose windows the further steps answer), then OK.</summary>
+    Public Sub CreateCartogram(lines As IEnumerable(Of String), setup As Action(Of CartogrammaNET.CartogrammaDialog), ParamArray more() As Action(Of Form))
+        Dim steps As New List(Of Action(Of Form)) From {
+            Sub(f)
+                Dim d = DirectCast(f, CartogrammaNET.CartogrammaDialog)
+                d.CB_SurfaceEG.SelectedItem = "EG"
+                d.CB_SurfaceFG.SelectedItem = "FG"
+                d.Button_SelectBoundary.PerformClick()
+                d.Button_PickStartPoint.PerformClick()
+                d.Button_GetDirection.PerformClick()
+                If setup IsNot Nothing Then setup(d)
+                d.OK_Button.PerformClick()
+            End Sub}
+        steps.AddRange(more)
+        Run("C3D_NewCartogram_Create", lines, steps.ToArray())
+    End Sub
+
     ''' <summary>All texts a window shows (a message box's message is drawn, not a control: its string fields).</summary>
     Private Shared Function WindowText(f As Form) As String
         Dim texts = f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).

@@ -25,20 +25,13 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>Runs C3D_NewCartogram_Create through its dialog: surfaces EG/FG, the boundary on layer B, start point
-    ''' 10,10, square size 20, then setup (whose windows the further steps answer), then OK.</summary>
+    ''' 10,10, angle 0, square size 20, then setup (whose windows the further steps answer), then OK.</summary>
     Private Shared Sub Create(h As HostDriver, lines As IEnumerable(Of String), setup As Action(Of CartogrammaDialog), ParamArray more() As Action(Of Form))
-        Dim steps As New List(Of Action(Of Form)) From {
-            Sub(f)
-                Dim d = DirectCast(f, CartogrammaDialog)
-                d.CB_SurfaceEG.SelectedItem = "EG" : d.CB_SurfaceFG.SelectedItem = "FG"
-                d.Button_SelectBoundary.PerformClick()
-                d.Button_PickStartPoint.PerformClick()
-                d.TB_SquareSize.Text = "20"
-                If setup IsNot Nothing Then setup(d)
-                d.OK_Button.PerformClick()
-            End Sub}
-        steps.AddRange(more)
-        h.Run("C3D_NewCartogram_Create", {HandleOf(h, "Polyline", "B"), "10,10"}.Concat(lines), steps.ToArray())
+        h.CreateCartogram({HandleOf(h, "Polyline", "B"), "10,10", "0"}.Concat(lines),
+                          Sub(d)
+                              d.TB_SquareSize.Text = "20"
+                              If setup IsNot Nothing Then setup(d)
+                          End Sub, more)
     End Sub
 
     Private Shared Function Entities(h As HostDriver) As List(Of Entity)
