@@ -32,11 +32,11 @@ Partial Friend Class GeneralClass
         For Each cel As CellClass In Cart.CellsOriginal
             For Each bord As Polyline In Cart.AllBorders
                 Dim intpnts As Point3dCollection
-                ' Crossings with borders are kept without any boundary test.
+                ' Crossings with borders are kept, as the corners are, inside the boundary or on it.
                 intpnts = GetIntersectionPointsPLinePLine(cel.Cell, bord, Intersect.OnBothOperands)
                 If intpnts.Count > 0 Then
                     For Each pnt In intpnts
-                        If IsPoint3dCollectionHasPoint(Cart.Points, CType(pnt, Point3d)) = False Then Cart.Points.Add(CType(pnt, Point3d))
+                        If IsPoint3dCollectionHasPoint(Cart.Points, CType(pnt, Point3d)) = False AndAlso (IsPointInsideBoundary(Cart.BoundaryOriginal, CType(pnt, Point3d), btr, trans) Or IsPointOnPolyline(Cart.BoundaryOriginal, CType(pnt, Point3d), 0.0001)) Then Cart.Points.Add(CType(pnt, Point3d))
                     Next
                 End If
             Next

@@ -480,14 +480,14 @@ Partial Class GeneralClass
                 End Try
                 Try
                     FgValue = Format(Cart.CompareSurface.FindElevationAtXY(Cart.BorderPoints(i).X, Cart.BorderPoints(i).Y), Settings.FGPointText.TextPrecions)
-                    PBTable.Cells(i + 1, 2).TextString = Format(FgValue, Settings.EGPointText.TextPrecions)
+                    PBTable.Cells(i + 1, 2).TextString = Format(FgValue, Settings.FGPointText.TextPrecions)
                 Catch ex As Exception
                 End Try
                 Try
-                    ' This table's difference is EG minus FG, the opposite order to the point
-                    ' labels, and is also built from rounded values.
-                    DeltaValue = (CDbl(Format(Cart.BaseSurface.FindElevationAtXY(Cart.BorderPoints(i).X, Cart.BorderPoints(i).Y), Settings.EGPointText.TextPrecions)) - CDbl(Format(Cart.CompareSurface.FindElevationAtXY(Cart.BorderPoints(i).X, Cart.BorderPoints(i).Y), Settings.FGPointText.TextPrecions)))
-                    PBTable.Cells(i + 1, 3).TextString = Format(DeltaValue, Settings.EGPointText.TextPrecions)
+                    ' As for the point labels, the difference is FG minus EG built from the
+                    ' rounded values.
+                    DeltaValue = (CDbl(Format(Cart.CompareSurface.FindElevationAtXY(Cart.BorderPoints(i).X, Cart.BorderPoints(i).Y), Settings.FGPointText.TextPrecions)) - CDbl(Format(Cart.BaseSurface.FindElevationAtXY(Cart.BorderPoints(i).X, Cart.BorderPoints(i).Y), Settings.EGPointText.TextPrecions)))
+                    PBTable.Cells(i + 1, 3).TextString = Format(DeltaValue, Settings.DeltaPointText.TextPrecions)
                 Catch ex As Exception
                 End Try
 

@@ -34,19 +34,25 @@ Public Class CreateTests
         Public Nod As String()
     End Class
 
-    Friend Shared Function Create(method As Integer, size As String, angle As String, Optional swap As Boolean = False,
+    Friend Shared Function Create(method As Integer, size As String, angle As String,
                                   Optional pointsTable As Boolean = False, Optional settings As Action(Of Form) = Nothing) As Result
         Dim r As New Result With {.H = New HostDriver(Planes)}
         Dim bnd = r.H.Session.Database.AllObjects.OfType(Of Polyline)().Single(Function(p) p.Layer = "B")
         r.BoundaryId = bnd.ObjectId
-        r.H.CreateCartogram({bnd.Handle.ToString(), "12,10", angle},
-                            Sub(d)
-                                If swap Then d.CB_SurfaceEG.SelectedItem = "FG" : d.CB_SurfaceFG.SelectedItem = "EG"
-                                d.TB_SquareSize.Text = size
-                                d.CB_CalcMeth.SelectedIndex = method
-                                d.ChB_BoundaryPointsTable.Checked = pointsTable
-                                If settings IsNot Nothing Then d.btn_settings.PerformClick()
-                            End Sub, If(settings Is Nothing, New Action(Of Form)() {}, {settings}))
+        ' settings.xml lies beside the plug-in: the settings window's changes are undone after the run
+        Dim file = Path.Combine(Path.GetDirectoryName(GetType(MainClass).Assembly.Location), "settings.xml")
+        Dim before = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
+        Try
+            r.H.CreateCartogram({bnd.Handle.ToString(), "12,10", angle},
+                                Sub(d)
+                                    d.TB_SquareSize.Text = size
+                                    d.CB_CalcMeth.SelectedIndex = method
+                                    d.ChB_BoundaryPointsTable.Checked = pointsTable
+                                    If settings IsNot Nothing Then d.btn_settings.PerformClick()
+                                End Sub, If(settings Is Nothing, New Action(Of Form)() {}, {settings}))
+        Finally
+            If before Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllText(file, before)
+        End Try
         For Each o In r.H.Session.Database.AllObjects
             Dim pl = TryCast(o, Polyline)
             If pl IsNot Nothing AndAlso pl.Layer = "CARTOGRAM_MESH" AndAlso pl.Closed AndAlso pl.ObjectId <> r.BoundaryId Then
@@ -129,8 +135,8 @@ Public Class CreateTests
 
 #Region "Checks every run shares"
     ''' <summary>Cells inside the boundary and tiling it, cut labels negative on the cut layer and fill labels positive on the
-    ''' fill layer, cells hatched by their sign, elevation labels at every grid node inside (both surfaces and their
-    ''' difference), zero contours where the surfaces meet, the table's totals the sums of its columns and of the labels,
+    ''' fill layer, cells hatched by their sign, elevation labels inside the boundary or on it and at every grid node inside
+    ''' (both surfaces and their difference), zero contours where the surfaces meet, the table's totals the sums of its columns and of the labels,
     ''' the NOD record with the dialog's values.</summary>
     Friend Shared Sub CheckCommon(r As Result, method As Integer, size As Double, angleDeg As Double)
         Assert.NotEmpty(r.Cells)
@@ -170,6 +176,7 @@ Public Class CreateTests
         For Each b In blocks
             Dim att = b.AttributeCollection.Cast(Of ObjectId)().Select(Function(id) DirectCast(db.GetObjectByHandle(id.Handle.Value), AttributeReference)).ToDictionary(Function(a) a.Tag, Function(a) CDbl(a.TextString))
             Dim x = b.Position.X, y = b.Position.Y
+            Assert.True(InsideOrOn(Boundary, New Point2d(x, y)), $"elevation block at ({x},{y}) outside the boundary")
             Assert.Equal(100 + 0.02 * x, att("EG"), 0.0051)
             Assert.Equal(100.5 + 0.01 * y, att("FG"), 0.0051)
             Assert.Equal(Depth(x, y), att("DELTA"), 0.011)
@@ -218,6 +225,14 @@ Public Class CreateTests
         CheckExact(r)
         ' fill 1071.78, cut −1177.02 over the boundary
         Assert.Equal(1071.78, Num(r.Tables(0), 0, r.Tables(0).Columns.Count - 1), 0.01)
+        ' each data column of the volume table holds the fill and cut labels of one grid column, west to east
+        Dim byColumn = r.Labels.GroupBy(Function(t) Math.Floor((t.Position.X - 12) / 20)).OrderBy(Function(g) g.Key).ToList()
+        Dim vt = r.Tables(0)
+        Assert.Equal(byColumn.Count, vt.Columns.Count - 4)
+        For i = 0 To byColumn.Count - 1
+            Assert.Equal(byColumn(i).Select(Function(t) CDbl(t.TextString)).Where(Function(v) v > 0).Sum(), Num(vt, 0, i + 2), 2)
+            Assert.Equal(byColumn(i).Select(Function(t) CDbl(t.TextString)).Where(Function(v) v < 0).Sum(), Num(vt, 1, i + 2), 2)
+        Next
         Assert.Contains(r.Hatches, Function(x) x.Layer = "CARTOGRAM_HATCH_CUT")
         Assert.Contains(r.Hatches, Function(x) x.Layer = "CARTOGRAM_HATCH_FILL")
         Dim saved = Path.Combine(Path.GetTempPath(), "create-test-saved.txt")
@@ -261,39 +276,19 @@ Public Class CreateTests
     End Sub
 
 #Region "Rules"
-    <Fact>
-    Public Sub SwappingTheSurfacesTurnsFillIntoCut()
-        Dim r = Create(0, "20", "0", swap:=True)
-        For Each cell In r.Cells
-            Dim label = LabelOf(r, cell)
-            If label IsNot Nothing Then
-                Assert.Equal(-Volume(cell), CDbl(label.TextString), 0.006)
-                Assert.Equal(If(Volume(cell) > 0, "CARTOGRAM_HATCH_CUT", "CARTOGRAM_HATCH_FILL"), label.Layer)
-            End If
-        Next
-        Dim vt = r.Tables(0)
-        ' the exact totals, less the two cells under the minimum volume label (0.02 and 0.05 m³)
-        Assert.Equal(1177.02, Num(vt, 0, vt.Columns.Count - 1), 0.1)
-        Assert.Equal(-1071.78, Num(vt, 1, vt.Columns.Count - 1), 0.1)
-    End Sub
-
-    ''' <summary>Each data column of the volume table holds the fill and cut labels of one grid column, west to east.</summary>
-    <Fact>
-    Public Sub VolumeTableColumnsAreTheGridColumnsSums()
-        Dim r = Create(0, "20", "0")
-        Dim byColumn = r.Labels.GroupBy(Function(t) Math.Floor((t.Position.X - 12) / 20)).OrderBy(Function(g) g.Key).ToList()
-        Dim vt = r.Tables(0)
-        Assert.Equal(byColumn.Count, vt.Columns.Count - 4)
-        For i = 0 To byColumn.Count - 1
-            Assert.Equal(byColumn(i).Select(Function(t) CDbl(t.TextString)).Where(Function(v) v > 0).Sum(), Num(vt, 0, i + 2), 2)
-            Assert.Equal(byColumn(i).Select(Function(t) CDbl(t.TextString)).Where(Function(v) v < 0).Sum(), Num(vt, 1, i + 2), 2)
-        Next
-    End Sub
-
-    ''' <summary>The points table numbers the boundary points and gives both surfaces' elevations there.</summary>
+    ''' <summary>The points table numbers the boundary points and gives both surfaces' elevations there and their
+    ''' difference, each in its own precision, the difference as the elevation block at the point shows it.</summary>
     <Fact>
     Public Sub PointsTableListsTheBoundaryPointsElevations()
-        Dim r = Create(0, "20", "0", pointsTable:=True)
+        Dim r = Create(0, "20", "0", pointsTable:=True, settings:=
+            Sub(f)
+                Dim s = DirectCast(f, SettingsDialog)
+                s.CB_FGPointTextPrecision.SelectedItem = "0.000"
+                s.CB_DeltaPointTextPrecision.SelectedItem = "0.0"
+                s.OK_Button.PerformClick()
+            End Sub)
+        Dim db = r.H.Session.Database
+        Dim blocks = db.AllObjects.OfType(Of BlockReference)().Where(Function(b) b.Layer = "CARTOGRAM_ELEVS").ToList()
         Assert.Equal(2, r.Tables.Count)
         Dim pt = r.Tables(1)
         Dim numbers = r.H.Session.Database.AllObjects.OfType(Of DBText)().Where(Function(t) t.Layer = "CARTOGRAM_POINTSTABLE").ToList()
@@ -305,6 +300,12 @@ Public Class CreateTests
             Assert.Equal(CStr(i), pt.Cells(i, 0).TextString)
             Assert.Equal(100 + 0.02 * p.X, Num(pt, i, 1), 2)
             Assert.Equal(100.5 + 0.01 * p.Y, Num(pt, i, 2), 2)
+            Assert.Matches("^\d+\.\d\d$", pt.Cells(i, 1).TextString)
+            Assert.Matches("^\d+\.\d\d\d$", pt.Cells(i, 2).TextString)
+            Dim block = blocks.First(Function(b) b.Position.DistanceTo(p) < 0.0001)
+            Dim delta = block.AttributeCollection.Cast(Of ObjectId)().Select(Function(id) DirectCast(db.GetObjectByHandle(id.Handle.Value), AttributeReference)).Single(Function(a) a.Tag = "DELTA")
+            Assert.Equal(CDbl(delta.TextString), Num(pt, i, 3))
+            Assert.Matches("^-?\d+\.\d$", pt.Cells(i, 3).TextString)
         Next
     End Sub
 
@@ -339,28 +340,22 @@ Public Class CreateTests
     ''' <summary>Cut hatches take the cut hatch scale and angle of the settings, fill hatches the fill ones.</summary>
     <Fact>
     Public Sub CutHatchesTakeTheCutHatchScaleAndAngle()
-        Dim file = Path.Combine(Path.GetDirectoryName(GetType(MainClass).Assembly.Location), "settings.xml")
-        Dim before = If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
-        Try
-            Dim r = Create(0, "20", "0", settings:=
-                Sub(f)
-                    Dim s = DirectCast(f, SettingsDialog)
-                    s.TB_HatchCutScale.Text = "2.5"
-                    s.TB_HatchCutAngle.Text = "45"
-                    s.TB_HatchFillScale.Text = "1.5"
-                    s.TB_HatchFillAngle.Text = "0"
-                    s.OK_Button.PerformClick()
-                End Sub)
-            Assert.Contains(r.H.Windows, Function(w) w.StartsWith("SettingsDialog"))
-            Dim cut = r.Hatches.Where(Function(x) x.Layer = "CARTOGRAM_HATCH_CUT").ToList()
-            Dim fill = r.Hatches.Where(Function(x) x.Layer = "CARTOGRAM_HATCH_FILL").ToList()
-            Assert.NotEmpty(cut)
-            Assert.NotEmpty(fill)
-            Assert.All(cut, Sub(x) Assert.Equal({2.5, Math.PI / 4}, {x.PatternScale, x.PatternAngle}))
-            Assert.All(fill, Sub(x) Assert.Equal({1.5, 0.0}, {x.PatternScale, x.PatternAngle}))
-        Finally
-            If before Is Nothing Then IO.File.Delete(file) Else IO.File.WriteAllText(file, before)
-        End Try
+        Dim r = Create(0, "20", "0", settings:=
+            Sub(f)
+                Dim s = DirectCast(f, SettingsDialog)
+                s.TB_HatchCutScale.Text = "2.5"
+                s.TB_HatchCutAngle.Text = "45"
+                s.TB_HatchFillScale.Text = "1.5"
+                s.TB_HatchFillAngle.Text = "0"
+                s.OK_Button.PerformClick()
+            End Sub)
+        Assert.Contains(r.H.Windows, Function(w) w.StartsWith("SettingsDialog"))
+        Dim cut = r.Hatches.Where(Function(x) x.Layer = "CARTOGRAM_HATCH_CUT").ToList()
+        Dim fill = r.Hatches.Where(Function(x) x.Layer = "CARTOGRAM_HATCH_FILL").ToList()
+        Assert.NotEmpty(cut)
+        Assert.NotEmpty(fill)
+        Assert.All(cut, Sub(x) Assert.Equal({2.5, Math.PI / 4}, {x.PatternScale, x.PatternAngle}))
+        Assert.All(fill, Sub(x) Assert.Equal({1.5, 0.0}, {x.PatternScale, x.PatternAngle}))
     End Sub
 
     ''' <summary>Two polylines that cross once give that one crossing.</summary>

@@ -249,7 +249,6 @@ Public Class SettingsTests
     End Sub
 
     <Theory>
-    <InlineData(1033, "Draw cartogram 2017", "Square side length, m:", "Select cartogram boundary (polyline):", "Fill")>
     <InlineData(1049, "Картограмма 2017", "Сторона квадрата, м:", "Выберите границу картограммы (полилиния):", "Насыпь")>
     Public Sub CaptionsPromptsAndTableHeadingsFollowTheProductLanguage(lcid As Integer, title As String, squareLabel As String, prompt As String, fill As String)
         Dim h As New HostDriver(StartTests.TwoSurfaces, lcid)

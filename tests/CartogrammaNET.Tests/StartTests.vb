@@ -7,10 +7,18 @@ Public Class StartTests
         "SURFACE EG" & vbLf & "0,0,10 60,0,10 60,60,12 0,60,12 30,30,11" & vbLf & "END" & vbLf &
         "SURFACE FG" & vbLf & "0,0,11 60,0,11 60,60,11 0,60,11" & vbLf & "END" & vbLf & Boundary
 
+    ''' <summary>NETLOAD runs Initialize: the language of the product's LCID, the drawing's ObjectModified and the
+    ''' document manager's DocumentCreated and DocumentActivated handlers.</summary>
     <Fact>
     Public Sub NetloadRunsInitializeAndRegistersTheCommands()
-        Dim h As New HostDriver(TwoSurfaces)
-        Assert.NotNull(ConstantModule.CurrentLanguage)
+        ConstantModule.CurrentLanguage = Nothing
+        Dim h As New HostDriver(TwoSurfaces, 1049)
+        Assert.Equal("Картограмма 2017", ConstantModule.CurrentLanguage.AppName)
+        Dim handlers = Function(o As Object, name As String) CType(o.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o), [Delegate]).GetInvocationList().Select(Function(d) d.Method.DeclaringType).ToArray()
+        Assert.Contains(GetType(ImplementClass), handlers(h.Session.Database, "ObjectModified"))
+        Dim documents = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
+        Assert.Contains(GetType(ImplementClass), handlers(documents, "DocumentCreated"))
+        Assert.Contains(GetType(ImplementClass), handlers(documents, "DocumentActivated"))
         Assert.Equal({"C3D_NewCartogram_Create", "C3D_NewCartogram_Delete", "C3D_NewCartogram_Edit", "C3D_NewCartogram_Update"},
                      h.Session.CommandNames.OrderBy(Function(n) n).ToArray())
     End Sub
