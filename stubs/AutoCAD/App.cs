@@ -37,8 +37,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
     public class DocumentCollectionEventArgs : EventArgs
     {
-        public DocumentCollectionEventArgs(Document doc) { Document = doc; }
-        public Document Document { get; }
     }
 
     public class DocumentCollection : IEnumerable
@@ -49,7 +47,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public event DocumentCollectionEventHandler DocumentCreated;
         public event DocumentCollectionEventHandler DocumentActivated;
-        public event DocumentCollectionEventHandler DocumentToBeDestroyed;
 
         public int Count => docs.Count;
         public Document MdiActiveDocument
@@ -61,7 +58,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
                 active = value;
                 if (value == null) return;
                 HostApplicationServices.WorkingDatabase = value.Database;
-                DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(value));
+                DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs());
             }
         }
         public IEnumerator GetEnumerator() => docs.ToList().GetEnumerator();
@@ -71,12 +68,11 @@ namespace Autodesk.AutoCAD.ApplicationServices
             docs.Add(doc);
             active = doc; // a drawing the program opens is the active one when DocumentCreated fires
             HostApplicationServices.WorkingDatabase = doc.Database;
-            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(doc));
-            DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(doc));
+            DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs());
+            DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs());
         }
         internal void Remove(Document doc)
         {
-            DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(doc));
             docs.Remove(doc);
             if (active == doc)
             {

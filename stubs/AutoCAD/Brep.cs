@@ -18,7 +18,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public struct RegionAreaProperties
     {
-        public double Area { get; internal set; }
         public Point2d Centroid { get; internal set; }
     }
 
@@ -68,17 +67,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Enumerable.Range(0, g.NumGeometries).Select(g.GetGeometryN).Where(x => x is Polygon && x.Area > 0).ToList();
 
         public double Area => Shape.Area;
-        public bool IsNull => Shape.IsEmpty;
 
         public RegionAreaProperties AreaProperties(Point3d origin, Vector3d xAxis, Vector3d yAxis)
         {
             var c = Shape.Centroid;
             var v = new Vector3d(c.X - origin.X, c.Y - origin.Y, 0);
-            return new RegionAreaProperties
-            {
-                Area = Area,
-                Centroid = new Point2d(v.DotProduct(xAxis.GetNormal()), v.DotProduct(yAxis.GetNormal()))
-            };
+            return new RegionAreaProperties { Centroid = new Point2d(v.DotProduct(xAxis.GetNormal()), v.DotProduct(yAxis.GetNormal())) };
         }
 
         // several faces explode into one region each; one face explodes into the lines of its loops
@@ -133,7 +127,7 @@ namespace Autodesk.AutoCAD.BoundaryRepresentation
     public class Face : BrepEntity { }
     public class Edge : BrepEntity { }
 
-    public class Brep : IDisposable
+    public class Brep
     {
         private readonly NtsGeometry shape;
         public Brep(Entity entity)
@@ -146,6 +140,5 @@ namespace Autodesk.AutoCAD.BoundaryRepresentation
             containment = loc == Location.Interior ? PointContainment.Inside : loc == Location.Boundary ? PointContainment.OnBoundary : PointContainment.Outside;
             return loc == Location.Interior ? (BrepEntity)new Face() : loc == Location.Boundary ? new Edge() : null;
         }
-        public void Dispose() { }
     }
 }

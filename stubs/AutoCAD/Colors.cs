@@ -1,7 +1,7 @@
 // Stand-in for AutoCAD's colour type (Autodesk.AutoCAD.Colors).
 namespace Autodesk.AutoCAD.Colors
 {
-    public enum ColorMethod { ByBlock = 192, ByLayer = 193, ByColor = 194, ByAci = 195, ByPen = 196, Foreground = 197, None = 200 }
+    public enum ColorMethod { ByBlock = 192, ByLayer = 193, ByColor = 194, ByAci = 195 }
 
     public sealed class Color
     {
@@ -12,12 +12,10 @@ namespace Autodesk.AutoCAD.Colors
         public byte Green { get; private set; }
         public byte Blue { get; private set; }
         public bool IsByLayer => ColorMethod == ColorMethod.ByLayer;
-        public bool IsByBlock => ColorMethod == ColorMethod.ByBlock;
         public static Color FromColorIndex(ColorMethod method, short index) =>
             new Color(method, method == ColorMethod.ByLayer ? (short)256 : method == ColorMethod.ByBlock ? (short)0 : index);
         public static Color FromRgb(byte red, byte green, byte blue) =>
             new Color(ColorMethod.ByColor, -1) { Red = red, Green = green, Blue = blue };
-        public static Color FromColor(System.Drawing.Color c) => FromRgb(c.R, c.G, c.B);
         public System.Drawing.Color ColorValue => ColorMethod == ColorMethod.ByColor
             ? System.Drawing.Color.FromArgb(Red, Green, Blue) : Aci(ColorIndex);
         private static System.Drawing.Color Aci(short i)

@@ -6,7 +6,7 @@ using System.Linq;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum OpenMode { ForRead = 0, ForWrite = 1, ForNotify = 2 }
+    public enum OpenMode { ForRead = 0, ForWrite = 1 }
 
     internal static class Err
     {
@@ -18,29 +18,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Handle(long value) { Value = value; }
         public long Value { get; }
         public override string ToString() => Value.ToString("X");
-        public static bool operator ==(Handle a, Handle b) => a.Value == b.Value;
-        public static bool operator !=(Handle a, Handle b) => a.Value != b.Value;
         public override bool Equals(object o) => o is Handle h && h.Value == Value;
         public override int GetHashCode() => Value.GetHashCode();
-    }
-
-    public class RXObject : IDisposable
-    {
-        public virtual void Dispose() { }
-    }
-
-    public class RXClass
-    {
-        private static readonly Dictionary<Type, RXClass> all = new Dictionary<Type, RXClass>();
-        private RXClass(Type t) { Type = t; }
-        internal Type Type { get; }
-        public string Name => "AcDb" + Type.Name;
-        public string DxfName => EditorInput.DxfNames.Of(Type);
-        public static RXClass GetClass(Type t)
-        {
-            lock (all) { if (!all.TryGetValue(t, out var c)) all[t] = c = new RXClass(t); return c; }
-        }
-        public override string ToString() => Name;
     }
 
     public struct ObjectId
@@ -57,8 +36,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsNull => handle == 0;
         internal DBObject Target => db?.Find(handle);
         public bool IsErased => Target?.IsErased ?? false;
-        public bool IsValid => Target != null;
-        public RXClass ObjectClass => Target == null ? null : RXClass.GetClass(Target.GetType());
         public DBObject GetObject(OpenMode mode) => GetObject(mode, false);
         public DBObject Open(OpenMode mode) => db == null ? throw Err.Fail(Runtime.ErrorStatus.NullObjectId) : db.Open(this, mode, false, null);
         public DBObject GetObject(OpenMode mode, bool openErased)
@@ -82,10 +59,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public new int Add(ObjectId id) { base.Add(id); return Count - 1; }
     }
 
-    public class DBObjectCollection : List<DBObject>, IDisposable
+    public class DBObjectCollection : List<DBObject>
     {
         public new int Add(DBObject o) { base.Add(o); return Count - 1; }
-        public void Dispose() { }
     }
 
     public delegate void ObjectEventHandler(object sender, ObjectEventArgs e);
@@ -96,7 +72,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public DBObject DBObject { get; }
     }
 
-    public class DBObject : RXObject
+    public class DBObject
     {
         internal long handle;
         internal bool writeOpen;
@@ -155,14 +131,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             var d = new DBDictionary { OwnerId = ObjectId };
             ExtensionDictionary = Database.AddDBObject(d);
         }
-        public void ReleaseExtensionDictionary()
-        {
-            var d = ExtensionDictionary.Target as DBDictionary;
-            if (d != null && d.Count > 0) throw Err.Fail(Runtime.ErrorStatus.NotApplicable);
-            if (d != null) { d.writeOpen = true; d.Erase(); }
-            ExtensionDictionary = ObjectId.Null;
-        }
-
         public ResultBuffer XData
         {
             get => xdata == null ? null : new ResultBuffer(xdata.AsArray());
@@ -195,7 +163,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal virtual IEnumerable<DBObject> SubObjects => Enumerable.Empty<DBObject>();
     }
 
-    public class Database : IDisposable
+    public class Database
     {
         private readonly SortedDictionary<long, DBObject> objects = new SortedDictionary<long, DBObject>();
         private long nextHandle = 1;
@@ -290,7 +258,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         internal void RaiseModified(DBObject o) => ObjectModified?.Invoke(this, new ObjectEventArgs(o));
         public Handle Handseed { get => new Handle(nextHandle); set => nextHandle = Math.Max(nextHandle, value.Value); }
-        public void Dispose() { }
     }
 
     public static class HostApplicationServices
@@ -304,11 +271,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly TransactionManager tm;
         private bool done;
         internal Transaction(TransactionManager tm) { this.tm = tm; }
-        public TransactionManager TransactionManager => tm;
         public DBObject GetObject(ObjectId id, OpenMode mode) => GetObject(id, mode, false);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased) => tm.Database.Open(id, mode, openErased, this);
-        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer) =>
-            GetObject(id, mode, openErased);
         public void AddNewlyCreatedDBObject(DBObject obj, bool add)
         {
             if (add) { if (obj.handle == 0) tm.Database.AddDBObject(obj); }
@@ -334,12 +298,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Transaction TopTransaction => stack.Count == 0 ? null : stack[stack.Count - 1];
         public int NumberOfActiveTransactions => stack.Count;
         public Transaction StartTransaction() { var t = new Transaction(this); stack.Add(t); return t; }
-        public DBObject GetObject(ObjectId id, OpenMode mode) => GetObject(id, mode, false);
-        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased)
-        {
-            if (TopTransaction == null) throw Err.Fail(Runtime.ErrorStatus.NoActiveTransactions);
-            return TopTransaction.GetObject(id, mode, openErased);
-        }
         public void AddNewlyCreatedDBObject(DBObject obj, bool add)
         {
             if (TopTransaction == null) throw Err.Fail(Runtime.ErrorStatus.NoActiveTransactions);

@@ -15,7 +15,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private ObjectId Lookup(string name) =>
             ids.FirstOrDefault(i => !i.IsErased && string.Equals(Rec(i).Name, name, StringComparison.OrdinalIgnoreCase));
         public bool Has(string name) => !Lookup(name).IsNull;
-        public bool Has(ObjectId id) => ids.Contains(id) && !id.IsErased;
         public ObjectId this[string name]
         {
             get { var id = Lookup(name); if (id.IsNull) throw Err.Fail(Runtime.ErrorStatus.KeyNotFound); return id; }
@@ -89,7 +88,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class LinetypeTableRecord : SymbolTableRecord
     {
         public string AsciiDescription { get; set; } = "";
-        public string Comments { get; set; } = "";
     }
 
     public struct DBDictionaryEntry
@@ -103,9 +101,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly List<DBDictionaryEntry> entries = new List<DBDictionaryEntry>();
         private int Index(string key) => entries.FindIndex(e => string.Equals(e.Key, key, StringComparison.OrdinalIgnoreCase) && !e.Value.IsErased);
-        public int Count => entries.Count(e => !e.Value.IsErased);
         public bool Contains(string key) => Index(key) >= 0;
-        public bool Contains(ObjectId id) => entries.Any(e => e.Value == id && !id.IsErased);
         public ObjectId GetAt(string key)
         {
             int i = Index(key);
@@ -120,12 +116,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             value.OwnerId = ObjectId;
             var id = Database.AddDBObject(value);
             entries.Add(new DBDictionaryEntry(key, id));
-            return id;
-        }
-        public ObjectId Remove(string key)
-        {
-            var id = GetAt(key);
-            entries.RemoveAt(Index(key));
             return id;
         }
         public void Remove(ObjectId id) => entries.RemoveAll(e => e.Value == id);
@@ -148,25 +138,22 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public struct TypedValue
     {
-        public TypedValue(int typeCode) : this(typeCode, null) { }
         public TypedValue(int typeCode, object value) { TypeCode = (short)typeCode; Value = value; }
         public short TypeCode { get; }
         public object Value { get; }
         public override string ToString() => "(" + TypeCode + "," + Convert.ToString(Value, System.Globalization.CultureInfo.InvariantCulture) + ")";
     }
 
-    public class ResultBuffer : IEnumerable<TypedValue>, IDisposable
+    public class ResultBuffer : IEnumerable<TypedValue>
     {
         private readonly List<TypedValue> values = new List<TypedValue>();
         public ResultBuffer() { }
         public ResultBuffer(params TypedValue[] values) { this.values.AddRange(values); }
         public void Add(TypedValue value) => values.Add(value);
-        public void Add(object value) => values.Add((TypedValue)value);
         public TypedValue[] AsArray() => values.ToArray();
         public ResultBufferEnumerator GetEnumerator() => new ResultBufferEnumerator(values);
         IEnumerator<TypedValue> IEnumerable<TypedValue>.GetEnumerator() => GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
-        public void Dispose() { }
         public override string ToString() => string.Join("", values);
     }
 
@@ -182,12 +169,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Dispose() { }
     }
 
-    public enum DxfCode
-    {
-        Operator = -4, Start = 0, Text = 1, BlockName = 2, Handle = 5, LinetypeName = 6, TextStyleName = 7, LayerName = 8,
-        XCoordinate = 10, YCoordinate = 20, ZCoordinate = 30, Real = 40, Angle = 50, Color = 62, Int16 = 70, Int32 = 90,
-        Subclass = 100, SoftPointerId = 330, HardPointerId = 340, ExtendedDataAsciiString = 1000, ExtendedDataRegAppName = 1001,
-        ExtendedDataControlString = 1002, ExtendedDataLayerName = 1003, ExtendedDataHandle = 1005, ExtendedDataXCoordinate = 1010,
-        ExtendedDataReal = 1040, ExtendedDataInteger16 = 1070, ExtendedDataInteger32 = 1071
-    }
+    public enum DxfCode { Start = 0, Text = 1, ExtendedDataAsciiString = 1000, ExtendedDataRegAppName = 1001 }
 }

@@ -19,8 +19,6 @@ namespace Autodesk.AutoCAD.EditorInput
         internal static System.IO.TextWriter Out => HostServices.Output ?? Console.Out;
         public Document Document { get; }
         public Matrix3d CurrentUserCoordinateSystem { get; set; } = Matrix3d.Identity;
-        public void Regen() { }
-        public void UpdateScreen() { }
 
         public void WriteMessage(string message, params object[] parameter) =>
             Out.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));
@@ -68,7 +66,6 @@ namespace Autodesk.AutoCAD.EditorInput
             return true;
         }
 
-        public PromptPointResult GetPoint(string message) => GetPoint(new PromptPointOptions(message));
         public PromptPointResult GetPoint(PromptPointOptions options)
         {
             Point3d p = Point3d.Origin;
@@ -91,49 +88,8 @@ namespace Autodesk.AutoCAD.EditorInput
             return new PromptDoubleResult(st, st == PromptStatus.OK ? null : text, v);
         }
 
-        public PromptDoubleResult GetAngle(string message) => GetAngle(new PromptAngleOptions(message));
         public PromptDoubleResult GetAngle(PromptAngleOptions options) =>
             ReadDouble(options, Math.PI / 180.0, options.DefaultValue, options.UseDefaultValue);
-        public PromptDoubleResult GetDouble(string message) => GetDouble(new PromptDoubleOptions(message));
-        public PromptDoubleResult GetDouble(PromptDoubleOptions options) =>
-            ReadDouble(options, 1, options.DefaultValue, options.UseDefaultValue);
-
-        public PromptIntegerResult GetInteger(string message) => GetInteger(new PromptIntegerOptions(message));
-        public PromptIntegerResult GetInteger(PromptIntegerOptions options)
-        {
-            int v = 0;
-            var st = Read(options, s =>
-            {
-                if (!int.TryParse(s, NumberStyles.Integer, CultureInfo.InvariantCulture, out v)) { Out.WriteLine("Requires an integer value."); return false; }
-                if (!options.AllowNegative && v < 0 || !options.AllowZero && v == 0) { Out.WriteLine("Value out of range."); return false; }
-                if (options.LowerLimit < options.UpperLimit && (v < options.LowerLimit || v > options.UpperLimit)) { Out.WriteLine("Value out of range."); return false; }
-                return true;
-            }, out var text);
-            if (st == PromptStatus.None && options.UseDefaultValue) { st = PromptStatus.OK; v = options.DefaultValue; }
-            return new PromptIntegerResult(st, st == PromptStatus.OK ? null : text, v);
-        }
-
-        public PromptResult GetString(string message) => GetString(new PromptStringOptions(message));
-        public PromptResult GetString(PromptStringOptions options)
-        {
-            var st = Read(options, s => true, out var text);
-            if (st == PromptStatus.None && options.UseDefaultValue) { st = PromptStatus.OK; text = options.DefaultValue; }
-            return new PromptResult(st, text);
-        }
-
-        public PromptResult GetKeywords(string message, params string[] globalKeywords)
-        {
-            var o = new PromptKeywordOptions(message);
-            foreach (var k in globalKeywords) o.Keywords.Add(k);
-            return GetKeywords(o);
-        }
-        public PromptResult GetKeywords(PromptKeywordOptions options)
-        {
-            var st = Read(options, s => { Out.WriteLine("Invalid option keyword."); return false; }, out var text);
-            if (st == PromptStatus.Keyword) st = PromptStatus.OK;
-            if (st == PromptStatus.None && options.Keywords.Default != null) { st = PromptStatus.OK; text = options.Keywords.Default; }
-            return new PromptResult(st, text);
-        }
 
         // An entity of the drawing a user can pick: a live entity owned by model or paper space.
         private Entity Pickable(string text) =>
@@ -153,7 +109,6 @@ namespace Autodesk.AutoCAD.EditorInput
             catch (System.Exception) { return Point3d.Origin; }
         }
 
-        public PromptEntityResult GetEntity(string message) => GetEntity(new PromptEntityOptions(message));
         public PromptEntityResult GetEntity(PromptEntityOptions options)
         {
             Entity picked = null;
@@ -172,35 +127,11 @@ namespace Autodesk.AutoCAD.EditorInput
             return st == PromptStatus.OK ? new PromptEntityResult(st, null, picked.ObjectId, at) : new PromptEntityResult(st, text, ObjectId.Null, Point3d.Origin);
         }
 
-        public PromptSelectionResult SelectAll() => SelectAll(null);
         public PromptSelectionResult SelectAll(SelectionFilter filter)
         {
             var ids = Document.Database.AllObjects.OfType<Entity>().Where(InLayout)
                 .Where(e => filter == null || filter.Matches(e)).Select(e => e.ObjectId).ToArray();
             return ids.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids));
-        }
-
-        public PromptSelectionResult GetSelection() => GetSelection(new PromptSelectionOptions(), null);
-        public PromptSelectionResult GetSelection(SelectionFilter filter) => GetSelection(new PromptSelectionOptions(), filter);
-        public PromptSelectionResult GetSelection(PromptSelectionOptions options) => GetSelection(options, null);
-        // One answer line: handles separated by spaces or commas, or ALL for every entity the filter admits.
-        public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
-        {
-            var ids = new List<ObjectId>();
-            var st = Read(options, s =>
-            {
-                if (s.Equals("ALL", StringComparison.OrdinalIgnoreCase)) { ids.AddRange(SelectAll(filter).Value?.GetObjectIds() ?? new ObjectId[0]); return true; }
-                foreach (var word in s.Split(new[] { ' ', ',', ';' }, StringSplitOptions.RemoveEmptyEntries))
-                {
-                    var e = Pickable(word);
-                    if (e == null) Out.WriteLine("*Invalid selection*: " + word);
-                    else if (filter != null && !filter.Matches(e)) Out.WriteLine("1 was filtered out.");
-                    else if (!ids.Contains(e.ObjectId)) ids.Add(e.ObjectId);
-                }
-                return true;
-            }, out var text);
-            if (st == PromptStatus.OK && ids.Count == 0) st = PromptStatus.Error;
-            return new PromptSelectionResult(st, st == PromptStatus.OK ? new SelectionSet(ids.ToArray()) : null);
         }
 
         // A jig is sampled once per answer line; Update runs when a value was acquired.
@@ -218,7 +149,6 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         private readonly TypedValue[] values;
         public SelectionFilter(TypedValue[] value) { values = value ?? new TypedValue[0]; }
-        public TypedValue[] GetFilter() => (TypedValue[])values.Clone();
 
         // Every group must match (AND). Supported: 0 entity type (DXF name), 8 layer; wildcard patterns allowed.
         internal bool Matches(Entity e)
@@ -266,20 +196,10 @@ namespace Autodesk.AutoCAD.EditorInput
         }
     }
 
-    public class SelectedObject
-    {
-        internal SelectedObject(ObjectId id) { ObjectId = id; }
-        public ObjectId ObjectId { get; }
-    }
-
-    public class SelectionSet : IEnumerable<SelectedObject>
+    public class SelectionSet
     {
         private readonly ObjectId[] ids;
         internal SelectionSet(ObjectId[] ids) { this.ids = ids; }
-        public int Count => ids.Length;
-        public SelectedObject this[int index] => new SelectedObject(ids[index]);
         public ObjectId[] GetObjectIds() => (ObjectId[])ids.Clone();
-        public IEnumerator<SelectedObject> GetEnumerator() => ids.Select(i => new SelectedObject(i)).GetEnumerator();
-        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() => GetEnumerator();
     }
 }

@@ -7,18 +7,12 @@ using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.EditorInput
 {
-    public enum PromptStatus { None = 5000, Modeless = 5027, Other = 5028, OK = 5100, Keyword = -5005, Cancel = -5002, Error = -5001 }
+    public enum PromptStatus { None = 5000, OK = 5100, Keyword = -5005, Cancel = -5002, Error = -5001 }
 
     public enum SamplerStatus { OK = 0, NoChange = 1, Cancel = 2 }
 
     [Flags]
-    public enum UserInputControls
-    {
-        Accept3dCoordinates = 128, AcceptMouseUpAsPoint = 256, AcceptOtherInputString = 2048, AnyBlankTerminatesInput = 4096,
-        DoNotEchoCancelForCtrlC = 4, DoNotUpdateLastPoint = 8, GovernedByOrthoMode = 1, GovernedByUCSDetect = 16384,
-        InitialBlankTerminatesInput = 8192, NoDwgLimitsChecking = 16, NoNegativeResponseAccepted = 64,
-        NoZDirectionOrtho = 32, NoZeroResponseAccepted = 32768, NullResponseAccepted = 1, UseBasePointElevation = 512
-    }
+    public enum UserInputControls { Accept3dCoordinates = 128, NoNegativeResponseAccepted = 64, NullResponseAccepted = 1 }
 
     public class Keyword
     {
@@ -30,9 +24,7 @@ namespace Autodesk.AutoCAD.EditorInput
     public class KeywordCollection : IEnumerable<Keyword>
     {
         private readonly List<Keyword> list = new List<Keyword>();
-        public void Add(string globalName) => Add(globalName, globalName);
         public void Add(string globalName, string localName) => list.Add(new Keyword(globalName, localName));
-        public string Default { get; set; }
         public int Count => list.Count;
         // An answer matches a keyword when it equals it or abbreviates it (case-insensitive); returns the global name.
         internal string Match(string text) => list.FirstOrDefault(k =>
@@ -81,40 +73,6 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         public PromptAngleOptions(string message) : base(message) { }
         public double DefaultValue { get; set; }
-        public Point3d BasePoint { get; set; }
-        public bool UseBasePoint { get; set; }
-    }
-
-    public class PromptDoubleOptions : PromptNumericalOptions
-    {
-        public PromptDoubleOptions(string message) : base(message) { }
-        public double DefaultValue { get; set; }
-    }
-
-    public class PromptIntegerOptions : PromptNumericalOptions
-    {
-        public PromptIntegerOptions(string message) : base(message) { }
-        public int DefaultValue { get; set; }
-        public int LowerLimit { get; set; }
-        public int UpperLimit { get; set; }
-    }
-
-    public class PromptStringOptions : PromptEditorOptions
-    {
-        public PromptStringOptions(string message) : base(message) { }
-        public string DefaultValue { get; set; }
-        public bool UseDefaultValue { get; set; }
-    }
-
-    public class PromptKeywordOptions : PromptEditorOptions
-    {
-        public PromptKeywordOptions(string message) : base(message) { }
-    }
-
-    public class PromptSelectionOptions : PromptOptions
-    {
-        public PromptSelectionOptions() : base("\nSelect objects (handles, or ALL): ") { }
-        public string MessageForAdding { get => Message; set => Message = value; }
     }
 
     public class PromptEntityOptions : PromptEditorOptions
@@ -151,12 +109,6 @@ namespace Autodesk.AutoCAD.EditorInput
         public double Value { get; }
     }
 
-    public class PromptIntegerResult : PromptResult
-    {
-        internal PromptIntegerResult(PromptStatus status, string s, int value) : base(status, s) { Value = value; }
-        public int Value { get; }
-    }
-
     public class PromptEntityResult : PromptResult
     {
         internal PromptEntityResult(PromptStatus status, string s, ObjectId id, Point3d picked) : base(status, s) { ObjectId = id; PickedPoint = picked; }
@@ -179,7 +131,6 @@ namespace Autodesk.AutoCAD.EditorInput
     public class JigPromptPointOptions : JigPromptOptions
     {
         public JigPromptPointOptions() : base(null) { }
-        public JigPromptPointOptions(string message) : base(message) { }
         public Point3d BasePoint { get; set; }
         public bool UseBasePoint { get; set; }
     }
@@ -214,6 +165,5 @@ namespace Autodesk.AutoCAD.EditorInput
         protected Entity Entity { get; }
         protected abstract bool Update();
         internal override void DoUpdate() => Update();
-        public Entity GetEntity() => Entity;
     }
 }

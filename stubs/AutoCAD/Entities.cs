@@ -28,36 +28,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override string ToString() => "(" + MinPoint + "," + MaxPoint + ")";
     }
 
-    public enum LineWeight
-    {
-        ByLineWeightDefault = -3, ByBlock = -2, ByLayer = -1, LineWeight000 = 0, LineWeight005 = 5, LineWeight009 = 9,
-        LineWeight013 = 13, LineWeight015 = 15, LineWeight018 = 18, LineWeight020 = 20, LineWeight025 = 25, LineWeight030 = 30,
-        LineWeight035 = 35, LineWeight040 = 40, LineWeight050 = 50, LineWeight053 = 53, LineWeight060 = 60, LineWeight070 = 70,
-        LineWeight080 = 80, LineWeight090 = 90, LineWeight100 = 100, LineWeight106 = 106, LineWeight120 = 120,
-        LineWeight140 = 140, LineWeight158 = 158, LineWeight200 = 200, LineWeight211 = 211
-    }
+    public enum LineWeight { ByLayer = -1 }
 
     public abstract partial class Entity : DBObject
     {
         private string layer = "0";
         public string Layer { get => layer; set => layer = value; }
-        public ObjectId LayerId
-        {
-            get
-            {
-                var lt = Database?.LayerTableId.Target as LayerTable;
-                return lt != null && lt.Has(layer) ? lt[layer] : ObjectId.Null;
-            }
-            set { var r = value.Target as LayerTableRecord; if (r != null) layer = r.Name; }
-        }
         public Color Color { get; set; } = Color.FromColorIndex(ColorMethod.ByLayer, 256);
         public int ColorIndex { get => Color.ColorIndex; set => Color = Color.FromColorIndex(value == 256 ? ColorMethod.ByLayer : value == 0 ? ColorMethod.ByBlock : ColorMethod.ByAci, (short)value); }
         public string Linetype { get; set; } = "ByLayer";
         public double LinetypeScale { get; set; } = 1;
         public LineWeight LineWeight { get; set; } = LineWeight.ByLayer;
-        public bool Visible { get; set; } = true;
         public void SetDatabaseDefaults() { }
-        public void SetDatabaseDefaults(Database db) { }
         internal virtual IEnumerable<Point3d> ExtentPoints() => Enumerable.Empty<Point3d>();
         public virtual Extents3d GeometricExtents => Extents3d.Of(ExtentPoints());
         public virtual void TransformBy(Matrix3d m) => throw Err.Fail(Runtime.ErrorStatus.NotApplicable);

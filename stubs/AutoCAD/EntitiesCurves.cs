@@ -9,7 +9,7 @@ using static Autodesk.AutoCAD.Geometry.Fmt;
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum Intersect { OnBothOperands = 0, ExtendThis = 1, ExtendArgument = 2, ExtendBoth = 3 }
-    public enum Poly3dType { SimplePoly = 0, QuadSplinePoly = 1, CubicSplinePoly = 2 }
+    public enum Poly3dType { SimplePoly = 0 }
 
     // one straight (Bulge = 0) or circular segment from A to B; Bulge = tan(sweep / 4), positive = counter-clockwise
     internal struct Seg
@@ -147,8 +147,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         protected internal virtual Curve AsCurve() => this as Curve;
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker) =>
             IntersectWith(entityPointer, intersectType, null, points, thisGraphicSystemMarker, otherGraphicSystemMarker);
-        public void IntersectWith(Entity entityPointer, Intersect intersectType, Point3dCollection points, long thisGraphicSystemMarker, long otherGraphicSystemMarker) =>
-            IntersectWith(entityPointer, intersectType, null, points, IntPtr.Zero, IntPtr.Zero);
         public void IntersectWith(Entity entityPointer, Intersect intersectType, Plane projectionPlane, Point3dCollection points, IntPtr thisGraphicSystemMarker, IntPtr otherGraphicSystemMarker)
         {
             var a = AsCurve(); var b = entityPointer?.AsCurve();
@@ -179,7 +177,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             i = Math.Max(0, Math.Min(n - 1, (int)Math.Floor(param)));
             f = param - i;
         }
-        public virtual bool Closed => IsClosedShape;
         public virtual Point3d StartPoint => Segs.Count == 0 ? Point3d.Origin : Segs[0].A;
         public virtual Point3d EndPoint => Segs.Count == 0 ? Point3d.Origin : Segs[Segs.Count - 1].B;
         public double StartParam => Segs.Count == 0 ? 0 : ParamOf(0, 0);
@@ -253,20 +250,19 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class Polyline : Curve
     {
-        internal class V { public Point2d P; public double Bulge, W0, W1; }
+        internal class V { public Point2d P; public double Bulge; }
         internal readonly List<V> verts = new List<V>();
         private bool closed;
         public Polyline() { }
-        public Polyline(int vertices) { }
         public int NumberOfVertices => verts.Count;
-        public new bool Closed { get => closed; set { CheckWrite(); closed = value; } }
+        public bool Closed { get => closed; set { CheckWrite(); closed = value; } }
         public double Elevation { get; set; }
         public Vector3d Normal { get; set; } = Vector3d.ZAxis;
         public double Length => TotalLength;
         public void AddVertexAt(int index, Point2d pt, double bulge, double startWidth, double endWidth)
         {
             CheckWrite();
-            verts.Insert(index, new V { P = pt, Bulge = bulge, W0 = startWidth, W1 = endWidth });
+            verts.Insert(index, new V { P = pt, Bulge = bulge });
         }
         public void RemoveVertexAt(int index) { CheckWrite(); verts.RemoveAt(index); }
         public Point2d GetPoint2dAt(int index) => verts[index].P;
@@ -333,7 +329,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class PolylineVertex3d : Entity
     {
-        public PolylineVertex3d() { }
         public PolylineVertex3d(Point3d position) { Position = position; }
         public Point3d Position { get; set; }
         public override void TransformBy(Matrix3d m) => Position = m.Apply(Position);
@@ -345,14 +340,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly List<PolylineVertex3d> vertices = new List<PolylineVertex3d>();
         private bool closed;
-        public Polyline3d() { }
         public Polyline3d(Poly3dType type, Point3dCollection vertices, bool closed)
         {
             foreach (var p in vertices) this.vertices.Add(new PolylineVertex3d(p));
             this.closed = closed;
         }
-        public new bool Closed { get => closed; set { CheckWrite(); closed = value; } }
-        public double Length => TotalLength;
+        public bool Closed { get => closed; set { CheckWrite(); closed = value; } }
         internal override IEnumerable<DBObject> SubObjects => vertices;
         internal override List<Seg> Segs
         {
@@ -377,7 +370,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Line(Point3d pointer1, Point3d pointer2) { StartPoint = pointer1; EndPoint = pointer2; }
         public new Point3d StartPoint { get; set; }
         public new Point3d EndPoint { get; set; }
-        public Vector3d Delta => EndPoint - StartPoint;
         public double Length => StartPoint.DistanceTo(EndPoint);
         public double Angle => new Vector2d(EndPoint.X - StartPoint.X, EndPoint.Y - StartPoint.Y).Angle;
         internal override List<Seg> Segs => new List<Seg> { new Seg(StartPoint, EndPoint, 0) };
@@ -389,17 +381,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class Arc : Curve
     {
-        public Arc() { }
-        public Arc(Point3d center, double radius, double startAngle, double endAngle)
-        { Center = center; Radius = radius; StartAngle = startAngle; EndAngle = endAngle; }
-        public Arc(Point3d center, Vector3d normal, double radius, double startAngle, double endAngle) : this(center, radius, startAngle, endAngle) { }
         public Point3d Center { get; set; }
         public double Radius { get; set; }
         public double StartAngle { get; set; }
         public double EndAngle { get; set; }
-        public Vector3d Normal => Vector3d.ZAxis;
         internal double Sweep { get { double s = (EndAngle - StartAngle) % (2 * Math.PI); return s <= 0 ? s + 2 * Math.PI : s; } }
-        public double Length => Radius * Sweep;
         Point3d PointAt(double a) => new Point3d(Center.X + Radius * Math.Cos(a), Center.Y + Radius * Math.Sin(a), Center.Z);
         internal override List<Seg> Segs => new List<Seg> { new Seg(PointAt(StartAngle), PointAt(StartAngle + Sweep), Math.Tan(Sweep / 4)) };
         internal override double ParamOf(int i, double f) => StartAngle + f * Sweep;
@@ -420,7 +406,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Circle(Point3d center, Vector3d normal, double radius) { Center = center; Radius = radius; }
         public Point3d Center { get; set; }
         public double Radius { get; set; }
-        public Vector3d Normal => Vector3d.ZAxis;
         internal override List<Seg> Segs
         {
             get

@@ -9,7 +9,7 @@ using static Autodesk.AutoCAD.Geometry.Fmt;
 namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum CellAlignment { TopLeft = 1, TopCenter = 2, TopRight = 3, MiddleLeft = 4, MiddleCenter = 5, MiddleRight = 6, BottomLeft = 7, BottomCenter = 8, BottomRight = 9 }
-    public enum ParseOption { ParseOptionNone = 0, SetDefaultFormat = 1, PreserveMtextFormat = 2 }
+    public enum ParseOption { ParseOptionNone = 0 }
 
     internal class CellData
     {
@@ -25,14 +25,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly Cell cell;
         internal CellContent(Cell cell) { this.cell = cell; }
         public double Rotation { get => cell.Data(cell.TopRow, cell.LeftColumn).Rotation; set => cell.Each(d => d.Rotation = value); }
-        public string TextString { get => cell.TextString; set => cell.TextString = value; }
     }
 
     public class CellContentsCollection
     {
         private readonly Cell cell;
         internal CellContentsCollection(Cell cell) { this.cell = cell; }
-        public int Count => 1;
         public CellContent this[int index] => new CellContent(cell);
     }
 
@@ -51,7 +49,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             for (int r = TopRow; r <= BottomRow; r++) for (int c = LeftColumn; c <= RightColumn; c++) a(Data(r, c));
         }
         public string TextString { get => Data(TopRow, LeftColumn).Text; set => Each(d => d.Text = value ?? ""); }
-        public object Value => TextString;
         public void SetValue(object value, ParseOption option) => TextString = Convert.ToString(value, System.Globalization.CultureInfo.CurrentCulture);
         public double? TextHeight { get => Data(TopRow, LeftColumn).Height; set => Each(d => d.Height = value); }
         public CellAlignment? Alignment { get => Data(TopRow, LeftColumn).Alignment; set => Each(d => d.Alignment = value); }

@@ -15,8 +15,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         BaseAlign = 13, BottomAlign = 14, MiddleAlign = 15, TopAlign = 16, BaseFit = 17, BottomFit = 18,
         MiddleFit = 19, TopFit = 20, BaseMid = 21, BottomMid = 22, MiddleMid = 23, TopMid = 24
     }
-    public enum BlockScaling { Any = 0, Uniform = 1 }
-    public enum UnitsValue { Undefined = 0, Inches = 1, Feet = 2, Millimeters = 4, Centimeters = 5, Meters = 6, Kilometers = 7 }
+    public enum BlockScaling { Uniform = 1 }
+    public enum UnitsValue { Meters = 6 }
 
     public struct Scale3d
     {
@@ -102,7 +102,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly BlockReference owner;
         internal readonly List<AttributeReference> items = new List<AttributeReference>();
         internal AttributeCollection(BlockReference owner) { this.owner = owner; }
-        public int Count => items.Count;
         public ObjectId AppendAttribute(AttributeReference attribute)
         {
             items.Add(attribute);
@@ -155,7 +154,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             string.Concat(AttributeCollection.items.Select(a => " [" + a.Tag + "=" + a.TextString + "]")) + Props();
     }
 
-    public enum HatchPatternType { UserDefined = 0, PreDefined = 1, CustomDefined = 2 }
+    public enum HatchPatternType { PreDefined = 1 }
     [Flags]
     public enum HatchLoopTypes { Default = 0, External = 1, Polyline = 2, Derived = 4, Textbox = 8, Outermost = 16, NotClosed = 32, SelfIntersecting = 64, TextIsland = 128, Duplicate = 256 }
 
@@ -175,7 +174,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public HatchLoop(HatchLoopTypes loopType) { LoopType = loopType; }
         public HatchLoopTypes LoopType { get; set; }
-        public bool IsPolyline => true;
         public BulgeVertexCollection Polyline { get; } = new BulgeVertexCollection();
     }
 
@@ -183,11 +181,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private readonly List<HatchLoop> loops = new List<HatchLoop>();
         public string PatternName { get; private set; } = "SOLID";
-        public HatchPatternType PatternType { get; private set; } = HatchPatternType.PreDefined;
         public double PatternScale { get; set; } = 1;
         public double PatternAngle { get; set; }
         public int NumberOfLoops => loops.Count;
-        public void SetHatchPattern(HatchPatternType patType, string patName) { PatternType = patType; PatternName = patName; }
+        public void SetHatchPattern(HatchPatternType patType, string patName) { PatternName = patName; }
         public HatchLoop GetLoopAt(int loopIndex) => loops[loopIndex];
         public void AppendLoop(HatchLoop loop) => loops.Add(loop);
         public void AppendLoop(HatchLoopTypes loopType, ObjectIdCollection dbObjIds)

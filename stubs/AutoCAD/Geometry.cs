@@ -7,8 +7,7 @@ namespace Autodesk.AutoCAD.Geometry
 {
     public class Tolerance
     {
-        public Tolerance(double equalVector, double equalPoint) { EqualVector = equalVector; EqualPoint = equalPoint; }
-        public double EqualVector { get; }
+        public Tolerance(double equalVector, double equalPoint) { EqualPoint = equalPoint; }
         public double EqualPoint { get; }
         public static Tolerance Global { get; set; } = new Tolerance(1e-12, 1e-10);
     }
@@ -23,18 +22,9 @@ namespace Autodesk.AutoCAD.Geometry
         public Point2d(double x, double y) { X = x; Y = y; }
         public double X { get; }
         public double Y { get; }
-        public static Point2d Origin => new Point2d(0, 0);
         public double GetDistanceTo(Point2d p) => Math.Sqrt((p.X - X) * (p.X - X) + (p.Y - Y) * (p.Y - Y));
-        public Vector2d GetVectorTo(Point2d p) => new Vector2d(p.X - X, p.Y - Y);
         public Point2d Add(Vector2d v) => new Point2d(X + v.X, Y + v.Y);
-        public Point2d Subtract(Vector2d v) => new Point2d(X - v.X, Y - v.Y);
-        public bool IsEqualTo(Point2d p) => IsEqualTo(p, Tolerance.Global);
-        public bool IsEqualTo(Point2d p, Tolerance t) => GetDistanceTo(p) <= t.EqualPoint;
-        public double[] ToArray() => new[] { X, Y };
-        public static Point2d operator *(Point2d p, double f) => new Point2d(p.X * f, p.Y * f);
-        public static Point2d operator *(double f, Point2d p) => new Point2d(p.X * f, p.Y * f);
         public static Point2d operator +(Point2d p, Vector2d v) => p.Add(v);
-        public static Point2d operator -(Point2d p, Vector2d v) => p.Subtract(v);
         public static Vector2d operator -(Point2d a, Point2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
         public static bool operator ==(Point2d a, Point2d b) => a.X == b.X && a.Y == b.Y;
         public static bool operator !=(Point2d a, Point2d b) => !(a == b);
@@ -48,19 +38,10 @@ namespace Autodesk.AutoCAD.Geometry
         public Vector2d(double x, double y) { X = x; Y = y; }
         public double X { get; }
         public double Y { get; }
-        public static Vector2d XAxis => new Vector2d(1, 0);
-        public static Vector2d YAxis => new Vector2d(0, 1);
-        public double Length => Math.Sqrt(X * X + Y * Y);
         public double Angle { get { double a = Math.Atan2(Y, X); return a < 0 ? a + 2 * Math.PI : a; } }
-        public Vector2d GetNormal() { double l = Length; return l == 0 ? this : new Vector2d(X / l, Y / l); }
         public double DotProduct(Vector2d v) => X * v.X + Y * v.Y;
         public Vector2d MultiplyBy(double f) => new Vector2d(X * f, Y * f);
-        public Vector2d Negate() => new Vector2d(-X, -Y);
         public static Vector2d operator *(Vector2d v, double f) => v.MultiplyBy(f);
-        public static Vector2d operator *(double f, Vector2d v) => v.MultiplyBy(f);
-        public static Vector2d operator +(Vector2d a, Vector2d b) => new Vector2d(a.X + b.X, a.Y + b.Y);
-        public static Vector2d operator -(Vector2d a, Vector2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
-        public static Vector2d operator -(Vector2d a) => a.Negate();
         public static bool operator ==(Vector2d a, Vector2d b) => a.X == b.X && a.Y == b.Y;
         public static bool operator !=(Vector2d a, Vector2d b) => !(a == b);
         public override bool Equals(object o) => o is Vector2d v && v == this;
@@ -71,7 +52,6 @@ namespace Autodesk.AutoCAD.Geometry
     public struct Point3d
     {
         public Point3d(double x, double y, double z) { X = x; Y = y; Z = z; }
-        public Point3d(double[] xyz) : this(xyz[0], xyz[1], xyz.Length > 2 ? xyz[2] : 0) { }
         public double X { get; }
         public double Y { get; }
         public double Z { get; }
@@ -84,12 +64,9 @@ namespace Autodesk.AutoCAD.Geometry
         public bool IsEqualTo(Point3d p) => IsEqualTo(p, Tolerance.Global);
         public bool IsEqualTo(Point3d p, Tolerance t) => DistanceTo(p) <= t.EqualPoint;
         public double[] ToArray() => new[] { X, Y, Z };
-        public static Point3d operator *(Point3d p, double f) => new Point3d(p.X * f, p.Y * f, p.Z * f);
-        public static Point3d operator *(double f, Point3d p) => p * f;
         public static Point3d operator +(Point3d p, Vector3d v) => p.Add(v);
         public static Point3d operator -(Point3d p, Vector3d v) => p.Subtract(v);
         public static Vector3d operator -(Point3d a, Point3d b) => b.GetVectorTo(a);
-        public static Point3d operator *(Matrix3d m, Point3d p) => m.Apply(p);
         public static bool operator ==(Point3d a, Point3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
         public static bool operator !=(Point3d a, Point3d b) => !(a == b);
         public override bool Equals(object o) => o is Point3d p && p == this;
@@ -109,22 +86,11 @@ namespace Autodesk.AutoCAD.Geometry
         public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
         public Vector3d GetNormal() { double l = Length; return l == 0 ? this : new Vector3d(X / l, Y / l, Z / l); }
         public double DotProduct(Vector3d v) => X * v.X + Y * v.Y + Z * v.Z;
-        public Vector3d CrossProduct(Vector3d v) => new Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X);
         public Vector3d MultiplyBy(double f) => new Vector3d(X * f, Y * f, Z * f);
-        public Vector3d Negate() => new Vector3d(-X, -Y, -Z);
-        public Vector3d Add(Vector3d v) => this + v;
-        public Vector3d Subtract(Vector3d v) => this - v;
         public Vector3d TransformBy(Matrix3d m) => m.Apply(this);
-        public bool IsEqualTo(Vector3d v) => (this - v).Length <= Tolerance.Global.EqualVector;
         // angle of the vector in the plane, from the X axis (planes with a Z normal)
         public double AngleOnPlane(Plane plane) { double a = Math.Atan2(Y, X); return a < 0 ? a + 2 * Math.PI : a; }
-        public double[] ToArray() => new[] { X, Y, Z };
         public static Vector3d operator *(Vector3d v, double f) => v.MultiplyBy(f);
-        public static Vector3d operator *(double f, Vector3d v) => v.MultiplyBy(f);
-        public static Vector3d operator /(Vector3d v, double f) => v.MultiplyBy(1 / f);
-        public static Vector3d operator +(Vector3d a, Vector3d b) => new Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
-        public static Vector3d operator -(Vector3d a, Vector3d b) => new Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z);
-        public static Vector3d operator -(Vector3d a) => a.Negate();
         public static bool operator ==(Vector3d a, Vector3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
         public static bool operator !=(Vector3d a, Vector3d b) => !(a == b);
         public override bool Equals(object o) => o is Vector3d v && v == this;
@@ -199,8 +165,7 @@ namespace Autodesk.AutoCAD.Geometry
             this[1, 0] * p.X + this[1, 1] * p.Y + this[1, 2] * p.Z,
             this[2, 0] * p.X + this[2, 1] * p.Y + this[2, 2] * p.Z);
         internal double Scale => Apply(Vector3d.XAxis).Length;
-        public CoordinateSystem3d CoordinateSystem3d =>
-            new CoordinateSystem3d(Apply(Point3d.Origin), Apply(Vector3d.XAxis), Apply(Vector3d.YAxis));
+        public CoordinateSystem3d CoordinateSystem3d => new CoordinateSystem3d(Apply(Vector3d.XAxis));
     }
 
     public class Point3dCollection : List<Point3d>
@@ -212,25 +177,16 @@ namespace Autodesk.AutoCAD.Geometry
 
     public class Point2dCollection : List<Point2d>
     {
-        public Point2dCollection() { }
-        public Point2dCollection(Point2d[] points) : base(points) { }
-        public new int Add(Point2d p) { base.Add(p); return Count - 1; }
     }
 
     public struct CoordinateSystem3d
     {
-        public CoordinateSystem3d(Point3d origin, Vector3d xAxis, Vector3d yAxis) { Origin = origin; Xaxis = xAxis; Yaxis = yAxis; }
-        public Point3d Origin { get; }
+        public CoordinateSystem3d(Vector3d xAxis) { Xaxis = xAxis; }
         public Vector3d Xaxis { get; }
-        public Vector3d Yaxis { get; }
-        public Vector3d Zaxis => Xaxis.CrossProduct(Yaxis);
     }
 
     public class Plane
     {
-        public Plane() : this(Point3d.Origin, Vector3d.ZAxis) { }
-        public Plane(Point3d origin, Vector3d normal) { PointOnPlane = origin; Normal = normal.GetNormal(); }
-        public Point3d PointOnPlane { get; }
-        public Vector3d Normal { get; }
+        public Plane(Point3d origin, Vector3d normal) { }
     }
 }

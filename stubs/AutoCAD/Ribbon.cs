@@ -10,7 +10,7 @@ namespace Autodesk.Windows
         public static RibbonControl Ribbon => null;
     }
 
-    public enum RibbonItemSize { Standard = 0, Large = 1 }
+    public enum RibbonItemSize { Large = 1 }
 
     public class RibbonControl
     {

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace Autodesk.Windows
 {
-    public enum TaskDialogIcon { None = 0, Warning = 65535, Error = 65534, Information = 65533, Shield = 65532 }
+    public enum TaskDialogIcon { Warning = 65535, Error = 65534, Information = 65533, Shield = 65532 }
 
     [Flags]
     public enum TaskDialogCommonButtons { None = 0, Ok = 1, Yes = 2, No = 4, Cancel = 8, Retry = 16, Close = 32 }

@@ -27,7 +27,6 @@ namespace Autodesk.Civil.DatabaseServices
         internal readonly List<PointDef> points = new List<PointDef>();
         internal readonly List<LinkDef> links = new List<LinkDef>();
         internal readonly List<ShapeDef> shapes = new List<ShapeDef>();
-        internal ObjectId AssemblyId;
         internal Subassembly AttachSub;
         internal int AttachPoint = -1;
 

@@ -10,7 +10,7 @@ namespace Autodesk.Civil
     public enum LinearUnitType { Millimeter, Centimeter, Decimeter, Meter, Kilometer, Inch, Foot, Yard, Mile }
     public enum AreaUnitType { SquareMeter, SquareKilometer, Hectare, SquareFoot, SquareYard, SquareMile, Acre }
     public enum VolumeUnitType { CubicMeter, CubicFoot, CubicYard }
-    public enum SurfaceExtractionSettingsType { Plan, Model }
+    public enum SurfaceExtractionSettingsType { Model = 1 }
 }
 
 namespace Autodesk.Civil.DatabaseServices
@@ -20,7 +20,6 @@ namespace Autodesk.Civil.DatabaseServices
         public string Name { get; set; } = "";
         public string Description { get; set; } = "";
         public string StyleName { get; set; } = "";
-        public ObjectId StyleId { get; set; }
     }
 
     public class Feature : Entity { }

@@ -13,11 +13,11 @@ using AcEntity = Autodesk.AutoCAD.DatabaseServices.Entity;
 
 namespace Autodesk.AECC.Interop.Land
 {
-    public enum AeccDisplayOrientation { aeccDisplayOrientationPlan = 0, aeccDisplayOrientationModel = 1, aeccDisplayOrientationProfile = 2, aeccDisplayOrientationSection = 3 }
-    public enum AeccSurfaceFilterType { aeccSFMajorContours = 0, aeccSFMinorContours = 1, aeccSFAllContours = 2 }
-    public enum AeccDisplay3dType { aeccDisplay3dUseSurfaceElevation = 0, aeccFlattenElevations = 1, aeccExaggerateElevations = 2 }
-    public enum AeccBoundaryType { aeccBoundaryOuter = 0, aeccBoundaryHide = 1, aeccBoundaryShow = 2, aeccBoundaryDataClip = 3 }
-    public enum AeccLandFeatureLinePointType { aeccLandFeatureLinePointPI = 1, aeccLandFeatureLinePointElevation = 2, aeccLandFeatureLinePointAll = 3, aeccFullPoints = 3 }
+    public enum AeccDisplayOrientation { aeccDisplayOrientationPlan = 0 }
+    public enum AeccSurfaceFilterType { aeccSFMajorContours = 0, aeccSFMinorContours = 1 }
+    public enum AeccDisplay3dType { aeccFlattenElevations = 1 }
+    public enum AeccBoundaryType { aeccBoundaryOuter = 0 }
+    public enum AeccLandFeatureLinePointType { aeccLandFeatureLinePointAll = 3, aeccFullPoints = 3 }
 
     internal static class Com
     {
@@ -68,7 +68,7 @@ namespace Autodesk.AECC.Interop.Land
         public AeccSurfaceContourStyle ContourStyle => S.Contour;
     }
 
-    public class AeccSurfaceStyles : IEnumerable
+    public class AeccSurfaceStyles
     {
         private readonly Database db;
         internal AeccSurfaceStyles(Database db) { this.db = db; }
@@ -81,7 +81,6 @@ namespace Autodesk.AECC.Interop.Land
             if (All.Any(s => s.Name == name)) throw new ArgumentException("A style named \"" + name + "\" exists.");
             return new AeccSurfaceStyle(db.AddDBObject(new SurfaceStyle { Name = name }));
         }
-        public IEnumerator GetEnumerator() => All.Select(s => new AeccSurfaceStyle(s.ObjectId)).GetEnumerator();
     }
 
     public class AeccTinCreationData
@@ -178,14 +177,13 @@ namespace Autodesk.AECC.Interop.Land
         }
     }
 
-    public class AeccSurfaces : IEnumerable
+    public class AeccSurfaces
     {
         private readonly Database db;
         internal AeccSurfaces(Database db) { this.db = db; }
         private List<Surface> All => CivilDb.All<Surface>(db).ToList();
         public int Count => All.Count;
         public AeccSurface this[object index] => AeccSurface.Of(index is string n ? All.First(s => s.Name == n) : All[Convert.ToInt32(index)]);
-        public IEnumerator GetEnumerator() => All.Select(AeccSurface.Of).GetEnumerator();
 
         public AeccTinSurface AddTinSurface(AeccTinCreationData data) =>
             new AeccTinSurface(CivilDb.AddToModelSpace(db, new TinSurface { Name = data.Name, Description = data.Description, Layer = data.Layer, StyleName = data.Style }));
@@ -202,36 +200,31 @@ namespace Autodesk.AECC.Interop.Land
 
     public class AeccParcelSegmentElement
     {
-        internal AeccParcelSegmentElement(Point2d a, Point2d b) { StartX = a.X; StartY = a.Y; EndX = b.X; EndY = b.Y; }
+        internal AeccParcelSegmentElement(Point2d a) { StartX = a.X; StartY = a.Y; }
         public double StartX { get; }
         public double StartY { get; }
-        public double EndX { get; }
-        public double EndY { get; }
     }
 
-    public class AeccParcelLoop : IEnumerable
+    public class AeccParcelLoop
     {
         private readonly Point2d[] v;
         internal AeccParcelLoop(Point2d[] vertices) { v = vertices; }
         public int Count => v.Length;
-        public AeccParcelSegmentElement this[int index] => new AeccParcelSegmentElement(v[index], v[(index + 1) % v.Length]);
-        public IEnumerator GetEnumerator() => Enumerable.Range(0, Count).Select(i => this[i]).GetEnumerator();
+        public AeccParcelSegmentElement this[int index] => new AeccParcelSegmentElement(v[index]);
     }
 
-    public class AeccParcelLoops : IEnumerable
+    public class AeccParcelLoops
     {
         private readonly List<Point2d[]> loops;
         internal AeccParcelLoops(List<Point2d[]> l) { loops = l; }
         public int Count => loops.Count;
         public AeccParcelLoop this[int index] => new AeccParcelLoop(loops[index]);
-        public IEnumerator GetEnumerator() => loops.Select(l => new AeccParcelLoop(l)).GetEnumerator();
     }
 
     public class AeccParcel : AcadEntity
     {
         protected internal AeccParcel(ObjectId id) : base(id) { }
         private Parcel P => CivilDb.Peek<Parcel>(Id);
-        public double Area => P.Area;
         public AeccParcelLoops ParcelLoops => new AeccParcelLoops(P.Loops());
     }
 
@@ -240,7 +233,6 @@ namespace Autodesk.AECC.Interop.Land
         private readonly Site site;
         internal AeccParcels(Site s) { site = s; }
         public int Count => site.Parcels.Count;
-        public AeccParcel this[int index] => new AeccParcel(site.Parcels[index].ObjectId);
         public IEnumerator GetEnumerator() => site.Parcels.Select(p => new AeccParcel(p.ObjectId)).ToList().GetEnumerator();
     }
 
@@ -271,8 +263,6 @@ namespace Autodesk.AECC.Interop.Land
         private readonly Database db;
         internal AeccSites(Database db) { this.db = db; }
         private List<Site> All => CivilDb.All<Site>(db).ToList();
-        public int Count => All.Count;
-        public AeccSite this[object index] => new AeccSite((index is string n ? All.First(s => s.Name == n) : All[Convert.ToInt32(index)]).ObjectId);
         public IEnumerator GetEnumerator() => All.Select(s => new AeccSite(s.ObjectId)).ToList().GetEnumerator();
         public AeccSite Add(string name)
         {

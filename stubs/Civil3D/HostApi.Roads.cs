@@ -5,9 +5,6 @@
 //   void AddAlignmentArc(ObjectId alignment, Point2d start, Point2d end, Point2d center, bool clockwise)
 //   void AddAlignmentSpiral(ObjectId alignment, Point2d start, double startDirection /*radians ccw from +X*/, double length,
 //                           double radiusIn, double radiusOut /*0 = infinite*/, bool clockwise)
-//   ObjectId CreateAlignmentByPIs(Database db, string name, ObjectId siteId, string layer, double startStation,
-//                           IList<Point2d> pis, IList<double> radii, IList<double> spiralsIn, IList<double> spiralsOut)
-//        (one radius / spiral length per interior PI; radius 0 = no curve, spiral lists may be null)
 //   ObjectId CreateProfile(ObjectId alignment, string name, string layer)
 //   void AddProfilePvi(ObjectId profile, double station, double elevation, double curveLength = 0,
 //                      ProfileEntityType curveType = ParabolaSymmetric, double curveLength2 = 0 /*asymmetric: L1 = curveLength*/)
@@ -54,76 +51,6 @@ namespace Autodesk.Civil.ApplicationServices
         public static void AddAlignmentSpiral(ObjectId alignment, Point2d start, double startDirection, double length, double radiusIn, double radiusOut, bool clockwise) =>
             Obj<Alignment>(alignment).Append(new AlignmentEntity(new AlignmentSubEntitySpiral(start, startDirection, length, radiusIn, radiusOut, clockwise)));
 
-        // Tangents between PIs; at each interior PI a curve of the given radius, with clothoids of the given lengths
-        // on either side (spiral-curve-spiral as one entity).
-        public static ObjectId CreateAlignmentByPIs(Database db, string name, ObjectId siteId, string layer, double startStation,
-            IList<Point2d> pis, IList<double> radii, IList<double> spiralsIn, IList<double> spiralsOut)
-        {
-            var id = CreateAlignment(db, name, siteId, layer, startStation);
-            var al = Obj<Alignment>(id);
-            Point2d from = pis[0];
-            for (int i = 1; i < pis.Count - 1; i++)
-            {
-                double R = radii[i - 1], l1 = spiralsIn?[i - 1] ?? 0, l2 = spiralsOut?[i - 1] ?? 0;
-                Vector2d d1 = (pis[i] - pis[i - 1]).GetNormal(), d2 = (pis[i + 1] - pis[i]).GetNormal();
-                double cross = d1.X * d2.Y - d1.Y * d2.X;
-                if (R <= 0 || Math.Abs(cross) < 1e-12)
-                {
-                    if (Math.Abs(cross) >= 1e-12) { al.Append(new AlignmentEntity(new AlignmentSubEntityLine(from, pis[i]))); from = pis[i]; }
-                    continue;
-                }
-                bool cw = cross < 0;
-                double a1 = Math.Atan2(d1.Y, d1.X), a2 = Math.Atan2(d2.Y, d2.X);
-                // spiral shifts from a unit clothoid of the curve's radius
-                Shift(l1, R, out double p1, out double k1); Shift(l2, R, out double p2, out double k2);
-                Vector2d n1 = cw ? new Vector2d(d1.Y, -d1.X) : new Vector2d(-d1.Y, d1.X);
-                Vector2d n2 = cw ? new Vector2d(d2.Y, -d2.X) : new Vector2d(-d2.Y, d2.X);
-                Point2d c = Meet(pis[i] + n1 * (R + p1), d1, pis[i] + n2 * (R + p2), d2);
-                Vector2d cv = c - pis[i - 1];
-                Point2d ts = pis[i - 1] + d1 * (cv.X * d1.X + cv.Y * d1.Y - k1);
-                Vector2d cw2 = c - pis[i];
-                Point2d st = pis[i] + d2 * (cw2.X * d2.X + cw2.Y * d2.Y + k2);
-                if ((ts - from).DotProduct(d1) < -1e-9) throw new ArgumentException("The curve at PI " + i + " overlaps the previous one.");
-                var subs = new List<AlignmentSubEntity>();
-                if (ts.GetDistanceTo(from) > 1e-9) al.Append(new AlignmentEntity(new AlignmentSubEntityLine(from, ts)));
-                Point2d sc = ts, cs = st;
-                if (l1 > 0)
-                {
-                    var s1 = new AlignmentSubEntitySpiral(ts, a1, l1, 0, R, cw);
-                    subs.Add(s1); sc = s1.EndPoint;
-                }
-                AlignmentSubEntitySpiral s2 = null;
-                if (l2 > 0)
-                {
-                    // built backwards from ST, then turned round
-                    var back = new AlignmentSubEntitySpiral(st, a2 + Math.PI, l2, 0, R, !cw);
-                    cs = back.EndPoint;
-                    s2 = new AlignmentSubEntitySpiral(cs, back.EndDirection + Math.PI, l2, R, 0, cw);
-                }
-                subs.Add(new AlignmentSubEntityArc(sc, cs, c, cw));
-                if (s2 != null) subs.Add(s2);
-                al.Append(new AlignmentEntity(subs.ToArray()));
-                from = st;
-            }
-            if (pis[pis.Count - 1].GetDistanceTo(from) > 1e-9) al.Append(new AlignmentEntity(new AlignmentSubEntityLine(from, pis[pis.Count - 1])));
-            return id;
-        }
-
-        private static void Shift(double l, double R, out double p, out double k)
-        {
-            p = k = 0;
-            if (l <= 0) return;
-            var s = new AlignmentSubEntitySpiral(Point2d.Origin, 0, l, 0, R, false);
-            p = s.P; k = s.K;
-        }
-
-        private static Point2d Meet(Point2d p, Vector2d u, Point2d q, Vector2d v)
-        {
-            double den = u.X * v.Y - u.Y * v.X;
-            double t = ((q.X - p.X) * v.Y - (q.Y - p.Y) * v.X) / den;
-            return p + u * t;
-        }
-
         public static ObjectId CreateProfile(ObjectId alignment, string name, string layer)
         {
             var al = Obj<Alignment>(alignment);
@@ -141,7 +68,7 @@ namespace Autodesk.Civil.ApplicationServices
         public static ObjectId AddSubassembly(ObjectId assembly, string name, SubassemblySideType side = SubassemblySideType.None, int attachSub = -1, int attachPoint = -1)
         {
             var asm = Obj<Assembly>(assembly);
-            var s = new Subassembly { Name = name, Side = side, AssemblyId = assembly, Layer = asm.Layer };
+            var s = new Subassembly { Name = name, Side = side, Layer = asm.Layer };
             if (attachSub >= 0)
             {
                 s.AttachSub = Obj<Subassembly>(asm.subs[attachSub]);

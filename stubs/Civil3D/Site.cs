@@ -44,7 +44,7 @@ namespace Autodesk.Civil.DatabaseServices
                 int n = 0;
                 foreach (var face in pz.GetPolygons().OfType<Polygon>().Where(f => f.Area > 1e-8))
                 {
-                    var p = new Parcel { Face = face, SiteId = ObjectId, Name = "Parcel " + ++n, Layer = "0" };
+                    var p = new Parcel { Face = face, Name = "Parcel " + ++n, Layer = "0" };
                     Database.AddDBObject(p);
                     parcels.Add(p);
                 }
@@ -70,7 +70,6 @@ namespace Autodesk.Civil.DatabaseServices
     public class Parcel : Feature
     {
         internal Polygon Face;
-        public ObjectId SiteId { get; internal set; }
         public double Area => Face.Area;
 
         // Loops of the parcel: the outer one first, then its holes; each as its vertices (not repeated at the end).

@@ -35,7 +35,6 @@ namespace Autodesk.Civil.DatabaseServices
         internal readonly List<SurfaceBoundary> Items = new List<SurfaceBoundary>();
         internal SurfaceOperationAddBoundary(SurfaceBoundaryType type) { BoundaryType = type; }
         public SurfaceBoundaryType BoundaryType { get; }
-        public int Count => Items.Count;
         public IEnumerator<SurfaceBoundary> GetEnumerator() => Items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
