@@ -39,7 +39,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double X { get; }
         public double Y { get; }
         public double Angle { get { double a = Math.Atan2(Y, X); return a < 0 ? a + 2 * Math.PI : a; } }
-        public double DotProduct(Vector2d v) => X * v.X + Y * v.Y;
         public Vector2d MultiplyBy(double f) => new Vector2d(X * f, Y * f);
         public static Vector2d operator *(Vector2d v, double f) => v.MultiplyBy(f);
         public static bool operator ==(Vector2d a, Vector2d b) => a.X == b.X && a.Y == b.Y;

@@ -115,7 +115,7 @@ Public Class CreateTests
         Dim c As Boolean
         For i = 0 To poly.Length - 1
             Dim a = poly(i), b = poly((i + 1) Mod poly.Length)
-            Dim t = Math.Max(0, Math.Min(1, ((p - a).DotProduct(b - a)) / (b - a).DotProduct(b - a)))
+            Dim t = Math.Max(0, Math.Min(1, ((p.X - a.X) * (b.X - a.X) + (p.Y - a.Y) * (b.Y - a.Y)) / (a.GetDistanceTo(b) ^ 2)))
             If p.GetDistanceTo(a + (b - a) * t) < 0.0001 Then Return True
             If (a.Y > p.Y) <> (b.Y > p.Y) AndAlso p.X < a.X + (p.Y - a.Y) * (b.X - a.X) / (b.Y - a.Y) Then c = Not c
         Next
