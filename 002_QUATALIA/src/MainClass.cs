@@ -20,11 +20,14 @@ namespace QUATALIA
             Document doc = Application.DocumentManager.MdiActiveDocument;
             using (Transaction trans = doc.Database.TransactionManager.StartTransaction())
             {
-                MainDialog md = new MainDialog();
-                md.ed = doc.Editor;
-                md.trans = trans;
-                md.ms = (BlockTableRecord)trans.GetObject(doc.Database.CurrentSpaceId, OpenMode.ForWrite);
-                Application.ShowModalDialog(md);
+                // Disposed here: a dialog left to its finalizer is finalized while Mono shuts down.
+                using (MainDialog md = new MainDialog())
+                {
+                    md.ed = doc.Editor;
+                    md.trans = trans;
+                    md.ms = (BlockTableRecord)trans.GetObject(doc.Database.CurrentSpaceId, OpenMode.ForWrite);
+                    Application.ShowModalDialog(md);
+                }
                 trans.Commit();
             }
         }

@@ -13,7 +13,7 @@ namespace QUATALIA
         {
             Button btn_ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Enabled = false, Size = new Size(75, 23), Location = new Point(116, 6), Anchor = AnchorStyles.Top | AnchorStyles.Right };
             Button btn_cancel = new Button { Text = "Отмена", DialogResult = DialogResult.Cancel, Size = new Size(75, 23), Location = new Point(197, 6), Anchor = AnchorStyles.Top | AnchorStyles.Right };
-            Panel p_buttons = new Panel { Dock = DockStyle.Bottom, Height = 35 };
+            Panel p_buttons = new Panel { Dock = DockStyle.Bottom, Size = new Size(284, 35) };
             p_buttons.Controls.Add(btn_ok);
             p_buttons.Controls.Add(btn_cancel);
             lb_list.Dock = DockStyle.Fill;

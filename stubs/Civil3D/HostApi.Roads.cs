@@ -55,7 +55,7 @@ namespace Autodesk.Civil.ApplicationServices
         {
             var al = Obj<Alignment>(alignment);
             var p = new Profile { Name = name, AlignmentId = alignment, Layer = layer ?? "0" };
-            return al.Database.AddDBObject(p);
+            return CivilDb.AddToModelSpace(al.Database, p);
         }
 
         public static void AddProfilePvi(ObjectId profile, double station, double elevation, double curveLength = 0,

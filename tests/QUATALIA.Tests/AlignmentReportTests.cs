@@ -13,6 +13,7 @@ namespace QUATALIA.Tests
     // "Trace" = line (0,0)-(100,0), arc left R100 centre (100,100) to (200,100), line to (200,200),
     // arc right R100 centre (300,200) to (300,300), line to (400,300); profile "Trace FG" 100 m at 0 to 106 m at 300.
     // "Spiral" = line, spiral in 40 m, arc R100, spiral out 20 m, line: 60 degrees left, ending at 334.724.
+    // "T4" = three lines: 45 degrees left at (100,0), 45 degrees right at (170.71,70.71).
     [Collection("Windows")]
     public class AlignmentReportTests
     {
@@ -132,6 +133,9 @@ namespace QUATALIA.Tests
                 new[] { "3", Sta(Ends[5]), F(400), F(300), "", "", "", "", "", "", "", "" },
             };
             Assert.Equal(expected.Select(r => string.Join(";", r)), rows.Select(r => string.Join(";", r)));
+            // two lines meeting with no curve: the turn is signed (left positive) and its side agrees with a curve's
+            Assert.Equal(new[] { "45° 00' 00.00'';лево", "-45° 00' 00.00'';право" },
+                BothOutputs("T4", 2, "Угол поворота", "Направление").Skip(1).Take(2).Select(r => string.Join(";", r)));
         }
 
         [Fact]

@@ -73,7 +73,17 @@ namespace QUATALIA.Tests
                 new[] { "прямая", Sta(Evc), Sta(S2), F(Z(Evc)), F(Z(S2)), F(G2), "", "", "", "", "" },
             };
             var h = new HostDriver("tests/QUATALIA.Tests/profile.txt");
-            AssertReport(Report(h, 0, true, null, cols), cols, rows);
+            // the Excel report's profile is picked in the drawing with the panel's pick button: its handle answers the prompt
+            var handle = h.Session.Database.AllObjects.OfType<Autodesk.Civil.DatabaseServices.Profile>().Single().Handle.ToString();
+            string said = null;
+            AssertReport(Report(h, 0, true, p =>
+            {
+                var before = h.Output.ToString().Length;
+                Autodesk.AutoCAD.ApplicationServices.HostServices.Input = new StringReader(handle);
+                Call(p, "button_pickprofile_Click", null, null);
+                said = h.Output.ToString().Substring(before);
+            }, cols), cols, rows);
+            Assert.Matches(@"Выберите профиль:\s*" + handle + @"\s*$", said);
             AssertReport(Report(h, 0, false, null, cols), cols, rows);
             Assert.Contains("| прямая | " + Sta(S0), h.Session.ListText());
         }

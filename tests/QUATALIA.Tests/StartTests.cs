@@ -14,9 +14,10 @@ namespace QUATALIA.Tests
         {
             var h = new HostDriver("examples/reports.txt");
             string title = null; string[] sites = null, siteless = null, aligns = null;
+            Form dialog = null;
             h.Run("QUATALIA", new string[0], f =>
             {
-                title = f.Text;
+                title = f.Text; dialog = f;
                 var p = Panel(f);
                 var cb = Get<ComboBox>(p, "cb_sites");
                 sites = Items(cb);
@@ -29,6 +30,7 @@ namespace QUATALIA.Tests
             Assert.Contains("Site 1", sites);
             Assert.Equal(new[] { "Road B" }, siteless);
             Assert.Equal(new[] { "Road A" }, aligns);
+            Assert.True(dialog.IsDisposed);   // the command disposes its dialog: none is left to a finalizer at exit
         }
 
         [Fact]

@@ -2153,9 +2153,9 @@ namespace QUATALIA.AlignmentData
             /// Total deflection is the arc delta plus the deltas of any spirals present, converted
             /// from radians to degrees, minutes and seconds. Worked example: 0.5 rad = 28.6479°,
             /// giving 28°, floor(60*0.6479) = 38', and 3600*(0.6479-0.6333) ≈ 52.5''. Seconds use
-            /// the format "0" followed by _precision. For a negative delta, Floor rounds the
-            /// degrees down: -28.65° gives -29°, with positive minutes and seconds. The _abs flag
-            /// only strips the signs.
+            /// the format "0" followed by _precision. The angle is rounded to _precision first and
+            /// its magnitude split, with the sign in front, so 45° never shows as 44° 59' 60'' and
+            /// -28.65° gives -28° 39'. The _abs flag drops the sign.
             /// </summary>
             internal static string Delta( AlignmentPIClass _pi, string _precision, bool _abs = false )
             {
@@ -2179,28 +2179,30 @@ namespace QUATALIA.AlignmentData
                         {
                             delta = delta + _pi.Spiral2.Delta ;
                         }
-                        delta = delta * 180 / Math.PI ;
-                        degree = Convert.ToInt32( Math.Floor( delta ) ) ;
-                        minute = Convert.ToInt32( Math.Floor( 60 * ( delta - degree ) ) ) ;
-                        second = 3600 * ( delta - degree - minute / 60.0 ) ;
+                        delta = double.Parse( ( delta * 180 / Math.PI * 3600 ).ToString( _precision ) ) ;
+                        degree = Convert.ToInt32( Math.Floor( Math.Abs( delta ) / 3600 ) ) ;
+                        minute = Convert.ToInt32( Math.Floor( Math.Abs( delta ) / 60 ) ) - 60 * degree ;
+                        second = Math.Abs( delta ) - 3600 * degree - 60 * minute ;
                         if( _abs )
                         {
                             return ( Math.Abs(degree) + "° " + Math.Abs(minute).ToString("00") + "' " + Math.Abs(second).ToString("0"+_precision) + "''" ) ;
                         }
-                        return ( degree + "° " + minute.ToString( "00" ) + "' " + second.ToString( "0" + _precision ) + "''" ) ;
+                        return ( ( delta < 0 ? "-" : "" ) + degree + "° " + minute.ToString( "00" ) + "' " + second.ToString( "0" + _precision ) + "''" ) ;
                     case AlignmentPIEnum.Lines:
                         // Between two tangents with no curve, the deflection is the difference in
-                        // direction. It is not normalised, so a change that crosses the zero
-                        // direction can exceed 180° in magnitude.
+                        // direction, brought into (-180°, 180°]: directions run counter-clockwise,
+                        // so a left turn is positive and a right turn negative.
                         delta = ( _pi.Line2.Direction - _pi.Line1.Direction ) * 180 / Math.PI ;
-                        degree = Convert.ToInt32( Math.Floor( delta ) ) ;
-                        minute = Convert.ToInt32( Math.Floor( 60 * ( delta - degree ) ) ) ;
-                        second = 3600 * ( delta - degree - minute / 60.0 ) ;
+                        delta = delta - 360 * Math.Ceiling( ( delta - 180 ) / 360 ) ;
+                        delta = double.Parse( ( delta * 3600 ).ToString( _precision ) ) ;
+                        degree = Convert.ToInt32( Math.Floor( Math.Abs( delta ) / 3600 ) ) ;
+                        minute = Convert.ToInt32( Math.Floor( Math.Abs( delta ) / 60 ) ) - 60 * degree ;
+                        second = Math.Abs( delta ) - 3600 * degree - 60 * minute ;
                         if( _abs )
                         {
                             return ( Math.Abs(degree) + "° " + Math.Abs(minute).ToString("00") + "' " + Math.Abs(second).ToString("0"+_precision) + "''" ) ;
                         }
-                        return ( degree + "° " + minute.ToString( "00" ) + "' " + second.ToString( "0" + _precision ) + "''" ) ;
+                        return ( ( delta < 0 ? "-" : "" ) + degree + "° " + minute.ToString( "00" ) + "' " + second.ToString( "0" + _precision ) + "''" ) ;
                     default:
                         return "" ;
                 }
@@ -2229,8 +2231,9 @@ namespace QUATALIA.AlignmentData
             }
 
             /// <summary>
-            /// A curve turns right ("право") when its arc is clockwise. For two lines the sign of
-            /// the direction change picks the side, and zero counts as "право".
+            /// A curve turns right ("право") when its arc is clockwise. For two lines the direction
+            /// change, brought into (-180°, 180°], picks the side: directions run counter-clockwise,
+            /// so a negative change turns right, and zero counts as "право".
             /// </summary>
             internal static string Side( AlignmentPIClass _pi )
             {
@@ -2254,7 +2257,8 @@ namespace QUATALIA.AlignmentData
                         return "лево" ;
                     case AlignmentPIEnum.Lines:
                         delta = _pi.Line2.Direction - _pi.Line1.Direction ;
-                        if( delta >= 0 )
+                        delta = delta - 2 * Math.PI * Math.Ceiling( ( delta - Math.PI ) / ( 2 * Math.PI ) ) ;
+                        if( delta <= 0 )
                         {
                             return "право" ;
                         }
