@@ -15,7 +15,7 @@ namespace QUATALIA.Tests
     {
         // profile.txt: alignment "Axis" from 1000,2000 along (0.6, 0.8), 300 m; profile "FG" with these PVIs and a symmetric
         // parabola of length L at the middle one. Expected values come from the parabola formulas below.
-        const double S0 = 20, Z0 = 100, S1 = 140, Z1 = 106, L = 80, S2 = 280, Z2 = 99;
+        const double S0 = 20, Z0 = 100, S1 = 140, Z1 = 106, L = 80, S2 = 280.004, Z2 = 99;
         static readonly double G1 = (Z1 - Z0) / (S1 - S0), G2 = (Z2 - Z1) / (S2 - S1), Bvc = S1 - L / 2, Evc = S1 + L / 2;
         static double Z(double s) => s <= Bvc ? Z0 + G1 * (s - S0) : s >= Evc ? Z1 + G2 * (s - S1) : Z(Bvc) + G1 * (s - Bvc) + (G2 - G1) * (s - Bvc) * (s - Bvc) / (2 * L);
         static double G(double s) => s <= Bvc ? G1 : s >= Evc ? G2 : G1 + (G2 - G1) * (s - Bvc) / L;
@@ -117,7 +117,7 @@ namespace QUATALIA.Tests
             {
                 Get<RadioButton>(p, "rb_stationmanual").Checked = true;
                 Get<TextBox>(p, "tb_startstation").Text = "0+50";
-                Get<TextBox>(p, "tb_endstation").Text = "2+80";
+                Get<TextBox>(p, "tb_endstation").Text = "2+90";
             }, "Начальный пикет", "Конечный пикет");
             Assert.Equal(new[] { Sta(Bvc) + " " + Sta(Evc), Sta(Evc) + " " + Sta(S2) }, seen.Skip(2).Select(r => string.Join(" ", r)));
         }

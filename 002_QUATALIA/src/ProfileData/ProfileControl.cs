@@ -96,11 +96,11 @@ namespace QUATALIA.ProfileData {
             // The "+" is removed and commas become dots before parsing. For example, "12+34,50"
             // becomes "1234.50", which reads as 1234.5 under a culture whose decimal separator is
             // a dot.
-            if (!double.TryParse(tb_startstation.Text.Replace("+", "").Replace(s1, s2), out startstation)) {
+            if (stationrange == 1 && !double.TryParse(tb_startstation.Text.Replace("+", "").Replace(s1, s2), out startstation)) {
                 TaskDialogClass.SimpleTaskDialog("Значение начального пикета имеет неверный формат, введите число!", "");
                 return false;
             }
-            if (!double.TryParse(tb_endstation.Text.Replace("+", "").Replace(s1, s2), out endstation)) {
+            if (stationrange == 1 && !double.TryParse(tb_endstation.Text.Replace("+", "").Replace(s1, s2), out endstation)) {
                 TaskDialogClass.SimpleTaskDialog("Значение конечного пикета имеет неверный формат, введите число!", "");
                 return false;
             }
