@@ -311,8 +311,8 @@ namespace QUATALIA
         /// </summary>
         public void Write()
         {
-            // Corridors is replaced with an empty collection before the XML is written.
-            Corridors = new CorridorFormulaClass();
+            // Corridors is replaced with an empty collection before the XML is written only when it is missing.
+            if (Corridors == null) Corridors = new CorridorFormulaClass();
             // CodeBase is a file URI, so its path is percent-escaped. For example, "My%20Tools"
             // becomes "My Tools" once unescaped, which gives the real folder name.
             var _codeBase = System.Reflection.Assembly.GetExecutingAssembly().CodeBase;

@@ -172,7 +172,7 @@ namespace QUATALIA.Tests
             finally { File.Delete(Xml); Restart(); }
         }
 
-        // FormulaDialog offers no corridor formulas and Write() drops them, but Read() keeps those of a hand-written file.
+        // FormulaDialog offers no corridor formulas, but those of a hand-written file are read, and kept when the dialog saves.
         [Fact]
         public void ACorridorFormulaReadFromTheFileGivesItsColumnPerStation()
         {
@@ -183,6 +183,7 @@ namespace QUATALIA.Tests
                 + It("Function", 8, 0, "<SubItem1>" + It("Property", 1) + It("Operator", 3) + It("Value", 0, 2) + "</SubItem1><SubItem2>" + It("Value", 0, 1) + "</SubItem2>")
                 + It("Operator", 1) + It("Value", 0, 3) + It("Operator", 3) + It("Value", 0, 2) + It("Operator", 4) + It("Value", 0, 4)
                 + "</Items></FormulaClass></ByStations></Corridors></FormulaCollectionClass>");
+            Formulas(d => Get<Button>(d, "btn_ok").PerformClick());                      // the formula dialog saves the file again
             var console = Console.Out; var sw = new StringWriter();
             Exception error = null;
             Console.SetOut(sw);
