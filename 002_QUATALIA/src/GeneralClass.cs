@@ -624,9 +624,9 @@ namespace QUATALIA
 
         /// <summary>
         /// Collects profile stations: PVIs within the range, then vertical-curve ends if _g_p is
-        /// set, then horizontal-curve ends if _g_a is set. Curve ends are not limited to [_start,
-        /// _end]. The false/true flag passed to InsertToCollection differs between these points and
-        /// the step points below.
+        /// set, then horizontal-curve ends if _g_a is set. Curve ends outside [_start, _end] are
+        /// dropped, as PVIs are. The false/true flag passed to InsertToCollection differs between
+        /// these points and the step points below.
         /// </summary>
         internal static List<ProfileData.ProfilePointClass> GetProfilePoints(Profile _prf, Alignment _al, double _start, double _end, double _step, bool _g_p, bool _g_a, ref ToolStripProgressBar _pb)
         {
@@ -698,11 +698,12 @@ namespace QUATALIA
                     }
                 }
             }
+            prf_pnts.RemoveAll(p => p.Station < _start || p.Station > _end);
             #endregion
             #region Step
-            // The step runs over the whole profile, not over [_start, _end], unlike the alignment
+            // The step runs over [_start, _end] within the profile, as in the alignment
             // version. A step of zero or less never ends.
-            for (double cur_stat = _prf.StartingStation; cur_stat < _prf.EndingStation; cur_stat += _step)
+            for (double cur_stat = Math.Max(_start, _prf.StartingStation); cur_stat < Math.Min(_end, _prf.EndingStation); cur_stat += _step)
             {
                 QUATALIA.ProfileData.ProfilePointClass ppc = new QUATALIA.ProfileData.ProfilePointClass(cur_stat, "ПК");
                 ppc.InsertToCollection(ref prf_pnts, true);

@@ -110,7 +110,7 @@ namespace QUATALIA.Tests
         }
 
         [Fact]
-        public void AManualRangeKeepsOnlyTheElementsWhollyInsideIt()
+        public void AManualRangeKeepsOnlyTheElementsWhollyInsideItAndThePointsInsideIt()
         {
             var h = new HostDriver("tests/QUATALIA.Tests/profile.txt");
             var seen = Report(h, 0, true, p =>
@@ -120,6 +120,16 @@ namespace QUATALIA.Tests
                 Get<TextBox>(p, "tb_endstation").Text = "2+90";
             }, "Начальный пикет", "Конечный пикет");
             Assert.Equal(new[] { Sta(Bvc) + " " + Sta(Evc), Sta(Evc) + " " + Sta(S2) }, seen.Skip(2).Select(r => string.Join(" ", r)));
+            // by PVIs every 20 m from 0+50 to 1+50: the steps start at 0+50, and the curve's end at 1+80 is left out
+            seen = Report(h, 1, true, p =>
+            {
+                Get<TextBox>(p, "tb_interval").Text = "20";
+                Get<RadioButton>(p, "rb_stationmanual").Checked = true;
+                Get<TextBox>(p, "tb_startstation").Text = "0+50";
+                Get<TextBox>(p, "tb_endstation").Text = "1+50";
+            }, "Тип точки", "Пикет");
+            Assert.Equal(new[] { "ПК 0+50.00", "ПК 0+70.00", "ПК 0+90.00", "НВК 1+00.00", "ПК 1+10.00", "ПК 1+30.00", "ТВП 1+40.00" },
+                seen.Skip(2).Select(r => string.Join(" ", r)));
         }
 
         [Fact]
