@@ -32,21 +32,21 @@ namespace QUATALIA
             double angle2 = 0;
 
             #region//提取出两条线的进积Th1和Th2
-            // Only an exactly zero X span counts as vertical and returns 0, so a vertical line
-            // gives the same result as two parallel lines.
+            // Only an exactly zero X span counts as vertical, and a vertical line takes the
+            // direction π/2.
             if (end_cross1_px - start_cross1_px == 0)
             {
-                return 0;
+                angle1 = Math.PI / 2;
             }
             if (end_cross2_px - start_cross2_px == 0)
             {
-                return 0;
+                angle2 = Math.PI / 2;
             }
 
             // Atan of the slope gives each line's direction in radians in (-π/2, π/2), so swapping
             // a line's start and end does not change it.
-            angle1 = Math.Atan((end_cross1_py - start_cross1_py) / (end_cross1_px - start_cross1_px));
-            angle2 = Math.Atan((end_cross2_py - start_cross2_py) / (end_cross2_px - start_cross2_px));
+            if (end_cross1_px - start_cross1_px != 0) angle1 = Math.Atan((end_cross1_py - start_cross1_py) / (end_cross1_px - start_cross1_px));
+            if (end_cross2_px - start_cross2_px != 0) angle2 = Math.Atan((end_cross2_py - start_cross2_py) / (end_cross2_px - start_cross2_px));
             #endregion
 
 
