@@ -3,7 +3,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports CartogrammaNET
 
 ''' <summary>
-''' Issue 7: SettingsDialog and settings.xml, splitter lines, English/Russian, colour picking, the ribbon button handler.
+''' SettingsDialog and settings.xml, splitter lines, English/Russian, colour picking, the ribbon button handler.
 ''' settings.xml lies beside the loaded plug-in; each test starts and ends without it, so other tests see the defaults.
 ''' </summary>
 <Collection("Windows")>
