@@ -142,7 +142,7 @@ namespace QUATALIA
             }
         }
         //--------------------------------------------------------------------------------------------------
-        private void loadprofiletprops()
+        private void loadprofileprops()
         {
             this.cm_props.Items.Clear();
             foreach (QUATALIA.ProfileData.ProfilePropertyClass p in this.props2)
@@ -544,7 +544,7 @@ namespace QUATALIA
                     loadalignmentprops();
                     break;
                 case 1:
-                    loadprofiletprops();
+                    loadprofileprops();
                     break;
                 case 2:
                     loadcorridorprops();

@@ -87,8 +87,8 @@ namespace QUATALIA
         {
             // Returns the first region whose name matches, or null when the baseline has no such
             // region.
-            foreach(BaselineRegion bl in _baseline.BaselineRegions)
-            {if (bl.Name == _name){ return bl; }}
+            foreach(BaselineRegion br in _baseline.BaselineRegions)
+            {if (br.Name == _name){ return br; }}
             return null;
         }
 

@@ -1019,9 +1019,9 @@ namespace QUATALIA
         internal static void FillLinkCodes(ref ComboBox _cb, AppliedSubassembly _subassembly)
         {
             _cb.Items.Clear();
-            List<string> pointCodes = new List<string>();
-            pointCodes = GeneralAutoCADClass.GetLinkCodes(_subassembly);
-            foreach (string s in pointCodes)
+            List<string> linkCodes = new List<string>();
+            linkCodes = GeneralAutoCADClass.GetLinkCodes(_subassembly);
+            foreach (string s in linkCodes)
             {
                 _cb.Items.Add(s);
             }
@@ -1031,9 +1031,9 @@ namespace QUATALIA
         internal static void FillLinkCodes(ref DataGridViewComboBoxCell _cb, AppliedSubassembly _subassembly, object _value = null)
         {
             _cb.Items.Clear();
-            List<string> pointCodes = new List<string>();
-            pointCodes = GeneralAutoCADClass.GetLinkCodes(_subassembly);
-            foreach (string s in pointCodes)
+            List<string> linkCodes = new List<string>();
+            linkCodes = GeneralAutoCADClass.GetLinkCodes(_subassembly);
+            foreach (string s in linkCodes)
             {
                 _cb.Items.Add(s);
             }
@@ -1053,9 +1053,9 @@ namespace QUATALIA
         internal static void FillShapeCodes(ref ComboBox _cb, AppliedSubassembly _subassembly)
         {
             _cb.Items.Clear();
-            List<string> pointCodes = new List<string>();
-            pointCodes = GeneralAutoCADClass.GetShapeCodes(_subassembly);
-            foreach (string s in pointCodes)
+            List<string> shapeCodes = new List<string>();
+            shapeCodes = GeneralAutoCADClass.GetShapeCodes(_subassembly);
+            foreach (string s in shapeCodes)
             {
                 _cb.Items.Add(s);
             }
@@ -1065,9 +1065,9 @@ namespace QUATALIA
         internal static void FillShapeCodes(ref DataGridViewComboBoxCell _cb, AppliedSubassembly _subassembly, object _value = null)
         {
             _cb.Items.Clear();
-            List<string> pointCodes = new List<string>();
-            pointCodes = GeneralAutoCADClass.GetShapeCodes(_subassembly);
-            foreach (string s in pointCodes)
+            List<string> shapeCodes = new List<string>();
+            shapeCodes = GeneralAutoCADClass.GetShapeCodes(_subassembly);
+            foreach (string s in shapeCodes)
             {
                 _cb.Items.Add(s);
             }

@@ -428,34 +428,34 @@ namespace QUATALIA
             switch (this.reporttype)
             {
                 case ReportTypeEnum.Alignment:
-                    AlignmentControl acc =(AlignmentControl)this.tlp_dialog.Controls[this.tlp_dialog.Controls.Count - 1];
-                    AlignmentTableClass ac = new AlignmentTableClass(acc, this.tb_reportname.Text);
-                    if (ac.Correct)
+                    AlignmentControl ac =(AlignmentControl)this.tlp_dialog.Controls[this.tlp_dialog.Controls.Count - 1];
+                    AlignmentTableClass atc = new AlignmentTableClass(ac, this.tb_reportname.Text);
+                    if (atc.Correct)
                     {
                         XMLAlignmentClass xac = new XMLAlignmentClass();
                         // Enum values are stored as integers, so reordering ReportTypeEnum, the
                         // report type enums or OutputTypeEnum changes how existing templates read
                         // back.
                         xac.ReportObjectType = (int)ReportTypeEnum.Alignment;
-                        xac.ReportName = ac.ReportName;
-                        if (ac.St != null)
+                        xac.ReportName = atc.ReportName;
+                        if (atc.St != null)
                         {
                             // Handles are stored as their numeric value, and 0 stands for no site.
-                            xac.SiteHandle = ac.St.Handle.Value;
+                            xac.SiteHandle = atc.St.Handle.Value;
                         }
                         else
                         {
                             xac.SiteHandle = 0;
                         }
-                        xac.AlignmentHandle = ac.Align.Handle.Value;
-                        xac.ReportType = (int)ac.ReportType;
-                        xac.Interval = ac.Step;
-                        xac.AlignmentGeometry = ac.Geometry;
-                        xac.StationRange = ac.StationRange;
-                        xac.StartStation = ac.StartStation;
-                        xac.EndStation = ac.EndStation;
-                        xac.OutputType = (int)ac.Output;
-                        foreach (AlignmentColumnClass ap in ac.Columns)
+                        xac.AlignmentHandle = atc.Align.Handle.Value;
+                        xac.ReportType = (int)atc.ReportType;
+                        xac.Interval = atc.Step;
+                        xac.AlignmentGeometry = atc.Geometry;
+                        xac.StationRange = atc.StationRange;
+                        xac.StartStation = atc.StartStation;
+                        xac.EndStation = atc.EndStation;
+                        xac.OutputType = (int)atc.Output;
+                        foreach (AlignmentColumnClass ap in atc.Columns)
                         {
                             XMLAlignmentColumnClass xp = new XMLAlignmentColumnClass();
                             xp.Name =ap.Name;
@@ -617,14 +617,14 @@ namespace QUATALIA
                 {
                     try
                     {
-                        XMLProfileClass xpla = new XMLProfileClass();
-                        if (xpla.Read(of.FileName))
+                        XMLProfileClass xptc = new XMLProfileClass();
+                        if (xptc.Read(of.FileName))
                         {
                             this.setpbimage(ReportTypeEnum.Profile);
                             ProfileControl pc = (ProfileControl)this.tlp_dialog.Controls[this.tlp_dialog.Controls.Count-1];
                             pc.ClearDGV();
-                            pc.setdata(xpla);
-                            this.tb_reportname.Text = xpla.ReportName;
+                            pc.setdata(xptc);
+                            this.tb_reportname.Text = xptc.ReportName;
                             success = true;
                         }
                     }

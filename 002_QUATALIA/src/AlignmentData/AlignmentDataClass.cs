@@ -684,8 +684,8 @@ namespace QUATALIA.AlignmentData
                 var dir = 0.0 ;
                 if( _subent.SubEntityType == Autodesk.Civil.DatabaseServices.AlignmentSubEntityType.Line )
                 {
-                    var subentarc = (Autodesk.Civil.DatabaseServices.AlignmentSubEntityLine)_subent ;
-                    dir = subentarc.Direction ;
+                    var subentline = (Autodesk.Civil.DatabaseServices.AlignmentSubEntityLine)_subent ;
+                    dir = subentline.Direction ;
                 }
                 return dir.ToString( _precision ) ;
             }
@@ -694,8 +694,8 @@ namespace QUATALIA.AlignmentData
                 var dir = 0.0 ;
                 if( _subent.SubEntityType == Autodesk.Civil.DatabaseServices.AlignmentSubEntityType.Line )
                 {
-                    var subentarc = (Autodesk.Civil.DatabaseServices.AlignmentSubEntityLine)_subent ;
-                    dir = subentarc.Direction ;
+                    var subentline = (Autodesk.Civil.DatabaseServices.AlignmentSubEntityLine)_subent ;
+                    dir = subentline.Direction ;
                 }
                 return dir ;
             }
@@ -980,9 +980,9 @@ namespace QUATALIA.AlignmentData
             /// </summary>
             internal static string StartEasting( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent, string _precision )
             {
-                var north = 0.0 ;
-                north = _subent.StartPoint.X ;
-                return north.ToString( _precision ) ;
+                var east = 0.0 ;
+                east = _subent.StartPoint.X ;
+                return east.ToString( _precision ) ;
             }
             internal static double StartEasting( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {

@@ -174,7 +174,7 @@ namespace QUATALIA.AlignmentData
         internal AlignmentPIClass(AlignmentSubEntityArc _arc, Alignment _align, List<AlignmentSubEntity> _subents)
         {
             int number = 2;
-            double l, delta, L1, Rc, Lc, A1, A2, aL1, aL2, T11, T21, P11, T22, P12, dD;
+            double L2, delta, L1, Rc, Lc, A1, A2, aL1, aL2, T11, T21, P11, T22, P12, dD;
             Arc = _arc;
             PIType = AlignmentPIEnum.Curve;
             Spiral1 = null;
@@ -209,17 +209,17 @@ namespace QUATALIA.AlignmentData
             else L1 = 0.00000001;
             if (Spiral2 != null)
             {
-                l = Spiral2.Length;
+                L2 = Spiral2.Length;
                 delta = delta + Spiral2.Delta;
             }
-            else l = 0.00000001;
+            else L2 = 0.00000001;
 
             // The spiral formulas run when either spiral is longer than 0.1; a curve without
             // spirals uses the plain circular formulas below.
-            if (L1 > 0.1 || l > 0.1)
+            if (L1 > 0.1 || L2 > 0.1)
             {
                 A1 = Lc / L1;
-                A2 = l / L1;
+                A2 = L2 / L1;
                 aL1 = Lc / (2.0 * A1 * Rc);
                 aL2 = A2 * aL1;
 
@@ -236,7 +236,7 @@ namespace QUATALIA.AlignmentData
                 // shifts both reduce to (Rc + P11)·tan(delta/2) + spiral offset.
                 T1 = (Rc + P11) * Math.Tan(delta / 2.0) + (P12 - P11) / (Math.Sin(delta)) + T21;
                 T2 = (Rc + P11) * Math.Tan(delta / 2.0) - (P12 - P11) / (Math.Tan(delta)) + T22;
-                D = T1 + T2 - Lc - L1 - l;
+                D = T1 + T2 - Lc - L1 - L2;
                 B = Math.Sqrt(Math.Pow((T1 - T21), 2) + Math.Pow((Rc + P11), 2)) - Rc;
             }
             else

@@ -167,11 +167,11 @@ namespace QUATALIA.CorridorData
         }
 
         #region DGV functions
-        private void cleardata(bool _bl = false)
+        private void cleardata(bool _keepbaselines = false)
         {
             // Pass true when the baseline itself changed, so the baseline list being chosen from
             // is kept. Everything below the baseline is always cleared.
-            if (!_bl)
+            if (!_keepbaselines)
             {
                 cb_baselines.Items.Clear();
             }
@@ -332,20 +332,20 @@ namespace QUATALIA.CorridorData
             // chlb_regions. It ends up empty when the last checked region is unchecked.
             selectedregions = new List<BaselineRegion>();
             BaselineRegion sregion;
-            for (int keys = 0; keys < chlb_regions.Items.Count; keys++)
+            for (int i = 0; i < chlb_regions.Items.Count; i++)
             {
                 // ItemCheck fires before the check state changes. The item being toggled is
                 // therefore judged by e.NewValue and every other item by its current checked
                 // state. Reading GetItemChecked for every item here would give the state from
                 // before the click.
-                if (e.Index == keys & e.NewValue == CheckState.Checked)
+                if (e.Index == i & e.NewValue == CheckState.Checked)
                 {
-                    sregion = GeneralAutoCADClass.GetRegion(chlb_regions.Items[keys].ToString(), selectedbaseline);
+                    sregion = GeneralAutoCADClass.GetRegion(chlb_regions.Items[i].ToString(), selectedbaseline);
                     selectedregions.Add(sregion);
                 }
-                else if (e.Index != keys & chlb_regions.GetItemChecked(keys))
+                else if (e.Index != i & chlb_regions.GetItemChecked(i))
                 {
-                    sregion = GeneralAutoCADClass.GetRegion(chlb_regions.Items[keys].ToString(), selectedbaseline);
+                    sregion = GeneralAutoCADClass.GetRegion(chlb_regions.Items[i].ToString(), selectedbaseline);
                     selectedregions.Add(sregion);
                 }
             }
@@ -712,11 +712,11 @@ namespace QUATALIA.CorridorData
         {
             DataGridViewComboBoxCell cbassembly = new DataGridViewComboBoxCell();
             DataGridViewComboBoxCell cbsubassembly = new DataGridViewComboBoxCell();
-            DataGridViewComboBoxCell cbproperty = new DataGridViewComboBoxCell();
+            DataGridViewComboBoxCell cbprecision = new DataGridViewComboBoxCell();
             DataGridViewComboBoxCell cbcode = new DataGridViewComboBoxCell();
             cbassembly.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
             cbsubassembly.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
-            cbproperty.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
+            cbprecision.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
             cbcode.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
             int row = e.RowIndex;
             switch (row)
@@ -762,10 +762,10 @@ namespace QUATALIA.CorridorData
                         GeneralClass.FillCodes(ref cbcode, targetclass.Element, asubassembly, null);
                         // The precision list depends on the chosen property, so it is rebuilt
                         // whenever the property changes.
-                        GeneralClass.FillPrecisions(ref cbproperty, targetclass);
+                        GeneralClass.FillPrecisions(ref cbprecision, targetclass);
                         dgv_table.Rows[4].Cells[e.ColumnIndex] = new DataGridViewComboBoxCell();
                         dgv_table.Rows[4].Cells[e.ColumnIndex] = cbcode;
-                        dgv_table.Rows[5].Cells[e.ColumnIndex] = cbproperty;
+                        dgv_table.Rows[5].Cells[e.ColumnIndex] = cbprecision;
                     }
                     break;
                 case 4:

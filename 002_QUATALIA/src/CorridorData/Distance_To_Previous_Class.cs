@@ -216,18 +216,18 @@ namespace QUATALIA.CorridorData
             try
             {
                 ProfileEntityCollection thecollection = _profile.Entities;
-                foreach (ProfileEntity pre in thecollection)
+                foreach (ProfileEntity ent in thecollection)
                 {
                     // Both ends are inclusive, so at a shared station the first matching entity in
                     // collection order is reported.
-                    if (pre.StartStation <= _station && _station <= pre.EndStation)
+                    if (ent.StartStation <= _station && _station <= ent.EndStation)
                     {
-                        switch (pre.EntityType)
+                        switch (ent.EntityType)
                         {
                             case ProfileEntityType.Circular:
-                                return ((ProfileCircular)pre).Radius.ToString(this.Precision);
+                                return ((ProfileCircular)ent).Radius.ToString(this.Precision);
                             case ProfileEntityType.ParabolaSymmetric:
-                                return ((ProfileParabolaSymmetric)pre).Radius.ToString(this.Precision);
+                                return ((ProfileParabolaSymmetric)ent).Radius.ToString(this.Precision);
 
                         }
                     }
@@ -250,17 +250,17 @@ namespace QUATALIA.CorridorData
             try
             {
                 ProfileEntityCollection thecollection = _profile.Entities;
-                foreach (ProfileEntity pre in thecollection)
+                foreach (ProfileEntity ent in thecollection)
                 {
-                    if (pre.StartStation <= _station && _station <= pre.EndStation)
+                    if (ent.StartStation <= _station && _station <= ent.EndStation)
                     {
-                        switch (pre.EntityType)
+                        switch (ent.EntityType)
                         {
                             case ProfileEntityType.Circular:
-                                return ((ProfileCircular)pre).Radius;
+                                return ((ProfileCircular)ent).Radius;
                                
                             case ProfileEntityType.ParabolaSymmetric:
-                                return ((ProfileParabolaSymmetric)pre).Radius;
+                                return ((ProfileParabolaSymmetric)ent).Radius;
 
                         }
                     }

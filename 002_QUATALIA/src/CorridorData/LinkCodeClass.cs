@@ -71,10 +71,10 @@ namespace QUATALIA.CorridorData
                     CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
                     if (calclink != null)
                     {
-                        Double northing1 = 0.0;
-                        Double northing2 = 0.0;
                         Double easting1 = 0.0;
                         Double easting2 = 0.0;
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
                         // Only the end points are used, so intermediate points of a multi-point
                         // link do not add to the length.
                         Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
@@ -83,14 +83,12 @@ namespace QUATALIA.CorridorData
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
                         // Both ends are projected at the same station using their own offsets;
                         // their station values are ignored and their Z difference is added below.
-                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
-                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
-                        // Northing and easting are stored in swapped axes, but both points are
-                        // treated alike, so the distance is unaffected.
-                        Point2d point1 = new Point2d(northing1, easting1);
-                        Point2d point2 = new Point2d(northing2, easting2);
-                        Double theslope = Math.Sqrt(Math.Pow(point1.GetDistanceTo(point2), 2) + Math.Pow(pointinbase2.Z - pointinbase1.Z, 2));
-                        return theslope.ToString(this.Precision);
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref easting1, ref northing1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref easting2, ref northing2);
+                        Point2d point1 = new Point2d(easting1, northing1);
+                        Point2d point2 = new Point2d(easting2, northing2);
+                        Double length = Math.Sqrt(Math.Pow(point1.GetDistanceTo(point2), 2) + Math.Pow(pointinbase2.Z - pointinbase1.Z, 2));
+                        return length.ToString(this.Precision);
                     }
                 }
             }
@@ -114,20 +112,20 @@ namespace QUATALIA.CorridorData
                     CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
                     if (calclink != null)
                     {
-                        Double northing1 = 0.0;
-                        Double northing2 = 0.0;
                         Double easting1 = 0.0;
                         Double easting2 = 0.0;
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
                         Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
                         Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
-                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
-                        Point2d point1 = new Point2d(northing1, easting1);
-                        Point2d point2 = new Point2d(northing2, easting2);
-                        Double theslope = Math.Sqrt(Math.Pow(point1.GetDistanceTo(point2), 2) + Math.Pow(pointinbase2.Z - pointinbase1.Z, 2));
-                        return theslope;
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref easting1, ref northing1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref easting2, ref northing2);
+                        Point2d point1 = new Point2d(easting1, northing1);
+                        Point2d point2 = new Point2d(easting2, northing2);
+                        Double length = Math.Sqrt(Math.Pow(point1.GetDistanceTo(point2), 2) + Math.Pow(pointinbase2.Z - pointinbase1.Z, 2));
+                        return length;
                     }
                 }
             }
@@ -170,20 +168,20 @@ namespace QUATALIA.CorridorData
                     CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
                     if (calclink != null)
                     {
-                        Double northing1 = 0.0;
-                        Double northing2 = 0.0;
                         Double easting1 = 0.0;
                         Double easting2 = 0.0;
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
                         Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
                         Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
-                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
-                        Point2d point1 = new Point2d(northing1, easting1);
-                        Point2d point2 = new Point2d(northing2, easting2);
-                        Double theslope = GeneralCommonClass.TwoPointDistance(point1, point2);
-                        return theslope.ToString(this.Precision);
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref easting1, ref northing1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref easting2, ref northing2);
+                        Point2d point1 = new Point2d(easting1, northing1);
+                        Point2d point2 = new Point2d(easting2, northing2);
+                        Double hlength = GeneralCommonClass.TwoPointDistance(point1, point2);
+                        return hlength.ToString(this.Precision);
                     }
                 }
             }
@@ -207,20 +205,20 @@ namespace QUATALIA.CorridorData
                     CalculatedLink calclink = GeneralAutoCADClass.GetSubassemblyLink(appsub, _code.ToString());
                     if (calclink != null)
                     {
-                        Double northing1 = 0.0;
-                        Double northing2 = 0.0;
                         Double easting1 = 0.0;
                         Double easting2 = 0.0;
+                        Double northing1 = 0.0;
+                        Double northing2 = 0.0;
                         Point3d pointinbase1 = calclink.CalculatedPoints.First().StationOffsetElevationToBaseline;
                         Point3d pointinbase2 = calclink.CalculatedPoints.Last().StationOffsetElevationToBaseline;
                         ObjectId alignmentID = _baseline.AlignmentId;
                         Alignment thealignment = ((Alignment)alignmentID.GetObject(OpenMode.ForRead));
-                        thealignment.PointLocation(_station, pointinbase1.Y, ref northing1, ref easting1);
-                        thealignment.PointLocation(_station, pointinbase2.Y, ref northing2, ref easting2);
-                        Point2d point1 = new Point2d(northing1, easting1);
-                        Point2d point2 = new Point2d(northing2, easting2);
-                        Double theslope = GeneralCommonClass.TwoPointDistance(point1, point2);
-                        return theslope;
+                        thealignment.PointLocation(_station, pointinbase1.Y, ref easting1, ref northing1);
+                        thealignment.PointLocation(_station, pointinbase2.Y, ref easting2, ref northing2);
+                        Point2d point1 = new Point2d(easting1, northing1);
+                        Point2d point2 = new Point2d(easting2, northing2);
+                        Double hlength = GeneralCommonClass.TwoPointDistance(point1, point2);
+                        return hlength;
                     }
                 }
             }

@@ -42,9 +42,9 @@ namespace QUATALIA.CorridorData
                 // These are placeholders for the ref arguments. Each pair is filled by its own
                 // PointLocation call below.
                 double _northingstart = 0;
-                double _eaastingstart = 0;
+                double _eastingstart = 0;
                 double _northingend = 0;
-                double _easartingend = 0;
+                double _eastingend = 0;
 
                 AppliedSubassembly _appliedsubassembly = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
                 if (_appliedsubassembly != null)
@@ -58,12 +58,12 @@ namespace QUATALIA.CorridorData
                         Alignment _alignment = (Alignment)_baseline.AlignmentId.GetObject(OpenMode.ForRead);
                         // Both calls share the station, so only the two offsets and the alignment
                         // direction there affect the result.
-                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eaastingstart, ref _northingstart);
-                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _easartingend, ref _northingend);
+                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eastingstart, ref _northingstart);
+                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _eastingend, ref _northingend);
 
                         // A start easting of 500.00 and an end easting of 496.25 give -3.75.
                         // Swapping start and end flips the sign.
-                        double _val = _easartingend - _eaastingstart;
+                        double _val = _eastingend - _eastingstart;
 
                         return _val.ToString(Precision);
                     }
@@ -85,9 +85,9 @@ namespace QUATALIA.CorridorData
             try
             {
                 double _northingstart = 0;
-                double _eaastingstart = 0;
+                double _eastingstart = 0;
                 double _northingend = 0;
-                double _easartingend = 0;
+                double _eastingend = 0;
 
                 AppliedSubassembly _appliedsubassembly = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
                 if (_appliedsubassembly != null)
@@ -101,10 +101,10 @@ namespace QUATALIA.CorridorData
                         Alignment _alignment = (Alignment)_baseline.AlignmentId.GetObject(OpenMode.ForRead);
                         // The start point is located first, then the end point. The subtraction
                         // below depends on which variable holds which.
-                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eaastingstart, ref _northingstart);
-                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _easartingend, ref _northingend);
+                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eastingstart, ref _northingstart);
+                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _eastingend, ref _northingend);
 
-                        return _easartingend - _eaastingstart;
+                        return _eastingend - _eastingstart;
                     }
                 }
             }

@@ -42,9 +42,9 @@ namespace QUATALIA.CorridorData
                 // These are placeholders for the ref arguments. Each pair is filled by its own
                 // PointLocation call below.
                 double _northingstart = 0;
-                double _eaastingstart = 0;
+                double _eastingstart = 0;
                 double _northingend = 0;
-                double _easartingend = 0;
+                double _eastingend = 0;
 
                 AppliedSubassembly _appliedsubassembly = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
                 if (_appliedsubassembly != null)
@@ -58,8 +58,8 @@ namespace QUATALIA.CorridorData
                         Alignment _alignment = (Alignment)_baseline.AlignmentId.GetObject(OpenMode.ForRead);
                         // Both calls use the same station, so the result depends only on the two
                         // offsets and the alignment direction there.
-                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eaastingstart, ref _northingstart);
-                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _easartingend, ref _northingend);
+                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eastingstart, ref _northingstart);
+                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _eastingend, ref _northingend);
 
                         // A start northing of 1000.00 and an end northing of 1003.50 give 3.50.
                         // Swapping start and end flips the sign.
@@ -85,9 +85,9 @@ namespace QUATALIA.CorridorData
             try
             {
                 double _northingstart = 0;
-                double _eaastingstart = 0;
+                double _eastingstart = 0;
                 double _northingend = 0;
-                double _easartingend = 0;
+                double _eastingend = 0;
 
                 AppliedSubassembly _appliedsubassembly = GeneralAutoCADClass.GetAppliedSubassemblyByName(_baseline, _station, _subassemblyname.ToString());
                 if (_appliedsubassembly != null)
@@ -101,8 +101,8 @@ namespace QUATALIA.CorridorData
                         Alignment _alignment = (Alignment)_baseline.AlignmentId.GetObject(OpenMode.ForRead);
                         // The start point is located first, then the end point. The subtraction
                         // below depends on which variable holds which.
-                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eaastingstart, ref _northingstart);
-                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _easartingend, ref _northingend);
+                        _alignment.PointLocation(_station, _calculatedpointstart.Y, ref _eastingstart, ref _northingstart);
+                        _alignment.PointLocation(_station, _calculatedpointend.Y, ref _eastingend, ref _northingend);
 
                         return _northingend - _northingstart;
                     }

@@ -7,13 +7,13 @@ namespace QUATALIA.ProfileData
 {
     /// <summary>
     /// Facade for the report values of a profile. Values come either per profile entity
-    /// (ByElements) or per point (ByPIs). The static GetData overloads are the entry points, and
+    /// (ByElements) or per point (ByPVIs). The static GetData overloads are the entry points, and
     /// the two instance fields hold one helper of each kind.
     /// </summary>
     class ProfileDataClass
     {
         ByElementsClass p_byelements = new ByElementsClass();
-        ByPVIsClass p_bypis = new ByPVIsClass();
+        ByPVIsClass p_bypvis = new ByPVIsClass();
 
         internal ProfileDataClass()
         {
@@ -46,10 +46,10 @@ namespace QUATALIA.ProfileData
             set { p_byelements = value; }
         }
 
-        internal ByPVIsClass ByPIs
+        internal ByPVIsClass ByPVIs
         {
-            get { return p_bypis; }
-            set { p_bypis = value; }
+            get { return p_bypvis; }
+            set { p_bypvis = value; }
         }
 
         /// <summary>
@@ -1398,8 +1398,8 @@ namespace QUATALIA.ProfileData
                     if (_pnt.Type.ToLower().Contains("твп"))
                     {
                         ProfilePVI _pvi = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf);
-                        double _grIn = _pvi.GradeOut;
-                        return _grIn.ToString(_precision);
+                        double _grOut = _pvi.GradeOut;
+                        return _grOut.ToString(_precision);
                     }
                 }
                 catch
@@ -1415,8 +1415,8 @@ namespace QUATALIA.ProfileData
                     if (_pnt.Type.ToLower().Contains("твп"))
                     {
                         ProfilePVI _pvi = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf);
-                        double _grIn = _pvi.GradeOut;
-                        return _grIn;
+                        double _grOut = _pvi.GradeOut;
+                        return _grOut;
                     }
                 }
                 catch
