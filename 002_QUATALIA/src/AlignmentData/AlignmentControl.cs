@@ -786,8 +786,7 @@ namespace QUATALIA.AlignmentData
 			_cell.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
 
 			double _d;
-			int i = e.RowIndex;
-			switch (i)
+			switch (e.RowIndex)
 			{
 				case 0:
 					if (dgv_table.Rows[0].Cells[e.ColumnIndex].Value == null

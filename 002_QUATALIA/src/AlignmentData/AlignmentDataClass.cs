@@ -1049,7 +1049,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double PIEasting( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1086,7 +1086,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double PINorthing( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1119,7 +1119,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double CenterEasting( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1148,7 +1148,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double CenterNorthing( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1181,7 +1181,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double RadialPointEasting( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1210,7 +1210,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double RadialPointNorthing( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1239,7 +1239,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double TotalX( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1268,7 +1268,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double TotalY( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1297,7 +1297,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double AValue( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1326,7 +1326,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double PValue( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1355,7 +1355,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
             internal static double KValue( Autodesk.Civil.DatabaseServices.AlignmentSubEntity _subent )
             {
@@ -1396,7 +1396,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
 
             /// <summary>
@@ -1425,7 +1425,7 @@ namespace QUATALIA.AlignmentData
                     default:
                         break ;
                 }
-                return str.ToString() ;
+                return str ;
             }
 
         }
@@ -1641,18 +1641,15 @@ namespace QUATALIA.AlignmentData
 
             internal static string PointType( Autodesk.Civil.DatabaseServices.Alignment _align, AlignmentPointClass _station )
             {
-                var type = _station.Type ;
-                return type ;
+                return _station.Type ;
             }
             internal static string Station( Autodesk.Civil.DatabaseServices.Alignment _align, AlignmentPointClass _station, string _precision )
             {
-                var station = _align.GetStationStringWithEquations( _station.Station ) ;
-                return station ;
+                return _align.GetStationStringWithEquations( _station.Station ) ;
             }
             internal static double Station( Autodesk.Civil.DatabaseServices.Alignment _align, AlignmentPointClass _station )
             {
-                var station = _station.Station ;
-                return station ;
+                return _station.Station ;
             }
 
             internal static string ProfileElevation( AlignmentPointClass _station, string _precision, Autodesk.Civil.DatabaseServices.Profile _prof )

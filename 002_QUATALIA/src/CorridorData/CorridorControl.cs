@@ -718,8 +718,7 @@ namespace QUATALIA.CorridorData
             cbsubassembly.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
             cbprecision.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
             cbcode.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
-            int row = e.RowIndex;
-            switch (row)
+            switch (e.RowIndex)
             {
                 case 0:
                     object header = dgv_table.Rows[0].Cells[e.ColumnIndex].Value;

@@ -345,7 +345,7 @@ namespace QUATALIA.CorridorData
                         ObjectId profileid = _baseline.ProfileId;
                         // The point's Z is relative to the baseline, so the baseline profile
                         // elevation must be added first. For example, 250.00 + (-0.35) = 249.65.
-                        Double elevbase = (Double)((Profile)profileid.GetObject(OpenMode.ForRead)).ElevationAt(_station);
+                        Double elevbase = ((Profile)profileid.GetObject(OpenMode.ForRead)).ElevationAt(_station);
 
                         return (elevbase + calcpoint.StationOffsetElevationToBaseline.Z).ToString(this.Precision);
 
@@ -374,7 +374,7 @@ namespace QUATALIA.CorridorData
                     if (calcpoint != null)
                     {
                         ObjectId profileid = _baseline.ProfileId;
-                        Double elevbase = (Double)((Profile)profileid.GetObject(OpenMode.ForRead)).ElevationAt(_station);
+                        Double elevbase = ((Profile)profileid.GetObject(OpenMode.ForRead)).ElevationAt(_station);
 
                         return elevbase + calcpoint.StationOffsetElevationToBaseline.Z;
 

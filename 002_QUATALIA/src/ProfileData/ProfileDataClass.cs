@@ -25,8 +25,7 @@ namespace QUATALIA.ProfileData
         /// </summary>
         internal static string GetData(Alignment _align, ProfilePropertyClass _prop, ProfileEntity _ent, string _precision)
         {
-            string result = ByElementsClass.GetData(_align, _prop, _ent, _precision);
-            return result;
+            return ByElementsClass.GetData(_align, _prop, _ent, _precision);
         }
 
         /// <summary>
@@ -36,8 +35,7 @@ namespace QUATALIA.ProfileData
         /// </summary>
         internal static string GetData(Alignment _align, ProfilePropertyClass _prop, ProfilePointClass _point, string _precision, Profile _prf, Profile _prf2, ProfilePointClass _prepoint)
         {
-            string result = ByPVIsClass.GetData(_align, _prop, _point, _precision, _prf, _prf2, _prepoint);
-            return result;
+            return ByPVIsClass.GetData(_align, _prop, _point, _precision, _prf, _prf2, _prepoint);
         }
 
         internal ByElementsClass ByElements
@@ -127,8 +125,7 @@ namespace QUATALIA.ProfileData
                     default://produce by Formula
                         FormulaClass formula = new FormulaClass();
                         formula = MainDialog.formulas.GetFormulaByID(_prop.ID, ProfileReportTypeEnum.ByElements);
-                        double rslt = GetFormulaValue(_align, _prop, _ent, formula.Items);
-                        return rslt.ToString(_precision);
+                        return GetFormulaValue(_align, _prop, _ent, formula.Items).ToString(_precision);
                 }
             }
 
@@ -461,8 +458,7 @@ namespace QUATALIA.ProfileData
 
             internal static double HorizontalLength(ProfileEntity _ent)
             {
-                double _horLen = Math.Abs(_ent.EndStation - _ent.StartStation);
-                return _horLen;
+                return Math.Abs(_ent.EndStation - _ent.StartStation);
             }
 
             internal static string Length(ProfileEntity _ent, string _precision)
@@ -558,8 +554,7 @@ namespace QUATALIA.ProfileData
 
             internal static double DeltaElevation(ProfileEntity _ent)
             {
-                double _dltElv = _ent.EndElevation - _ent.StartElevation;
-                return _dltElv;
+                return _ent.EndElevation - _ent.StartElevation;
             }
 
             /// <summary>
@@ -1056,8 +1051,7 @@ namespace QUATALIA.ProfileData
                     default://produce by formula
                         FormulaClass formula = new FormulaClass();
                         formula = MainDialog.formulas.GetFormulaByID(_prop.ID, ProfileReportTypeEnum.ByPVIs);
-                        double rslt = GetFormulaValue(_align, _prop, _pnt, _prf,_prf2,_prepi, formula.Items);
-                        return rslt.ToString(_precision);
+                        return GetFormulaValue(_align, _prop, _pnt, _prf,_prf2,_prepi, formula.Items).ToString(_precision);
                 }
             }
 
@@ -1309,8 +1303,7 @@ namespace QUATALIA.ProfileData
             {
                 try
                 {
-                    double _elv = _prf.ElevationAt(_pnt.Station);
-                    return _elv;
+                    return _prf.ElevationAt(_pnt.Station);
                 }
                 catch
                 {
@@ -1381,8 +1374,7 @@ namespace QUATALIA.ProfileData
                     if (_pnt.Type.ToLower().Contains("твп"))
                     {
                         ProfilePVI _pvi = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf);
-                        double _grIn = _pvi.GradeIn;
-                        return _grIn;
+                        return _pvi.GradeIn;
                     }
                 }
                 catch
@@ -1415,8 +1407,7 @@ namespace QUATALIA.ProfileData
                     if (_pnt.Type.ToLower().Contains("твп"))
                     {
                         ProfilePVI _pvi = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf);
-                        double _grOut = _pvi.GradeOut;
-                        return _grOut;
+                        return _pvi.GradeOut;
                     }
                 }
                 catch
@@ -1451,8 +1442,7 @@ namespace QUATALIA.ProfileData
                 {
                     if (_pnt.Type.ToLower().Contains("твп"))
                     {
-                        double _deltaGrade = GeneralAutoCADClass.GetPVI(_pnt.Station, _prf).GradeOut - GeneralAutoCADClass.GetPVI(_pnt.Station, _prf).GradeIn;
-                        return _deltaGrade;
+                        return GeneralAutoCADClass.GetPVI(_pnt.Station, _prf).GradeOut - GeneralAutoCADClass.GetPVI(_pnt.Station, _prf).GradeIn;
                     }
                 }
                 catch
@@ -1736,8 +1726,7 @@ namespace QUATALIA.ProfileData
             {
                 try
                 {
-                    double _dist = _pnt.Station - _prepnt.Station;
-                    return _dist;
+                    return _pnt.Station - _prepnt.Station;
                 }
                 catch
                 {
