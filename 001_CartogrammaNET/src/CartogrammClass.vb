@@ -472,7 +472,7 @@ Friend Class CartogrammClass
         Dim csurface As Autodesk.Civil.DatabaseServices.Surface = GeneralClass.GetSurfaceByName(datalist(2), CivilDoc)
         ' Commas are turned into dots and Val reads a dot in any culture, so numbers written with
         ' either decimal mark read back as written.
-        Dim maxdistance As Double = Val(datalist(3).Replace(",", "."))
+        Dim sqsize As Double = Val(datalist(3).Replace(",", "."))
         Dim angleval As Double = Val(datalist(4).Replace(",", "."))
         Dim origin As New Point3d(Val(datalist(5).Replace(",", ".")), Val(datalist(6).Replace(",", ".")), 0)
         ' The stored integer converts straight to the enum. No range check is made here.
@@ -511,7 +511,7 @@ Friend Class CartogrammClass
         BoundaryID = Boundary.Id
         BaseSurface = bsurface
         CompareSurface = csurface
-        SquareSize = maxdistance
+        SquareSize = sqsize
         Angle = angleval
         OriginPoint = origin
         CalcMeth = method

@@ -152,11 +152,11 @@ Public Class CartogrammaDialog
 
     Private Sub Button_GetDirection_Click(sender As System.Object, e As System.EventArgs) Handles Button_GetDirection.Click
         Hide()
-        Dim point As String = GeneralClass.PickAngleFromDrawing(Core.Application.DocumentManager.MdiActiveDocument.Editor, Transaction)
-        If point <> "err" Then
+        Dim angletext As String = GeneralClass.PickAngleFromDrawing(Core.Application.DocumentManager.MdiActiveDocument.Editor, Transaction)
+        If angletext <> "err" Then
             ' The picked value arrives as radians, with "err" meaning no pick. For example, 0.5
             ' rad gives 28.6479, which is shown as "28.6".
-            Dim angle As Double = CDbl(point) * 180 / Math.PI
+            Dim angle As Double = CDbl(angletext) * 180 / Math.PI
             TB_Angle.Text = Format(angle, "0.0")
             ' OK parses TB_Angle again, so the saved angle is the text rounded to 0.1 degree, not
             ' this value.

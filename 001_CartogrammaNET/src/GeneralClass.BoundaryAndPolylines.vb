@@ -136,20 +136,20 @@ Partial Friend Class GeneralClass
     Friend Shared Function plinecomfromnet(_plinenet As Polyline, _acaddoc As AcadDocument, _tempsurf As Autodesk.Civil.DatabaseServices.TinVolumeSurface) As Acad3DPolyline
         Dim pointcoord As New List(Of Double)
         For i = 0 To _plinenet.NumberOfVertices - 1
-            Dim pointText As New List(Of Double)
+            Dim vertexcoords As New List(Of Double)
             Dim point As Point2d = _plinenet.GetPoint2dAt(i)
             Dim z As Double
             Try
                 z = _tempsurf.FindElevationAtXY(point.X, point.Y)
-                pointText.Add(point.X)
-                pointText.Add(point.Y)
-                pointText.Add(z)
+                vertexcoords.Add(point.X)
+                vertexcoords.Add(point.Y)
+                vertexcoords.Add(z)
             Catch ex As Exception
             End Try
 
-            ' A vertex off the surface leaves pointText short of three values.
-            If pointText.Count = 3 Then
-                pointcoord.AddRange(pointText.ToArray)
+            ' A vertex off the surface leaves vertexcoords short of three values.
+            If vertexcoords.Count = 3 Then
+                pointcoord.AddRange(vertexcoords.ToArray)
             End If
         Next
 

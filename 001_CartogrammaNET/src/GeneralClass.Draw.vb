@@ -147,8 +147,8 @@ Partial Class GeneralClass
                     textobject.TextString = Format(VolumeValue, Settings.VolumeText.TextPrecions)
                 End If
                 ' A null id leaves the text on the database's current style.
-                Dim FG_ID As ObjectId = GetTextStyleIDByName(trans, Settings.VolumeText.TextStyle)
-                If FG_ID <> Nothing Then textobject.TextStyleId = FG_ID
+                Dim Volume_ID As ObjectId = GetTextStyleIDByName(trans, Settings.VolumeText.TextStyle)
+                If Volume_ID <> Nothing Then textobject.TextStyleId = Volume_ID
                 AppendEntity(textobject, btr, trans, 7, 0)
                 XDataClass.WriteCartIDToEntity(textobject, Cart.ID, 0, trans, btr)
                 HL.Inner_Text = textobject.Id
@@ -212,9 +212,7 @@ Partial Class GeneralClass
 
                     For Each ID As ObjectId In BTR_Blck
                         If CType(trans.GetObject(ID, OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.Entity).GetType.ToString.ToLower = "autodesk.autocad.databaseservices.attributedefinition" Then
-                            Dim attributeid As ObjectId = ID
-
-                            Dim p As AttributeDefinition = trans.GetObject(attributeid, OpenMode.ForRead)
+                            Dim p As AttributeDefinition = trans.GetObject(ID, OpenMode.ForRead)
                             Dim attrib As New AttributeReference
 
                             ' Constant attributes get no reference. Only the tags EG, FG and DELTA
@@ -378,28 +376,28 @@ Partial Class GeneralClass
         If textstyleid <> Nothing Then PTable.Cells(0, 1).TextStyleId = textstyleid
         If textstyleid <> Nothing Then PTable.Cells(1, 1).TextStyleId = textstyleid
 
-        Dim FillValue As Integer
+        Dim ColumnIndex As Integer
         ' When A exceeds π, the first sorted entry goes to the last data column and the order runs
         ' backwards. Totals are the same either way.
         If A > PI Then
-            FillValue = Cart.Table.Count - 1
+            ColumnIndex = Cart.Table.Count - 1
             For Each row As VolumeTableClass In Cart.Table
-                PTable.Cells(0, FillValue + 2).TextString = Format(row.FillVol, Settings.VolumeText.TextPrecions)
-                PTable.Cells(1, FillValue + 2).TextString = Format(row.CutVol, Settings.VolumeText.TextPrecions)
-                If textstyleid <> Nothing Then PTable.Cells(0, FillValue + 2).TextStyleId = textstyleid
-                If textstyleid <> Nothing Then PTable.Cells(1, FillValue + 2).TextStyleId = textstyleid
-                FillValue = FillValue - 1
+                PTable.Cells(0, ColumnIndex + 2).TextString = Format(row.FillVol, Settings.VolumeText.TextPrecions)
+                PTable.Cells(1, ColumnIndex + 2).TextString = Format(row.CutVol, Settings.VolumeText.TextPrecions)
+                If textstyleid <> Nothing Then PTable.Cells(0, ColumnIndex + 2).TextStyleId = textstyleid
+                If textstyleid <> Nothing Then PTable.Cells(1, ColumnIndex + 2).TextStyleId = textstyleid
+                ColumnIndex = ColumnIndex - 1
                 SummVolFill = SummVolFill + row.FillVol
                 SummVolCut = SummVolCut + row.CutVol
             Next
         Else
-            FillValue = 0
+            ColumnIndex = 0
             For Each row As VolumeTableClass In Cart.Table
-                PTable.Cells(0, FillValue + 2).TextString = Format(row.FillVol, Settings.VolumeText.TextPrecions)
-                PTable.Cells(1, FillValue + 2).TextString = Format(row.CutVol, Settings.VolumeText.TextPrecions)
-                If textstyleid <> Nothing Then PTable.Cells(0, FillValue + 2).TextStyleId = textstyleid
-                If textstyleid <> Nothing Then PTable.Cells(1, FillValue + 2).TextStyleId = textstyleid
-                FillValue = FillValue + 1
+                PTable.Cells(0, ColumnIndex + 2).TextString = Format(row.FillVol, Settings.VolumeText.TextPrecions)
+                PTable.Cells(1, ColumnIndex + 2).TextString = Format(row.CutVol, Settings.VolumeText.TextPrecions)
+                If textstyleid <> Nothing Then PTable.Cells(0, ColumnIndex + 2).TextStyleId = textstyleid
+                If textstyleid <> Nothing Then PTable.Cells(1, ColumnIndex + 2).TextStyleId = textstyleid
+                ColumnIndex = ColumnIndex + 1
                 SummVolFill = SummVolFill + row.FillVol
                 SummVolCut = SummVolCut + row.CutVol
             Next

@@ -197,32 +197,30 @@ Partial Friend Class GeneralClass
             Dim boundaryregion As New Region()
             Dim squareregion As New Region()
 
-            Dim objecscollection As New DBObjectCollection
-            Dim boundarycollection As New DBObjectCollection
-            Dim squarecollection As New DBObjectCollection
+            Dim boundarycurves As New DBObjectCollection
+            Dim squarecurves As New DBObjectCollection
+            Dim boundaryregions As New DBObjectCollection
 
-            Dim tempobjectscollection2 As New DBObjectCollection
+            Dim squareregions As New DBObjectCollection
 
 
-            objecscollection.Add(Boundary)
-            boundarycollection.Add(Square)
+            boundarycurves.Add(Boundary)
+            squarecurves.Add(Square)
 
-            ' The names are crossed: squarecollection holds the region of Boundary and
-            ' tempobjectscollection2 the region of Square.
-            squarecollection = Region.CreateFromCurves(objecscollection)
-            tempobjectscollection2 = Region.CreateFromCurves(boundarycollection)
+            boundaryregions = Region.CreateFromCurves(boundarycurves)
+            squareregions = Region.CreateFromCurves(squarecurves)
 
-            boundaryregion = squarecollection.Item(0)
-            squareregion = tempobjectscollection2.Item(0)
+            boundaryregion = boundaryregions.Item(0)
+            squareregion = squareregions.Item(0)
 
 
             If boundaryregion.Area > 0 Then
                 squareregion.BooleanOperation(BooleanOperationType.BoolSubtract, boundaryregion)
 
                 If squareregion.Area > 0 Then
-                    boundarycollection = New DBObjectCollection
-                    squareregion.Explode(boundarycollection)
-                    Cropped = ConvertRegionToPolyline(boundarycollection, btr, trans)
+                    squarecurves = New DBObjectCollection
+                    squareregion.Explode(squarecurves)
+                    Cropped = ConvertRegionToPolyline(squarecurves, btr, trans)
                 End If
             End If
         Catch ex As Exception

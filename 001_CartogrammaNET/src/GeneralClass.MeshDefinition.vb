@@ -442,9 +442,9 @@ Partial Friend Class GeneralClass
         ' Only the MinSquare method has the extra square volume surface, so only it needs deleting
         ' here.
         If Cart.CalcMeth = CalculationMethodEnum.MinSquare Then
-            Dim useratio_surf_name As String = Cart.SquareVolumeSurface.StyleName
+            Dim squarestylename As String = Cart.SquareVolumeSurface.StyleName
             Cart.SquareVolumeSurface.Delete()
-            DeleteSurfStyle(useratio_surf_name)
+            DeleteSurfStyle(squarestylename)
         End If
 
         If Cart.WithOutBoundary = False Then

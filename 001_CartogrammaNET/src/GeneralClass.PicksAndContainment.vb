@@ -307,7 +307,7 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
     End Function
     Friend Shared Function IsPLineInsideBoundary(ByVal Boundary As Polyline, ByVal PLine As Polyline, ByRef btr As Object, ByRef trans As Object, Optional WholePLine As Boolean = False, Optional atleastone As Boolean = False) As Boolean
 
-        Dim PtNotInside As Integer = 0
+        Dim PtInside As Integer = 0
         Dim pt, pttemp1, pttemp2 As Point3d
 
         ' With atleastone set, a single vertex inside is enough to return True.
@@ -319,22 +319,21 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
             Next
         End If
 
-        ' PtNotInside counts the vertices that lie inside the boundary.
         For i = 0 To PLine.NumberOfVertices - 1
             If IsPointInsideBoundary(Boundary, PLine.GetPoint3dAt(i), btr, trans) Then
-                PtNotInside += 1
+                PtInside += 1
             End If
         Next
         If WholePLine Then
             ' WholePLine requires every vertex to be inside.
-            If PtNotInside < PLine.NumberOfVertices Then
+            If PtInside < PLine.NumberOfVertices Then
                 Return False
             Else
                 Return True
             End If
         Else
             'Amikor egy oldal ragad egy X-be (minta)
-            If PtNotInside = 0 Then
+            If PtInside = 0 Then
                 For i = 0 To PLine.NumberOfVertices - 2
 
                     pttemp1 = PLine.GetPoint3dAt(i)
@@ -354,7 +353,7 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
     End Function
     Friend Shared Function IsPLineInsideBoundary2(Cart As CartogrammClass, ByVal PLine As Polyline, ByRef btr As Object, ByRef trans As Object, Optional WholePLine As Boolean = False) As Boolean
 
-        Dim PtNotInside As Integer
+        Dim PtInside As Integer
         Dim pt, pttemp1, pttemp2 As Point3d
 
         ' A vertex counts when both surfaces return an elevation there. FindElevationAtXY throws
@@ -363,20 +362,20 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
             Try
                 Cart.BaseSurface.FindElevationAtXY(PLine.GetPoint2dAt(i).X, PLine.GetPoint2dAt(i).Y)
                 Cart.CompareSurface.FindElevationAtXY(PLine.GetPoint2dAt(i).X, PLine.GetPoint2dAt(i).Y)
-                PtNotInside += 1
+                PtInside += 1
             Catch ex As Exception
 
             End Try
         Next
         If WholePLine Then
-            If PtNotInside = PLine.NumberOfVertices Then               'LESZÜRI A TELJES PLINEOT CSAK HA EGYENLÓ AZ ÖSSZES
+            If PtInside = PLine.NumberOfVertices Then               'LESZÜRI A TELJES PLINEOT CSAK HA EGYENLÓ AZ ÖSSZES
                 Return True
             Else
                 Return False
             End If
         Else
             ' Without WholePLine, one vertex covered by both surfaces is enough.
-            If PtNotInside > 0 Then
+            If PtInside > 0 Then
                 Return True                 'ILLETVE LESZÜRI ALKOTÓPONT, ELÉG HA EGY PONT IS BELÜL VAN
             Else
                 Return False
@@ -386,20 +385,20 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
     End Function
     Friend Shared Function IsPLineInsideBoundary4(ByVal Boundary As Polyline, ByVal PLine As Polyline, ByRef btr As Object, ByRef trans As Object) As Boolean
 
-        Dim PtNotInside As Integer = 0
+        Dim PtInside As Integer = 0
         Dim pt1, pt2, pt As Point3d
         For i = 0 To PLine.NumberOfVertices - 1
             pt = PLine.GetPoint3dAt(i)
             ' Vertices lying on the boundary within 0.0001 are not counted as inside.
             If Not IsPointOnPolyline(Boundary, pt, 0.0001) Then
                 If IsPointInsideBoundary(Boundary, pt, btr, trans) Then
-                    PtNotInside += 1
+                    PtInside += 1
                 End If
             End If
         Next
 
         'Amikor egy oldal ragad egy X-be (minta)
-        If PtNotInside = 0 Then        '=> Ha egyetlen SARKA sem ér bele a Boundary-ba!!
+        If PtInside = 0 Then        '=> Ha egyetlen SARKA sem ér bele a Boundary-ba!!
 
             ' If no corner is strictly inside, the midpoint of every edge, including the closing
             ' one, is tested. This catches a cell whose corners sit on or outside the outline
@@ -419,13 +418,13 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
                 If Not IsPointOnPolyline(Boundary, pt, 0.0001) Then
 
                     If IsPointInsideBoundary(Boundary, pt, btr, trans) Then
-                        PtNotInside += 1
+                        PtInside += 1
                     End If
                 End If
             Next
         End If
 
-        If PtNotInside = 0 Then
+        If PtInside = 0 Then
             Return False
         Else
             Return True

@@ -47,14 +47,14 @@ Partial Friend Class GeneralClass
         ' only in the loop below.
         Dim intdPoints As New Point3dCollection
         Dim splitterIntPoints As New Point3dCollection
-        Dim lat As IntPtr
-        Dim lon As IntPtr
+        Dim thisgsmarker As IntPtr
+        Dim othergsmarker As IntPtr
         For Each cel As CellClass In Cart.Cells
             'Lines
             For Each spl As Line In Cart.Splitters.Lines
                 Dim ln As New Line(spl.StartPoint, spl.EndPoint)
                 splitterIntPoints = New Point3dCollection
-                ln.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, lat, lon)
+                ln.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, thisgsmarker, othergsmarker)
                 If splitterIntPoints.Count > 0 Then
                     For Each pnt In splitterIntPoints
                         intdPoints.Add(CType(pnt, Point3d))
@@ -68,7 +68,7 @@ Partial Friend Class GeneralClass
                 ' The elevation is set to 0 before intersecting with the cell.
                 pl.Elevation = 0
                 splitterIntPoints = New Point3dCollection
-                pl.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, lat, lon)
+                pl.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, thisgsmarker, othergsmarker)
                 If splitterIntPoints.Count > 0 Then
                     For Each pnt In splitterIntPoints
                         intdPoints.Add(CType(pnt, Point3d))
@@ -78,7 +78,7 @@ Partial Friend Class GeneralClass
             'Alignments
             For Each spl As Autodesk.Civil.DatabaseServices.Alignment In Cart.Splitters.Alignments
                 splitterIntPoints = New Point3dCollection
-                spl.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, lat, lon)
+                spl.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, thisgsmarker, othergsmarker)
                 If splitterIntPoints.Count > 0 Then
                     For Each pnt In splitterIntPoints
                         intdPoints.Add(CType(pnt, Point3d))
@@ -89,7 +89,7 @@ Partial Friend Class GeneralClass
             For Each spl As Autodesk.Civil.DatabaseServices.FeatureLine In Cart.Splitters.FeatureLines
                 Dim splitterLine = ConvertFeatureLineToPoltline(spl, trans, btr)
                 splitterIntPoints = New Point3dCollection
-                splitterLine.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, lat, lon)
+                splitterLine.IntersectWith(cel.Cell, Intersect.OnBothOperands, splitterIntPoints, thisgsmarker, othergsmarker)
                 If splitterIntPoints.Count > 0 Then
                     For Each pnt In splitterIntPoints
                         intdPoints.Add(CType(pnt, Point3d))

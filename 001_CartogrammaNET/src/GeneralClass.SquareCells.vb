@@ -231,11 +231,11 @@ laccdoc0:       For Each item In surfoids
         _datacreation = New AeccTinCreationData With {.BaseLayer = "0", .Layer = "0", .Name = _surfacename, .Style = _aeccdoc.SurfaceStyles.Item(0).Name}
         _tinsurface = _aeccdoc.Surfaces.AddTinSurface(_datacreation)
 
-        Dim copySpecial As Integer
+        Dim styleindex As Integer
         NewStyleName = Now.ToString
 ' Appends "_1" and restarts the scan until no existing style has the name.
-laccdoc2:       For copySpecial = 0 To _aeccdoc.SurfaceStyles.Count - 1
-            If _aeccdoc.SurfaceStyles.Item(copySpecial).Name = NewStyleName Then
+laccdoc2:       For styleindex = 0 To _aeccdoc.SurfaceStyles.Count - 1
+            If _aeccdoc.SurfaceStyles.Item(styleindex).Name = NewStyleName Then
                 NewStyleName += "_1"
                 GoTo laccdoc2
             End If
@@ -302,13 +302,13 @@ laccdoc2:       For copySpecial = 0 To _aeccdoc.SurfaceStyles.Count - 1
             _contourcursor = _cart.Contours(nn)
 
             _contourintersections = New Point3dCollection
-            Dim _snakeintersectionresult As New Point3dCollection
+            Dim _borderintersectionresult As New Point3dCollection
 
             ' Crossings are collected before the insert calls add border vertices, so only points
             ' where both operands meet are kept as crossings.
             For Each _pline In _cart.AllBorders
-                _snakeintersectionresult = GetIntersectionPointsPLinePLine(_contourcursor, _pline, Intersect.OnBothOperands)
-                For Each _pcopoi In _snakeintersectionresult
+                _borderintersectionresult = GetIntersectionPointsPLinePLine(_contourcursor, _pline, Intersect.OnBothOperands)
+                For Each _pcopoi In _borderintersectionresult
                     _contourintersections.Add(_pcopoi)
                 Next
             Next

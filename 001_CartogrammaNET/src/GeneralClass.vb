@@ -118,7 +118,7 @@ Partial Friend Class GeneralClass
         Dim _maxP As Point3d = _bndpoly.GeometricExtents.MaxPoint
         Dim _minP As Point3d = _bndpoly.GeometricExtents.MinPoint
 
-        Dim _x1min, _x2min, _x2max, _x1max As Long
+        Dim _xfrom, _xto, _yto, _yfrom As Long
         Dim _x As Long, _y As Long
         Dim _extremes As extremepointsclass
 
@@ -129,23 +129,23 @@ Partial Friend Class GeneralClass
         _extremes = New extremepointsclass
 
         'top
-        _x1min = Math.Abs(Math.Floor((_minP.X - _cart.OriginPoint.X) / _cart.SquareSize))
-        _x1max = Math.Abs(Math.Floor((_minP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
-        _x2min = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
-        _x2max = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
+        _xfrom = Math.Abs(Math.Floor((_minP.X - _cart.OriginPoint.X) / _cart.SquareSize))
+        _yfrom = Math.Abs(Math.Floor((_minP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
+        _xto = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
+        _yto = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
         If _cart.OriginPoint.X > _minP.X Then
-            _x1min = 0
-            _x2min = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
+            _xfrom = 0
+            _xto = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.Y > _minP.Y Then
-            _x1max = 0
-            _x2max = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
+            _yfrom = 0
+            _yto = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
         End If
         ' Skipped when the extents lie wholly left of or below the origin, since no +X,+Y cell can
         ' reach them.
         If _cart.OriginPoint.X <= _maxP.X And _cart.OriginPoint.Y <= _maxP.Y Then
-            For _y = _x1max To _x2max
-                For _x = _x1min To _x2min
+            For _y = _yfrom To _yto
+                For _x = _xfrom To _xto
                     ' Vertex 0 is the corner nearest the origin, then the outline goes away from
                     ' the origin along Y and across in X. Vertex 4 repeats vertex 0. The column
                     ' step below relies on vertices 0 and 3 sharing one edge.
@@ -162,26 +162,26 @@ Partial Friend Class GeneralClass
             Next
             ' Adds the index span, one less than the columns just laid in this block. The snake's
             ' vertical pass count is taken from this total.
-            _cell_addedx += (_x2min - _x1min)
-            _cell_addedy += (_x2max - _x1max)
+            _cell_addedx += (_xto - _xfrom)
+            _cell_addedy += (_yto - _yfrom)
         End If
 
         'left
-        _x1min = Math.Abs(Math.Floor((_cart.OriginPoint.X - _maxP.X) / _cart.SquareSize))
-        _x1max = Math.Abs(Math.Floor((_minP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
-        _x2min = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
-        _x2max = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
+        _xfrom = Math.Abs(Math.Floor((_cart.OriginPoint.X - _maxP.X) / _cart.SquareSize))
+        _yfrom = Math.Abs(Math.Floor((_minP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
+        _xto = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
+        _yto = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
         If _cart.OriginPoint.X < _maxP.X Then
-            _x1min = 0
-            _x2min = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
+            _xfrom = 0
+            _xto = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.Y > _minP.Y Then
-            _x1max = 0
-            _x2max = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
+            _yfrom = 0
+            _yto = Math.Abs(Math.Floor((_maxP.Y - _cart.OriginPoint.Y) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.X >= _minP.X And _cart.OriginPoint.Y <= _maxP.Y Then
-            For _y = _x1max To _x2max
-                For _x = _x1min To _x2min
+            For _y = _yfrom To _yto
+                For _x = _xfrom To _xto
                     Dim _cellpoly As New Polyline
                     _cellpoly.AddVertexAt(0, New Point2d(_cart.OriginPoint.X - _cart.SquareSize * _x, _cart.OriginPoint.Y + _cart.SquareSize * _y), 0.0, 0.0, 0.0)
                     _cellpoly.AddVertexAt(1, New Point2d(_cart.OriginPoint.X - _cart.SquareSize * _x, _cart.OriginPoint.Y + _cart.SquareSize + _cart.SquareSize * _y), 0.0, 0.0, 0.0)
@@ -193,26 +193,26 @@ Partial Friend Class GeneralClass
                     _cells.Add(New CellClass(_cellpoly, -1))
                 Next
             Next
-            _cell_addedx += (_x2min - _x1min)
-            _cell_addedy += (_x2max - _x1max)
+            _cell_addedx += (_xto - _xfrom)
+            _cell_addedy += (_yto - _yfrom)
         End If
 
         'bottom
-        _x1min = Math.Abs(Math.Floor((_cart.OriginPoint.X - _maxP.X) / _cart.SquareSize))
-        _x1max = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _maxP.Y) / _cart.SquareSize))
-        _x2min = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
-        _x2max = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
+        _xfrom = Math.Abs(Math.Floor((_cart.OriginPoint.X - _maxP.X) / _cart.SquareSize))
+        _yfrom = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _maxP.Y) / _cart.SquareSize))
+        _xto = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
+        _yto = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
         If _cart.OriginPoint.X < _maxP.X Then
-            _x1min = 0
-            _x2min = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
+            _xfrom = 0
+            _xto = Math.Abs(Math.Floor((_cart.OriginPoint.X - _minP.X) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.Y < _maxP.Y Then
-            _x1max = 0
-            _x2max = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
+            _yfrom = 0
+            _yto = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.X >= _minP.X And _cart.OriginPoint.Y >= _minP.Y Then
-            For _y = _x1max To _x2max
-                For _x = _x1min To _x2min
+            For _y = _yfrom To _yto
+                For _x = _xfrom To _xto
                     Dim _cellpoly As New Polyline
                     _cellpoly.AddVertexAt(0, New Point2d(_cart.OriginPoint.X - _cart.SquareSize * _x, _cart.OriginPoint.Y - _cart.SquareSize * _y), 0.0, 0.0, 0.0)
                     _cellpoly.AddVertexAt(1, New Point2d(_cart.OriginPoint.X - _cart.SquareSize * _x, _cart.OriginPoint.Y - _cart.SquareSize - _cart.SquareSize * _y), 0.0, 0.0, 0.0)
@@ -224,25 +224,25 @@ Partial Friend Class GeneralClass
                     _cells.Add(New CellClass(_cellpoly, -1))
                 Next
             Next
-            _cell_addedx += (_x2min - _x1min)
-            _cell_addedy += (_x2max - _x1max)
+            _cell_addedx += (_xto - _xfrom)
+            _cell_addedy += (_yto - _yfrom)
         End If
 
-        _x1min = Math.Abs(Math.Floor((_minP.X - _cart.OriginPoint.X) / _cart.SquareSize))
-        _x1max = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _maxP.Y) / _cart.SquareSize))
-        _x2min = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
-        _x2max = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
+        _xfrom = Math.Abs(Math.Floor((_minP.X - _cart.OriginPoint.X) / _cart.SquareSize))
+        _yfrom = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _maxP.Y) / _cart.SquareSize))
+        _xto = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
+        _yto = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
         If _cart.OriginPoint.X > _minP.X Then
-            _x1min = 0
-            _x2min = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
+            _xfrom = 0
+            _xto = Math.Abs(Math.Floor((_maxP.X - _cart.OriginPoint.X) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.Y < _maxP.Y Then
-            _x1max = 0
-            _x2max = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
+            _yfrom = 0
+            _yto = Math.Abs(Math.Floor((_cart.OriginPoint.Y - _minP.Y) / _cart.SquareSize))
         End If
         If _cart.OriginPoint.X <= _maxP.X And _cart.OriginPoint.Y >= _minP.Y Then
-            For _y = _x1max To _x2max
-                For _x = _x1min To _x2min
+            For _y = _yfrom To _yto
+                For _x = _xfrom To _xto
                     Dim _cellpoly As New Polyline
                     _cellpoly.AddVertexAt(0, New Point2d(_cart.OriginPoint.X + _cart.SquareSize * _x, _cart.OriginPoint.Y - _cart.SquareSize * _y), 0.0, 0.0, 0.0)
                     _cellpoly.AddVertexAt(1, New Point2d(_cart.OriginPoint.X + _cart.SquareSize * _x, _cart.OriginPoint.Y - _cart.SquareSize - _cart.SquareSize * _y), 0.0, 0.0, 0.0)
@@ -254,8 +254,8 @@ Partial Friend Class GeneralClass
                     _cells.Add(New CellClass(_cellpoly, -1))
                 Next
             Next
-            _cell_addedx += (_x2min - _x1min)
-            _cell_addedy += (_x2max - _x1max)
+            _cell_addedx += (_xto - _xfrom)
+            _cell_addedy += (_yto - _yfrom)
         End If
 
         Dim _p1, _p2 As Point2d
@@ -280,14 +280,14 @@ Partial Friend Class GeneralClass
 
         Dim _pt1, _pt2 As Point2d
         'snake cut
-        Dim _xapple As Integer = 1
-        Dim _yapple As Integer = 1
+        Dim _xdirection As Integer = 1
+        Dim _ydirection As Integer = 1
         _cart.SnakePolyline = New Polyline
         'x 
         For z = 0 To _cell_addedx
-            ' Vertical passes alternate direction, up when _xapple is positive and down otherwise.
+            ' Vertical passes alternate direction, up when _xdirection is positive and down otherwise.
             ' Consecutive passes thus join into a serpentine one square apart, starting at min_x.
-            If _xapple > 0 Then
+            If _xdirection > 0 Then
                 _pt1 = New Point2d(_extremes.min_x + _cart.SquareSize * z, _extremes.min_y)
                 _pt2 = New Point2d(_extremes.min_x + _cart.SquareSize * z, _extremes.max_y)
             Else
@@ -296,14 +296,14 @@ Partial Friend Class GeneralClass
             End If
             _cart.SnakePolyline.AddVertexAt(_cart.SnakePolyline.NumberOfVertices, _pt1, 0.0, 0.0, 0.0)
             _cart.SnakePolyline.AddVertexAt(_cart.SnakePolyline.NumberOfVertices, _pt2, 0.0, 0.0, 0.0)
-            _xapple = _xapple * -1
+            _xdirection = _xdirection * -1
         Next
         ' An Integer in a Boolean test is True when nonzero, so this runs only for odd
-        ' _cell_addedx. Either way _xapple leaves this block at -1 and the number of vertical
-        ' passes is odd. With _cell_addedx 3 the loop makes 4 passes and returns _xapple to 1, and
+        ' _cell_addedx. Either way _xdirection leaves this block at -1 and the number of vertical
+        ' passes is odd. With _cell_addedx 3 the loop makes 4 passes and returns _xdirection to 1, and
         ' this adds a fifth at min_x + 4 * SquareSize.
         If _cell_addedx Mod 2 Then
-            If _xapple > 0 Then
+            If _xdirection > 0 Then
                 _pt1 = New Point2d(_extremes.min_x + _cart.SquareSize * (_cell_addedx + 1), _extremes.min_y)
                 _pt2 = New Point2d(_extremes.min_x + _cart.SquareSize * (_cell_addedx + 1), _extremes.max_y)
             Else
@@ -312,24 +312,24 @@ Partial Friend Class GeneralClass
             End If
             _cart.SnakePolyline.AddVertexAt(_cart.SnakePolyline.NumberOfVertices, _pt1, 0.0, 0.0, 0.0)
             _cart.SnakePolyline.AddVertexAt(_cart.SnakePolyline.NumberOfVertices, _pt2, 0.0, 0.0, 0.0)
-            _xapple = _xapple * -1
+            _xdirection = _xdirection * -1
         End If
 
-        ' _xapple is always -1 here. So the horizontal passes step down one square each from
+        ' _xdirection is always -1 here. So the horizontal passes step down one square each from
         ' max_y, _cell_addedy + 1 of them, alternating direction.
-        _yapple = _xapple
+        _ydirection = _xdirection
         'y
         For z = 0 To _cell_addedy
-            If _yapple > 0 Then
-                _pt1 = New Point2d(_extremes.max_x, _extremes.max_y + (_cart.SquareSize * z * _xapple))
-                _pt2 = New Point2d(_extremes.min_x, _extremes.max_y + (_cart.SquareSize * z * _xapple))
+            If _ydirection > 0 Then
+                _pt1 = New Point2d(_extremes.max_x, _extremes.max_y + (_cart.SquareSize * z * _xdirection))
+                _pt2 = New Point2d(_extremes.min_x, _extremes.max_y + (_cart.SquareSize * z * _xdirection))
             Else
-                _pt1 = New Point2d(_extremes.min_x, _extremes.max_y + (_cart.SquareSize * z * _xapple))
-                _pt2 = New Point2d(_extremes.max_x, _extremes.max_y + (_cart.SquareSize * z * _xapple))
+                _pt1 = New Point2d(_extremes.min_x, _extremes.max_y + (_cart.SquareSize * z * _xdirection))
+                _pt2 = New Point2d(_extremes.max_x, _extremes.max_y + (_cart.SquareSize * z * _xdirection))
             End If
             _cart.SnakePolyline.AddVertexAt(_cart.SnakePolyline.NumberOfVertices, _pt1, 0.0, 0.0, 0.0)
             _cart.SnakePolyline.AddVertexAt(_cart.SnakePolyline.NumberOfVertices, _pt2, 0.0, 0.0, 0.0)
-            _yapple = _yapple * -1
+            _ydirection = _ydirection * -1
         Next
 
         _cart.SnakePolyline.Closed = False

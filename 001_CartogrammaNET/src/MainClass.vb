@@ -63,36 +63,36 @@ Public Class MainClass
                 Dim BTR As BlockTableRecord = TR.GetObject(db.CurrentSpaceId, OpenMode.ForWrite)
 
                 ' Открываем диалог создания каты
-                Dim WTF As New CartogrammaDialog
+                Dim CartDialog As New CartogrammaDialog
                 ' The language object is rebuilt with the dialog before the dialog is shown.
-                CurrentLanguage = New LanguageClass(WTF, Nothing, Nothing)
+                CurrentLanguage = New LanguageClass(CartDialog, Nothing, Nothing)
 
-                WTF.Transaction = TR
-                WTF.BTR = BTR
+                CartDialog.Transaction = TR
+                CartDialog.BTR = BTR
 
-                WTF.CivilDoc = CivilDoc
+                CartDialog.CivilDoc = CivilDoc
 
-                WTF.Cartogramm = NewCart
+                CartDialog.Cartogramm = NewCart
 
-                WTF.TB_HatchCut_Name.Text = NameHatchDefault
-                WTF.TB_HatchFill_Name.Text = NameHatchDefault
+                CartDialog.TB_HatchCut_Name.Text = NameHatchDefault
+                CartDialog.TB_HatchFill_Name.Text = NameHatchDefault
 
-                WTF.DB = db
+                CartDialog.DB = db
 
                 'Full list of surfaces in the drawing
-                GetAllSurfaces(TR, CivilDoc, WTF.CB_SurfaceEG)
-                GetAllSurfaces(TR, CivilDoc, WTF.CB_SurfaceFG)
+                GetAllSurfaces(TR, CivilDoc, CartDialog.CB_SurfaceEG)
+                GetAllSurfaces(TR, CivilDoc, CartDialog.CB_SurfaceFG)
 
                 ' Both lists are filled by the same call with the same arguments, so an empty
                 ' first list means there are no surfaces for either one.
-                If WTF.CB_SurfaceEG.Items.Count = 0 Then
+                If CartDialog.CB_SurfaceEG.Items.Count = 0 Then
                     MsgBox(CurrentLanguage.Messages.NoSurfaces, vbOKOnly + vbExclamation, CurrentLanguage.AppName)
                     ' Exiting here disposes the transaction uncommitted, which aborts it. The base
                     ' objects committed in the first transaction stay.
                     Exit Sub
                 End If
 
-                If WTF.ShowDialog = DialogResult.OK Then
+                If CartDialog.ShowDialog = DialogResult.OK Then
 
                     ' The dialog is shown modeless so the mesh can be built while the status is
                     ' displayed.
@@ -376,65 +376,65 @@ Public Class MainClass
                             ' an ID.
                             If R.ID <> "" Then
 
-                                Dim WTF As New CartogrammaDialog()
+                                Dim CartDialog As New CartogrammaDialog()
 
                                 'Get current language
-                                CurrentLanguage = New LanguageClass(WTF, Nothing, Nothing)
+                                CurrentLanguage = New LanguageClass(CartDialog, Nothing, Nothing)
 
-                                WTF.Transaction = TR
-                                WTF.BTR = BTR
+                                CartDialog.Transaction = TR
+                                CartDialog.BTR = BTR
 
-                                WTF.CivilDoc = civdoc
+                                CartDialog.CivilDoc = civdoc
 
-                                WTF.Cartogramm = R
+                                CartDialog.Cartogramm = R
 
-                                WTF.DB = acDB
+                                CartDialog.DB = acDB
 
-                                GetAllSurfaces(TR, civdoc, WTF.CB_SurfaceEG)
-                                GetAllSurfaces(TR, civdoc, WTF.CB_SurfaceFG)
+                                GetAllSurfaces(TR, civdoc, CartDialog.CB_SurfaceEG)
+                                GetAllSurfaces(TR, civdoc, CartDialog.CB_SurfaceFG)
 
-                                If WTF.CB_SurfaceEG.Items.Count = 0 Then
+                                If CartDialog.CB_SurfaceEG.Items.Count = 0 Then
                                     MsgBox(CurrentLanguage.Messages.NoSurfaces, vbOKOnly + vbExclamation, CurrentLanguage.AppName)
                                     Exit Sub
                                 End If
 
                                 ' Surfaces are selected by name, so the names read from the record
                                 ' must match the entries GetAllSurfaces put in the lists.
-                                WTF.CB_SurfaceEG.SelectedItem = R.BaseSurface.Name
-                                WTF.CB_SurfaceFG.SelectedItem = R.CompareSurface.Name
+                                CartDialog.CB_SurfaceEG.SelectedItem = R.BaseSurface.Name
+                                CartDialog.CB_SurfaceFG.SelectedItem = R.CompareSurface.Name
 
                                 ' The angle is kept in radians and shown in degrees. For example,
                                 ' 0.5236 rad shows as about 30.
-                                WTF.TB_Angle.Text = CStr(R.Angle * 180 / Math.PI)
-                                WTF.TB_SquareSize.Text = CStr(R.SquareSize)
+                                CartDialog.TB_Angle.Text = CStr(R.Angle * 180 / Math.PI)
+                                CartDialog.TB_SquareSize.Text = CStr(R.SquareSize)
                                 ' CalcMeth is used directly as the list index, so the order of the
                                 ' dialog's items must match its stored values.
-                                WTF.CB_CalcMeth.SelectedIndex = R.CalcMeth
-                                WTF.Label_BoundaryNotSelected.Text = CurrentLanguage.Messages.Selected
+                                CartDialog.CB_CalcMeth.SelectedIndex = R.CalcMeth
+                                CartDialog.Label_BoundaryNotSelected.Text = CurrentLanguage.Messages.Selected
                                 Dim PointGlobal As Point3d = R.OriginPoint
                                 ' OriginPoint is kept in world coordinates and shown in the
                                 ' current UCS. With a UCS shifted by (100, 0, 0), a world point
                                 ' (150, 20, 0) shows as (50.00, 20.00).
                                 Dim Pointed = PointGlobal.TransformBy(cEd.CurrentUserCoordinateSystem.Inverse)
 
-                                WTF.Label_StartPointNotSelected.Text = "(" & Format(Pointed.X, "0.00") & ", " & Format(Pointed.Y, "0.00") & ")"
+                                CartDialog.Label_StartPointNotSelected.Text = "(" & Format(Pointed.X, "0.00") & ", " & Format(Pointed.Y, "0.00") & ")"
 
-                                WTF.TB_HatchFill_Name.Text = R.HatchFill.Name
-                                WTF.TB_HatchCut_Name.Text = R.HatchCut.Name
-                                WTF.Label_HatchFill_Color.BackColor = System.Drawing.Color.FromArgb(R.HatchFill.Color_R, R.HatchFill.Color_G, R.HatchFill.Color_B)
-                                WTF.Label_HatchCut_Color.BackColor = System.Drawing.Color.FromArgb(R.HatchCut.Color_R, R.HatchCut.Color_G, R.HatchCut.Color_B)
+                                CartDialog.TB_HatchFill_Name.Text = R.HatchFill.Name
+                                CartDialog.TB_HatchCut_Name.Text = R.HatchCut.Name
+                                CartDialog.Label_HatchFill_Color.BackColor = System.Drawing.Color.FromArgb(R.HatchFill.Color_R, R.HatchFill.Color_G, R.HatchFill.Color_B)
+                                CartDialog.Label_HatchCut_Color.BackColor = System.Drawing.Color.FromArgb(R.HatchCut.Color_R, R.HatchCut.Color_G, R.HatchCut.Color_B)
 
-                                WTF.ChB_HatchCut.Checked = R.HatchCut.Enabled
-                                WTF.ChB_HatchFill.Checked = R.HatchFill.Enabled
-                                WTF.ChB_BoundaryPointsTable.Checked = R.BorderPointsTable
-                                WTF.chb_autoupdate.Checked = R.AutoUpdate
+                                CartDialog.ChB_HatchCut.Checked = R.HatchCut.Enabled
+                                CartDialog.ChB_HatchFill.Checked = R.HatchFill.Enabled
+                                CartDialog.ChB_BoundaryPointsTable.Checked = R.BorderPointsTable
+                                CartDialog.chb_autoupdate.Checked = R.AutoUpdate
 
 
-                                If WTF.ShowDialog = DialogResult.OK Then
+                                If CartDialog.ShowDialog = DialogResult.OK Then
 
                                     ' The dialog's Cartogramm replaces R, so everything after this
                                     ' uses the edited settings.
-                                    R = WTF.Cartogramm
+                                    R = CartDialog.Cartogramm
 
                                     'Create name for a new style
                                     NewStyleName = Now.Day.ToString & Month(Now).ToString & Year(Now).ToString & Hour(Now).ToString & Minute(Now).ToString & Second(Now).ToString

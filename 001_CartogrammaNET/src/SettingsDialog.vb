@@ -125,7 +125,7 @@ Public Class SettingsDialog
     ''' <summary>
     ''' True only for values strictly above zero. Zero, negatives and unparsable text give False.
     ''' </summary>
-    Private Function CheckNegative(ByVal value As String) As Boolean
+    Private Function CheckPositive(ByVal value As String) As Boolean
         Try
             If CDbl(value) > 0 Then
                 Return True
@@ -217,7 +217,7 @@ Public Class SettingsDialog
         If Not CheckDouble(sender.Text) Then
             MsgBox(CurrentLanguage.Messages.ValueNotDouble, MsgBoxStyle.Critical, CurrentLanguage.AppName)
             sender.Focus()
-        ElseIf Not CheckNegative(sender.Text) Then
+        ElseIf Not CheckPositive(sender.Text) Then
             MsgBox(CurrentLanguage.Messages.ValueMustBePositive, MsgBoxStyle.Critical, CurrentLanguage.AppName)
             sender.Focus()
         End If

@@ -45,68 +45,68 @@ Public Class StatusDialog
     End Sub
 
     Friend Sub SetAddStep1(ByVal _addvalue As Integer)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value1 += _addvalue
         ' The Double result is rounded into an Integer width, e.g. 334 * 50 / 100 = 167 pixels; a
         ' maximum of zero makes that conversion overflow.
-        _toremove = Panel1.Width * Value1 / Max1
+        _barwidth = Panel1.Width * Value1 / Max1
         GR1 = Panel1.CreateGraphics()
         ' The fill is drawn straight onto the panel and not kept, so a repaint of the panel clears
         ' it until the next call.
-        GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel1.Height)))
+        GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel1.Height)))
         Panel1.Update()
     End Sub
 
     Friend Sub SetAddStep2(ByVal _addvalue As Integer)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value2 += _addvalue
-        _toremove = Panel2.Width * Value2 / Max2
+        _barwidth = Panel2.Width * Value2 / Max2
         GR2 = Panel2.CreateGraphics()
-        GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel2.Height)))
+        GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel2.Height)))
     End Sub
 
     Friend Sub SetAddStep3(ByVal _addvalue As Integer)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value3 += _addvalue
-        _toremove = Panel3.Width * Value3 / Max3
+        _barwidth = Panel3.Width * Value3 / Max3
         GR3 = Panel3.CreateGraphics()
-        GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel3.Height)))
+        GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel3.Height)))
     End Sub
 
     Friend Sub SetStep1()
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value1 += 1
-        _toremove = Panel1.Width * Value1 / Max1
+        _barwidth = Panel1.Width * Value1 / Max1
         GR1 = Panel1.CreateGraphics()
-        GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel1.Height)))
+        GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel1.Height)))
     End Sub
 
     Friend Sub SetStep2()
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value2 += 1
-        _toremove = Panel2.Width * Value2 / Max2
+        _barwidth = Panel2.Width * Value2 / Max2
         GR2 = Panel2.CreateGraphics()
-        GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel2.Height)))
+        GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel2.Height)))
     End Sub
 
     Friend Sub SetStep3(Optional _brush As Integer = -1)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value3 += 1
-        _toremove = Panel3.Width * Value3 / Max3
+        _barwidth = Panel3.Width * Value3 / Max3
         GR3 = Panel3.CreateGraphics()
         ' Only 1 selects red; any other value, including the default, paints blue over the whole
         ' bar.
         Select Case _brush
             Case 1
-                GR3.FillRectangle(Brushes.Red, New Rectangle(New Point(0, 0), New Size(_toremove, Panel3.Height)))
+                GR3.FillRectangle(Brushes.Red, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel3.Height)))
             Case Else
-                GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel3.Height)))
+                GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel3.Height)))
         End Select
     End Sub
 
@@ -116,32 +116,32 @@ Public Class StatusDialog
     ''' advances through ByRef.
     ''' </summary>
     Friend Sub SetLoop1Value(ByRef _loopvalue, _loopmax, Optional _loopcost = 10)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value1 += _loopcost / _loopmax
-        _toremove = Panel1.Width * Value1 / Max1
+        _barwidth = Panel1.Width * Value1 / Max1
         GR1 = Panel1.CreateGraphics()
-        GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel1.Height)))
+        GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel1.Height)))
         _loopvalue += 1
     End Sub
 
     Friend Sub SetLoop2Value(ByRef _loopvalue, _loopmax, Optional _loopcost = 10)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value2 += _loopcost / _loopmax
-        _toremove = Panel2.Width * Value2 / Max2
+        _barwidth = Panel2.Width * Value2 / Max2
         GR2 = Panel2.CreateGraphics()
-        GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel2.Height)))
+        GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel2.Height)))
         _loopvalue += 1
     End Sub
 
     Friend Sub SetLoop3Value(ByRef _loopvalue, _loopmax, Optional _loopcost = 10)
-        Dim _toremove As Integer
+        Dim _barwidth As Integer
 
         Value3 += _loopcost / _loopmax
-        _toremove = Panel3.Width * Value3 / Max3
+        _barwidth = Panel3.Width * Value3 / Max3
         GR3 = Panel3.CreateGraphics()
-        GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_toremove, Panel3.Height)))
+        GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel3.Height)))
         _loopvalue += 1
     End Sub
 

@@ -169,19 +169,19 @@ Partial Friend Class GeneralClass
             Dim FilterType(0) As TypedValue
             Dim fil As SelectionFilter
             Dim ent As Entity
-            Dim LayerNamelist As List(Of String)
-            LayerNamelist = New List(Of String)
-            LayerNamelist.Add("HATCH")
-            LayerNamelist.Add("CIRCLE")
-            LayerNamelist.Add("INSERT")
-            LayerNamelist.Add("TEXT")
-            LayerNamelist.Add("LWPOLYLINE")
+            Dim EntityTypeList As List(Of String)
+            EntityTypeList = New List(Of String)
+            EntityTypeList.Add("HATCH")
+            EntityTypeList.Add("CIRCLE")
+            EntityTypeList.Add("INSERT")
+            EntityTypeList.Add("TEXT")
+            EntityTypeList.Add("LWPOLYLINE")
             ' Each entity type gets its own Try. If SelectAll finds nothing or one object fails,
             ' the remaining types are still processed.
-            For Each LayerName As String In LayerNamelist
+            For Each EntityType As String In EntityTypeList
                 Try
                     ' DXF group code 0 filters by entity type.
-                    FilterType(0) = New TypedValue(0, LayerName)
+                    FilterType(0) = New TypedValue(0, EntityType)
                     fil = New SelectionFilter(FilterType)
                     Dim selectionSet As SelectionSet = ED.SelectAll(fil).Value
                     For Each id As ObjectId In selectionSet.GetObjectIds
@@ -190,8 +190,8 @@ Partial Friend Class GeneralClass
                             ' Original boundaries may carry this cartogram's ID too, and they must
                             ' survive a redraw.
                             If XDataClass.IsEntityHasBNDRORGXData(ent, XDataKeyBndrOriginal, trans) = False Then
-                                For Each ContourID As String In XDataClass.GetEntityXDataValue(ent, trans)
-                                    If ContourID = Cart.ID Then ent.Erase(True)
+                                For Each CartID As String In XDataClass.GetEntityXDataValue(ent, trans)
+                                    If CartID = Cart.ID Then ent.Erase(True)
                                 Next
                             End If
                         Catch ex As Exception
@@ -211,8 +211,8 @@ Partial Friend Class GeneralClass
                 Dim selectionSet As SelectionSet = ED.SelectAll(fil).Value
                 For Each id As ObjectId In selectionSet.GetObjectIds
                     ent = trans.GetObject(id, OpenMode.ForWrite)
-                    For Each ContourID As String In XDataClass.GetEntityXDataValue(ent, trans)
-                        If ContourID = Cart.ID Then ent.Erase(True)
+                    For Each CartID As String In XDataClass.GetEntityXDataValue(ent, trans)
+                        If CartID = Cart.ID Then ent.Erase(True)
                     Next
                 Next
             Catch ex As Exception
@@ -224,8 +224,8 @@ Partial Friend Class GeneralClass
                 Dim selectionSet As SelectionSet = ED.SelectAll(fil).Value
                 For Each id As ObjectId In selectionSet.GetObjectIds
                     ent = trans.GetObject(id, OpenMode.ForWrite)
-                    For Each ContourID As String In XDataClass.GetEntityXDataValue(ent, trans)
-                        If ContourID = Cart.ID Then ent.Erase(True)
+                    For Each CartID As String In XDataClass.GetEntityXDataValue(ent, trans)
+                        If CartID = Cart.ID Then ent.Erase(True)
                     Next
                 Next
             Catch ex As Exception
@@ -260,12 +260,12 @@ Partial Friend Class GeneralClass
         Try
             Dim fil As SelectionFilter
             Dim ent As Entity
-            Dim LayerNamelist As List(Of String)
-            LayerNamelist = New List(Of String)
-            LayerNamelist.Add("LWPOLYLINE")
-            LayerNamelist.Add("3DPOLYLINE")
-            For Each LayerName As String In LayerNamelist
-                filtertype(0) = New TypedValue(0, LayerName)
+            Dim EntityTypeList As List(Of String)
+            EntityTypeList = New List(Of String)
+            EntityTypeList.Add("LWPOLYLINE")
+            EntityTypeList.Add("3DPOLYLINE")
+            For Each EntityType As String In EntityTypeList
+                filtertype(0) = New TypedValue(0, EntityType)
                 fil = New SelectionFilter(filtertype)
                 Dim selectionSet As SelectionSet = ED.SelectAll(fil).Value
                 For Each id As ObjectId In selectionSet.GetObjectIds
@@ -291,11 +291,11 @@ Partial Friend Class GeneralClass
         Try
             Dim fil As SelectionFilter
             Dim ent As Entity
-            Dim LayerNamelist As List(Of String)
-            LayerNamelist = New List(Of String)
-            LayerNamelist.Add("LWPOLYLINE")
-            For Each LayerName As String In LayerNamelist
-                filtertype(0) = New TypedValue(0, LayerName)
+            Dim EntityTypeList As List(Of String)
+            EntityTypeList = New List(Of String)
+            EntityTypeList.Add("LWPOLYLINE")
+            For Each EntityType As String In EntityTypeList
+                filtertype(0) = New TypedValue(0, EntityType)
                 fil = New SelectionFilter(filtertype)
                 Dim selectionSet As SelectionSet = ED.SelectAll(fil).Value
                 For Each id As ObjectId In selectionSet.GetObjectIds

@@ -408,7 +408,7 @@ AAssign:
     ''' drawing; the IDs of other carts stay.
     ''' </summary>
     Friend Shared Sub ClearXDataBoundary(_cartid As String, _trans As Transaction)
-        Dim Ent2Move As Entity
+        Dim Ent As Entity
         Dim selectionfilter As SelectionFilter
         Dim filtertype(0) As TypedValue
 
@@ -429,10 +429,10 @@ AAssign:
                 selectionfilter = New SelectionFilter(filtertype)
                 Dim res As PromptSelectionResult = ed.SelectAll(selectionfilter)
                 For Each obj As ObjectId In res.Value.GetObjectIds
-                    Ent2Move = CType(_trans.GetObject(obj, OpenMode.ForWrite), Entity)
-                    If Not Ent2Move.ExtensionDictionary.IsNull Then
-                        Dim curDict As DBDictionary = _trans.GetObject(Ent2Move.ExtensionDictionary, OpenMode.ForWrite)
-                        If curDict.Contains(XDataKeyBndrOriginal) Then DeleteCartIDFromBoundary(Ent2Move, _cartid, _trans, XDataKeyBndrOriginal)
+                    Ent = CType(_trans.GetObject(obj, OpenMode.ForWrite), Entity)
+                    If Not Ent.ExtensionDictionary.IsNull Then
+                        Dim curDict As DBDictionary = _trans.GetObject(Ent.ExtensionDictionary, OpenMode.ForWrite)
+                        If curDict.Contains(XDataKeyBndrOriginal) Then DeleteCartIDFromBoundary(Ent, _cartid, _trans, XDataKeyBndrOriginal)
                     End If
                 Next
             Catch ex As System.Exception
