@@ -85,7 +85,6 @@ Class BoundaryPLineJigClass
         End If
     End Sub
     Public Sub Append()
-        Dim pline = TryCast(Me.Entity, Entity)
     End Sub
 End Class
 

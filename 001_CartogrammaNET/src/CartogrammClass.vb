@@ -448,14 +448,11 @@ Friend Class CartogrammClass
     ''' and CalcMeth is written as its integer value.
     ''' </summary>
     Friend Function GetStringDataForNOD() As String
-        Dim x As String = ""
-        x = ID & "|" & BaseSurface.Name & "|" & CompareSurface.Name & "|" & SquareSize & _
+        Return ID & "|" & BaseSurface.Name & "|" & CompareSurface.Name & "|" & SquareSize & _
         "|" & Angle & "|" & OriginPoint.X & "|" & OriginPoint.Y & "|" & CalcMeth & "|" & _
         HatchCut.Enabled & "|" & HatchCut.Name & "|" & HatchCut.Color_R & "|" & HatchCut.Color_G & "|" & HatchCut.Color_B & "|" & _
         HatchFill.Enabled & "|" & HatchFill.Name & "|" & HatchFill.Color_R & "|" & HatchFill.Color_G & "|" & HatchFill.Color_B & "|" & _
         BorderPointsTable & "|" & AutoUpdate
-
-        GetStringDataForNOD = x
     End Function
 
     Friend Sub GetDataFromNOD(ByVal value As String, ByVal CivilDoc As CivilDocument, ByVal trans As Transaction)

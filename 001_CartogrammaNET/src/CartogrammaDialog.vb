@@ -331,7 +331,7 @@ Public Class CartogrammaDialog
             Dim SelectedHatch As String = PtrToStringAuto(HatchPtr)
 
             ' An empty result keeps the previous pattern name.
-            If SelectedHatch.ToString.Length > 0 Then
+            If SelectedHatch.Length > 0 Then
                 TB_HatchCut_Name.Text = SelectedHatch
             End If
         End If
@@ -345,7 +345,7 @@ Public Class CartogrammaDialog
         If acedHatchPalletteDialog(HatchName, True, HatchPtr) Then
             Dim SelectedHatch As String = PtrToStringAuto(HatchPtr)
 
-            If SelectedHatch.ToString.Length > 0 Then
+            If SelectedHatch.Length > 0 Then
                 TB_HatchFill_Name.Text = SelectedHatch
             End If
         End If

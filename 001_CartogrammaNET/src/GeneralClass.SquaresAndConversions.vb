@@ -279,7 +279,7 @@ a:
         Dim db As Database = HostApplicationServices.WorkingDatabase
         Dim tst As TextStyleTable = DirectCast(Trans.GetObject(db.TextStyleTableId, OpenMode.ForRead), TextStyleTable)
         Dim tsr As TextStyleTableRecord
-        For Each tsId As ObjectId In DirectCast(tst, SymbolTable)
+        For Each tsId As ObjectId In tst
             tsr = DirectCast(Trans.GetObject(tsId, OpenMode.ForRead), TextStyleTableRecord)
             If tsr.Name = "" Then GoTo m1
             CB.Items.Add(tsr.Name)
@@ -300,7 +300,7 @@ m1:
         Dim tst As TextStyleTable = DirectCast(Trans.GetObject(db.TextStyleTableId, OpenMode.ForRead), TextStyleTable)
         Dim tsr As TextStyleTableRecord
         Dim id As New Autodesk.AutoCAD.DatabaseServices.ObjectId
-        For Each tsId As ObjectId In DirectCast(tst, SymbolTable)
+        For Each tsId As ObjectId In tst
             tsr = DirectCast(Trans.GetObject(tsId, OpenMode.ForRead), TextStyleTableRecord)
             ' Whichever of the two names appears last in the table wins. If neither exists, a null
             ' ObjectId is returned.

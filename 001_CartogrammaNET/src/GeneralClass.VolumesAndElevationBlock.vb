@@ -221,8 +221,7 @@ Partial Class GeneralClass
     Friend Shared Function checkvolume(_square As Polyline, _surface As TinSurface) As Double
         Try
             Dim squarecentroid As Point3d = GetCentriod3d(_square)
-            Dim zval = _surface.FindElevationAtXY(squarecentroid.X, squarecentroid.Y)
-            Return zval
+            Return _surface.FindElevationAtXY(squarecentroid.X, squarecentroid.Y)
         Catch ex As Exception
             Return 0
         End Try

@@ -196,7 +196,7 @@ AAssign:
                     tv = cRbInNOD.Current
                     cart = New CartogrammClass
                     cart.GetDataFromNOD(tv.Value.ToString, CivilDoc, trans)
-                    If Not CType(cart.BoundaryOriginal, DBObject).IsNewObject Then
+                    If Not cart.BoundaryOriginal.IsNewObject Then
                         If Not cart.ID = CartID Then newNODItems.Add(tv)
                     End If
 
@@ -239,7 +239,6 @@ AAssign:
     ''' Contains first.
     ''' </summary>
     Friend Shared Function GetNODItems(ByRef trans As Transaction) As Xrecord
-        Dim xrecNODItem As Xrecord
         'open DBDictionary to write data
         Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
         Dim ed As Editor = doc.Editor
@@ -254,8 +253,7 @@ AAssign:
 
             Xrid = curDict.GetAt(XDataKey)
 
-            xrecNODItem = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord)
-            Return xrecNODItem
+            Return CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord)
         Else
             Return Nothing
         End If
