@@ -208,7 +208,7 @@ Partial Friend Class GeneralClass
     ''' </summary>
     Friend Shared Sub DeleteSurfStyle(_stylename As String)
         Dim aeccDoc As Autodesk.AECC.Interop.UiLand.AeccDocument
-        aeccDoc = CType(CType(Application.AcadApplication, AcadApplication).GetInterfaceObject("AeccXUiLand.AeccApplication.11.0"), Autodesk.AECC.Interop.UiLand.AeccApplication).ActiveDocument
+        aeccDoc = CType(CType(Application.AcadApplication, AcadApplication).GetInterfaceObject(c_AeccVersion), Autodesk.AECC.Interop.UiLand.AeccApplication).ActiveDocument
         For i = 0 To aeccDoc.SurfaceStyles.Count - 1
             If aeccDoc.SurfaceStyles(i).Name = _stylename Then
                 Try

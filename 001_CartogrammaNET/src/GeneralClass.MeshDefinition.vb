@@ -55,7 +55,7 @@ Partial Friend Class GeneralClass
         'Get cad application
         Dim acadapp As Autodesk.AutoCAD.Interop.AcadApplication = CType(Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication, Autodesk.AutoCAD.Interop.AcadApplication)
         Dim activeAcadDoc As Autodesk.AutoCAD.Interop.AcadDocument = acadapp.ActiveDocument
-        Dim apl As Autodesk.AECC.Interop.UiLand.AeccApplication = acadapp.GetInterfaceObject("AeccXUiLand.AeccApplication.11.0")
+        Dim apl As Autodesk.AECC.Interop.UiLand.AeccApplication = acadapp.GetInterfaceObject(c_AeccVersion)
         Dim land1 As Autodesk.AECC.Interop.UiLand.AeccDocument = apl.ActiveDocument
 
         Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor

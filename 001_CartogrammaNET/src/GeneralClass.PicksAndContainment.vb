@@ -19,7 +19,7 @@ Partial Friend Class GeneralClass
             Dim ACADDOC As AcMgd.AcadDocument = acadObject.ActiveDocument
             ' The ProgID is version-specific, so it binds only to the matching Civil 3D COM
             ' release.
-            CIVDOC = CType(acadObject.GetInterfaceObject("AeccXUiLand.AeccApplication.11.0"), AeccXUiLand.AeccApplication).ActiveDocument
+            CIVDOC = CType(acadObject.GetInterfaceObject(c_AeccVersion), AeccXUiLand.AeccApplication).ActiveDocument
 
             Dim vossurface As AeccXLandLib.AeccTinVolumeCreationData = New AeccXLandLib.AeccTinVolumeCreationData
 

@@ -13,8 +13,8 @@ Partial Friend Class GeneralClass
 
     Friend Shared Function CheckAppVersion(Optional ByVal _silent As Boolean = False) As Boolean
 
-        ' Only host version 21.0 passes; any other major or minor fails.
-        If (Application.Version.Major <> 21 Or Application.Version.Minor <> 0) Then
+        ' Only host version c_RVersion.c_RVersion2 (21.0) passes; any other major or minor fails.
+        If (Application.Version.Major <> c_RVersion Or Application.Version.Minor <> c_RVersion2) Then
             'prompt
             If Not _silent Then MsgBox(CurrentLanguage.Messages.AppInitError, MsgBoxStyle.Critical, CurrentLanguage.AppName)
             Return False

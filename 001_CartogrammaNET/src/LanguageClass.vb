@@ -142,7 +142,7 @@ Imports System.Xml.Serialization
                     D.CB_CalcMeth.Items.Add("Triangulation")
                     D.CB_CalcMeth.Items.Add("Square-sampling")
                     ' Must follow the adds. Index 0 on an empty list would throw.
-                    D.CB_CalcMeth.SelectedIndex = 0
+                    D.CB_CalcMeth.SelectedIndex = CalculationMethodEnum.Triangles
                     D.btn_settings.Text = "Settings"
                     D.btn_splitterlines.Text = "Splitter Lines"
                     ' Copies the button caption, so it must come after the caption is set. It
@@ -313,7 +313,7 @@ Imports System.Xml.Serialization
                     ' method.
                     D.CB_CalcMeth.Items.Add("Триангуляция")
                     D.CB_CalcMeth.Items.Add("Метод квадратов")
-                    D.CB_CalcMeth.SelectedIndex = 0
+                    D.CB_CalcMeth.SelectedIndex = CalculationMethodEnum.Triangles
                     D.btn_settings.Text = "Настройки"
                     D.btn_splitterlines.Text = "Линии разделения"
                     ' Same dependency as in English: it must follow the caption.
