@@ -90,7 +90,7 @@ namespace QUATALIA
             // (props3). Any other value skips the property check.
             switch (this.objecttype)
             {
-                case 0:
+                case (int)FormulaObjectEnum.Alignment:
                     {
                         foreach (QUATALIA.AlignmentData.AlignmentPropertyClass p in this.props1)
                         {
@@ -102,7 +102,7 @@ namespace QUATALIA
                         }
                         break;
                     }
-                case 1:
+                case (int)FormulaObjectEnum.Profile:
                     {
                         foreach (QUATALIA.ProfileData.ProfilePropertyClass p in this.props2)
                         {
@@ -114,7 +114,7 @@ namespace QUATALIA
                         }
                         break;
                     }
-                case 2:
+                case (int)FormulaObjectEnum.Corridor:
                     {
                         foreach (QUATALIA.CorridorData.CorridorPropertyClass p in this.props3)
                         {
@@ -284,22 +284,22 @@ namespace QUATALIA
                 string s = _s.Substring(1, _s.Length - 2);
                 switch (this.objecttype)
                 {
-                    case 0:
+                    case (int)FormulaObjectEnum.Alignment:
                         {
                             AlignmentData.AlignmentPropertyClass p = new AlignmentData.AlignmentPropertyClass(false, false);
                             switch (this.reporttype)
                             {
-                                case 0:
+                                case (int)AlignmentReportTypeEnum.ByElements:
                                     p = AlignmentData.AlignmentPropertiesClass.GetPropertyByName(s, AlignmentReportTypeEnum.ByElements);
                                     if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
-                                case 1:
+                                case (int)AlignmentReportTypeEnum.ByPoints:
                                     p = AlignmentData.AlignmentPropertiesClass.GetPropertyByName(s, AlignmentReportTypeEnum.ByPoints);
                                     if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
-                                case 2:
+                                case (int)AlignmentReportTypeEnum.ByPIs:
                                     p = AlignmentData.AlignmentPropertiesClass.GetPropertyByName(s, AlignmentReportTypeEnum.ByPIs);
                                     if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
@@ -307,17 +307,17 @@ namespace QUATALIA
                             }
                             break;
                         }
-                    case 1:
+                    case (int)FormulaObjectEnum.Profile:
                         {
                             ProfileData.ProfilePropertyClass p = new ProfileData.ProfilePropertyClass(false, false);
                             switch (this.reporttype)
                             {
-                                case 0:
+                                case (int)ProfileReportTypeEnum.ByElements:
                                     p = ProfileData.ProfilePropertiesClass.GetPropertyByName(s, ProfileReportTypeEnum.ByElements);
                                     if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
                                     return true;
-                                case 1:
+                                case (int)ProfileReportTypeEnum.ByPVIs:
                                     p = ProfileData.ProfilePropertiesClass.GetPropertyByName(s, ProfileReportTypeEnum.ByPVIs);
                                     if (p == null) return false;
                                     _item = new FormulaItemClass(FormulaItemEnum.Property, p.ID);
@@ -325,7 +325,7 @@ namespace QUATALIA
                             }
                             break;
                         }
-                    case 2:
+                    case (int)FormulaObjectEnum.Corridor:
                         {
                             CorridorData.CorridorStationsClass c = new CorridorData.CorridorStationsClass();
                             CorridorData.CorridorPropertyClass p = new CorridorData.CorridorPropertyClass(false, false);
@@ -540,13 +540,13 @@ namespace QUATALIA
         {
             switch (this.objecttype)
             {
-                case 0:
+                case (int)FormulaObjectEnum.Alignment:
                     loadalignmentprops();
                     break;
-                case 1:
+                case (int)FormulaObjectEnum.Profile:
                     loadprofileprops();
                     break;
-                case 2:
+                case (int)FormulaObjectEnum.Corridor:
                     loadcorridorprops();
                     break;
             }

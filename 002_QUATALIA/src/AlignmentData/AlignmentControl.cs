@@ -457,13 +457,13 @@ namespace QUATALIA.AlignmentData
 			}
 			switch (_xml.ReportType)
 			{
-				case 0:
+				case (int)AlignmentReportTypeEnum.ByElements:
 					cb_reporttype.SelectedIndex = 0;
 					break;
-				case 1:
+				case (int)AlignmentReportTypeEnum.ByPoints:
 					cb_reporttype.SelectedIndex = 1;
 					break;
-				case 2:
+				case (int)AlignmentReportTypeEnum.ByPIs:
 					cb_reporttype.SelectedIndex = 2;
 					break;
 				default:
@@ -480,7 +480,7 @@ namespace QUATALIA.AlignmentData
 			}
 			else { rb_stationauto.Checked = true; }
 
-			if (_xml.OutputType == 0)
+			if (_xml.OutputType == (int)OutputTypeEnum.ToExcel)
 			{
 				rb_outexcel.Checked = true;
 			}
@@ -492,7 +492,7 @@ namespace QUATALIA.AlignmentData
 				ap = AlignmentPropertiesClass.GetPropertyByID(item.PropertyID, (AlignmentReportTypeEnum)cb_reporttype.SelectedIndex);
 
 				addcolumn();
-				if (cb_reporttype.SelectedIndex == 1)//по точкам
+				if ((AlignmentReportTypeEnum)cb_reporttype.SelectedIndex == AlignmentReportTypeEnum.ByPoints)//по точкам
 				{
 					dgv_table.Rows[0].Cells[dgv_table.Columns.Count - 1].Value = item.Name;
 					dgv_table.Rows[1].Cells[dgv_table.Columns.Count - 1].Value = ap.Name;

@@ -77,7 +77,7 @@ namespace QUATALIA.ProfileData {
             }            
         }
         internal bool check() {
-            if (cb_reporttype.SelectedIndex == 0) {
+            if ((ProfileReportTypeEnum)cb_reporttype.SelectedIndex == ProfileReportTypeEnum.ByElements) {
                 reporttype = ProfileReportTypeEnum.ByElements;
             }
             else {
@@ -404,10 +404,10 @@ namespace QUATALIA.ProfileData {
                 cb_profile.SelectedItem = _restoredprofile.Name;
             }
             switch (_xml.ReportType) {
-                case 0:
+                case (int)ProfileReportTypeEnum.ByElements:
                     cb_reporttype.SelectedIndex = 0;
                     break;
-                case 1:
+                case (int)ProfileReportTypeEnum.ByPVIs:
                     cb_reporttype.SelectedIndex = 1;
                     break;
             }
@@ -423,7 +423,7 @@ namespace QUATALIA.ProfileData {
                 rb_stationauto.Checked = true;
             }
             // OutputType 0 means Excel; any other value means an AutoCAD table.
-            if (_xml.OutputType == 0) {
+            if (_xml.OutputType == (int)OutputTypeEnum.ToExcel) {
                 rb_outexcel.Checked = true;
             }
             else {
@@ -439,7 +439,7 @@ namespace QUATALIA.ProfileData {
                 // addcolumn builds the matching row layout.
                 _prop = ProfilePropertiesClass.GetPropertyByID(_col.PropertyID, (ProfileReportTypeEnum)cb_reporttype.SelectedIndex);
                 this.addcolumn();
-                if (cb_reporttype.SelectedIndex == 1) {
+                if ((ProfileReportTypeEnum)cb_reporttype.SelectedIndex == ProfileReportTypeEnum.ByPVIs) {
                     dgv_table.Rows[0].Cells[dgv_table.Columns.Count - 1].Value = _col.Name;
                     dgv_table.Rows[1].Cells[dgv_table.Columns.Count - 1].Value = _prop.Name;
                     if (_col.Profile2Handle != 0) {
@@ -575,12 +575,12 @@ namespace QUATALIA.ProfileData {
         /// only in point mode.
         /// </summary>
         private void cb_reporttype_SelectedIndexChanged(object sender, EventArgs e) {
-            switch (cb_reporttype.SelectedIndex) {
-                case 0:
+            switch ((ProfileReportTypeEnum)cb_reporttype.SelectedIndex) {
+                case ProfileReportTypeEnum.ByElements:
                     reporttype = ProfileReportTypeEnum.ByElements;
                     gb_profilepoints.Enabled = false;
                     break;
-                case 1:
+                case ProfileReportTypeEnum.ByPVIs:
                     reporttype = ProfileReportTypeEnum.ByPVIs;
                     gb_profilepoints.Enabled = true;
                     break;
