@@ -62,12 +62,12 @@ Class BoundaryPLineJigClass
             currentPoint = res.Value
             Return SamplerStatus.OK
         End If
-        Return SamplerStatus.OK
+        Return SamplerStatus.Cancel
     End Function
     Protected Overrides Function Update() As Boolean
         Dim poly As Polyline = TryCast(Entity, Polyline)
-        ' Only X and Y of the picked point are kept. This fails if no vertex exists.
-        poly.SetPointAt((poly.NumberOfVertices - 1), New Point2d(currentPoint.X, currentPoint.Y))
+        ' The picked point is converted to the polyline's plane. This fails if no vertex exists.
+        poly.SetPointAt((poly.NumberOfVertices - 1), currentPoint.Convert2d(_plane))
         Return True
     End Function
     ''' <summary>

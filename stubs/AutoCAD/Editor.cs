@@ -134,12 +134,13 @@ namespace Autodesk.AutoCAD.EditorInput
             return ids.Length == 0 ? new PromptSelectionResult(PromptStatus.Error, null) : new PromptSelectionResult(PromptStatus.OK, new SelectionSet(ids));
         }
 
-        // A jig is sampled once per answer line; Update runs when a value was acquired.
+        // A jig is sampled once per answer line; Update runs when a value was acquired. An empty answer stays None
+        // when the sampler cancels on it.
         public PromptResult Drag(Jig jig)
         {
             var prompts = new JigPrompts(this);
             var s = jig.DoSample(prompts);
-            if (s == SamplerStatus.Cancel) return new PromptResult(PromptStatus.Cancel, null);
+            if (s == SamplerStatus.Cancel) return new PromptResult(prompts.Status == PromptStatus.None ? PromptStatus.None : PromptStatus.Cancel, null);
             if (prompts.Status == PromptStatus.OK && s != SamplerStatus.NoChange) jig.DoUpdate();
             return new PromptResult(prompts.Status, prompts.Text);
         }
