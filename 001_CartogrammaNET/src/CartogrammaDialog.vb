@@ -116,12 +116,14 @@ Public Class CartogrammaDialog
                 Exit Do
 
             ElseIf s <> Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
+                Show()
                 Exit Sub
             End If
 
         Loop
 
         J.Append()
+        Show()
 
     End Sub
 
@@ -187,7 +189,7 @@ Public Class CartogrammaDialog
 
         Try
             Dim Angle As Double
-            If Not (Double.TryParse(TB_Angle.Text.Replace(",", "."), Angle)) Then
+            If Not (Double.TryParse(TB_Angle.Text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Angle)) Then
                 MsgBox(CurrentLanguage.Messages.AngleNotDouble, vbExclamation, CurrentLanguage.AppName)
                 Exit Sub
             Else
@@ -223,7 +225,7 @@ Public Class CartogrammaDialog
 
         Try
             Dim SquareSize As Double
-            If Not (Double.TryParse(TB_SquareSize.Text.Replace(",", "."), SquareSize)) Then
+            If Not (Double.TryParse(TB_SquareSize.Text.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, SquareSize)) Then
                 MsgBox(CurrentLanguage.Messages.SquareSizeNotDouble, vbExclamation, CurrentLanguage.AppName)
                 Exit Sub
             Else
@@ -398,11 +400,13 @@ Public Class CartogrammaDialog
         End If
 
         Setts.ShowDialog()
+        Setts.Dispose()
     End Sub
 
     Private Sub btn_splitterlines_Click(sender As Object, e As EventArgs) Handles btn_splitterlines.Click
         Dim SplitSett As New SplitterLinesDialog
-        CurrentLanguage = New LanguageClass(New CartogrammaDialog, Nothing, SplitSett)
+        Dim LangDialog As New CartogrammaDialog
+        CurrentLanguage = New LanguageClass(LangDialog, Nothing, SplitSett)
         SplitSett.Transaction = Transaction
         SplitSett.CartDialog = Me
 
@@ -410,5 +414,7 @@ Public Class CartogrammaDialog
         If SplitSett.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             btn_splitterlines.Text = CurrentLanguage.cInterface.Splitters & ": " & Cartogramm.Splitters.Alignments.Count + Cartogramm.Splitters.FeatureLines.Count + Cartogramm.Splitters.Lines.Count + Cartogramm.Splitters.Polylines.Count
         End If
+        LangDialog.Dispose()
+        SplitSett.Dispose()
     End Sub
 End Class

@@ -334,6 +334,37 @@ Public Class CreateTests
         Assert.Contains(m.OriginPointNotSelected, h.Windows(3))
         Assert.DoesNotContain(h.Session.Database.AllObjects, Function(o) TypeOf o Is Hatch OrElse TypeOf o Is Table)
     End Sub
+
+    ''' <summary>In a Russian culture OK takes a square size typed with a decimal comma and the picked direction of 30.5°,
+    ''' which the dialog shows as "30,5".</summary>
+    <Fact>
+    Public Sub ARussianCultureReadsAFractionalSquareSizeAndDirection()
+        Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
+        Try
+            Dim h As New HostDriver(Planes)
+            Dim bnd = h.Session.Database.AllObjects.OfType(Of Polyline)().Single(Function(p) p.Layer = "B")
+            h.Run("C3D_NewCartogram_Create", {bnd.Handle.ToString(), "12,10", "30.5"},
+                  Sub(f)
+                      Dim d = DirectCast(f, CartogrammaDialog)
+                      d.CB_SurfaceEG.SelectedItem = "EG"
+                      d.CB_SurfaceFG.SelectedItem = "FG"
+                      d.Button_SelectBoundary.PerformClick()
+                      d.Button_PickStartPoint.PerformClick()
+                      d.Button_GetDirection.PerformClick()
+                      d.TB_SquareSize.Text = "12,5"
+                      d.OK_Button.PerformClick()
+                      If d.DialogResult <> DialogResult.OK Then d.Cancel_Button.PerformClick()
+                  End Sub)
+            Assert.Single(h.Windows)
+            Dim squares = h.Session.Database.AllObjects.OfType(Of Polyline)().Where(Function(p) p.Layer = "CARTOGRAM_MESH" AndAlso p.Closed AndAlso Math.Abs(p.Area - 156.25) < 0.001).ToList()
+            Assert.NotEmpty(squares)
+            Dim edge = squares(0).GetPoint2dAt(1) - squares(0).GetPoint2dAt(0)
+            Assert.Equal(0, Math.IEEERemainder(Math.Atan2(edge.Y, edge.X) * 180 / Math.PI - 30.5, 90), 4)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
 #End Region
 
 #Region "Slips"
