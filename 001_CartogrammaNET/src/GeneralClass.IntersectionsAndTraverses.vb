@@ -134,11 +134,11 @@ Partial Friend Class GeneralClass
                 tmpray1.StartPoint = currCell.GetPoint3dAt(0)
                 tmpray1.EndPoint = curPoint1
                 Dim tmpray2 As New Line
-                tmpray1.StartPoint = currCell.GetPoint3dAt(0)
-                tmpray1.EndPoint = curPoint2
+                tmpray2.StartPoint = currCell.GetPoint3dAt(0)
+                tmpray2.EndPoint = curPoint2
                 Dim ln As New Line
-                tmpray1.StartPoint = curPoint1
-                tmpray1.EndPoint = curPoint2
+                ln.StartPoint = curPoint1
+                ln.EndPoint = curPoint2
                 Dim Count As Integer = 0
                 ' This keeps one arc of the cell. The first branch wraps past vertex 0 (Subscript2
                 ' to the end, then 0 to Subscript1); the second takes the inner run from
@@ -182,11 +182,11 @@ Partial Friend Class GeneralClass
                     tmpray1.StartPoint = currCell.GetPoint3dAt(0)
                     tmpray1.EndPoint = curPoint1
                     tmpray2 = New Line
-                    tmpray1.StartPoint = currCell.GetPoint3dAt(0)
-                    tmpray1.EndPoint = curPoint2
+                    tmpray2.StartPoint = currCell.GetPoint3dAt(0)
+                    tmpray2.EndPoint = curPoint2
                     ln = New Line
-                    tmpray1.StartPoint = curPoint1
-                    tmpray1.EndPoint = curPoint2
+                    ln.StartPoint = curPoint1
+                    ln.EndPoint = curPoint2
                     Count = 0
                     If ln.Length >= tmpray1.Length Or ln.Length >= tmpray2.Length Then
                         For k As Double = Ind1 To Ind2
@@ -206,12 +206,12 @@ Partial Friend Class GeneralClass
 
                     Ind1 = GetPointIndex(NullContour, CType(ll(j), Autodesk.AutoCAD.Geometry.Point3d))
                     Ind2 = GetPointIndex(NullContour, CType(ll(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
-                    ' The contour vertex midway between two consecutive crossings decides which
-                    ' side this stretch lies on. For example, Ind1 = 4 and Ind2 = 7 give CInt(5.5)
-                    ' = 6. If it is inside the cell, the stretch closes the kept outline and also
+                    ' The contour point midway between two consecutive crossings decides which
+                    ' side this stretch lies on. For example, Ind1 = 4 and Ind2 = 7 give the point
+                    ' at parameter 5.5. If it is inside the cell, the stretch closes the kept outline and also
                     ' forms a new cell with the cell arc. If it is outside, only the cell arc is
                     ' joined.
-                    If IsPointInsideBoundary(currCell, NullContour.GetPoint3dAt(CInt((Ind1 + Ind2) / 2)), btr, trans) Then
+                    If IsPointInsideBoundary(currCell, NullContour.GetPointAtParameter((Ind1 + Ind2) / 2), btr, trans) Then
                         Try
                             pline.JoinEntity(subPline2)
                         Catch ex As Exception
@@ -300,7 +300,7 @@ Partial Friend Class GeneralClass
         Next i
         tmppline.Closed = True
         IntersectionPoints = GetIntersectionPointsRayPLine(Ray, tmppline, 0)
-        For i As Integer = 0 To IntersectionPoints.Count - 1
+        For i As Integer = IntersectionPoints.Count - 1 To 0 Step -1
             For j As Integer = 0 To Cart.Boundary.NumberOfVertices - 1
                 ' The coordinates are compared exactly, so this check applies only when the ray
                 ' hits a Boundary vertex precisely. The chord from the previous vertex to the next
@@ -320,10 +320,9 @@ Partial Friend Class GeneralClass
                     End Select
                     tmpPoints = GetIntersectionPointsRayLine(Ray, lne)
                     If tmpPoints.Count = 0 Then
-                        ' The point is appended at the end, so IntersectionPoints(0), used below,
-                        ' does not change. The For bound was fixed on entry, so the appended
-                        ' points are not visited.
-                        IntersectionPoints.Add(New Point3d(0, 0, 0))
+                        ' The ray only touches this corner, so the point is removed. The loop runs
+                        ' backwards, so the points not yet visited keep their indices.
+                        IntersectionPoints.RemoveAt(i)
                     End If
                     Exit For
                 End If
