@@ -120,7 +120,7 @@ Partial Friend Class GeneralClass
             Dim y As Double = (pt1.Y + pt2.Y) / 2
             Dim point As New Point3d(x, y, 0)
             Try
-                If Not IsPointInsidePLine(_cell, point) Then
+                If IsPointInsidePLine(_cell, point) Then
                     _surf.FindElevationAtXY(x, y)
                     Return True
                 End If
