@@ -67,6 +67,7 @@ Partial Friend Class GeneralClass
 
 
                             Catch ex As Exception
+                                If hatch IsNot Nothing AndAlso Not hatch.ObjectId.IsNull AndAlso Not hatch.IsErased AndAlso hatch.NumberOfLoops = 0 Then hatch.Erase()
                                 erroroccured = True
                                 MsgBox(CurrentLanguage.Messages.UnableHatch, MsgBoxStyle.Exclamation)
                                 MsgBox(ex.Message + vbLf + ex.StackTrace)
@@ -113,6 +114,7 @@ Partial Friend Class GeneralClass
                                 Next
 
                             Catch ex As Exception
+                                If hatch IsNot Nothing AndAlso Not hatch.ObjectId.IsNull AndAlso Not hatch.IsErased AndAlso hatch.NumberOfLoops = 0 Then hatch.Erase()
                                 erroroccured = True
                                 MsgBox(CurrentLanguage.Messages.UnableHatch, MsgBoxStyle.Exclamation)
                             End Try
@@ -146,9 +148,9 @@ Partial Friend Class GeneralClass
     ''' list, and exceptions are shown.
     ''' </summary>
     Friend Shared Function CropSquare(Boundary As Polyline, ByRef Square As Polyline, Mode As BooleanOperationType, ByRef btr As Object, ByRef trans As Transaction, Optional errorsreport As Boolean = False) As List(Of Polyline)
+        Dim squareregion As Region = Nothing
         Try
             Dim boundaryregion As New Region()
-            Dim squareregion As Region
             Dim tempobjectscollection As New DBObjectCollection
             tempobjectscollection.Add(Boundary)
             Dim tempobjectscollection2 As New DBObjectCollection
@@ -159,7 +161,7 @@ Partial Friend Class GeneralClass
                 tempobjectscollection.Add(Square)
                 tempobjectscollection2 = New DBObjectCollection
                 squareregion = Region.CreateFromCurves(tempobjectscollection)(0)
-                ' The square region is put in the drawing here and erased after exploding, unless
+                ' The square region is put in the drawing here and erased afterwards, unless
                 ' errorsreport is set.
                 AppendEntity(squareregion, btr, trans, 7, 0)
                 ' BooleanOperation leaves boundaryregion empty, so it cannot be used again
@@ -180,8 +182,12 @@ Partial Friend Class GeneralClass
                     End If
                     Return Plines
                 End If
+                If Not errorsreport Then
+                    squareregion.Erase(True)
+                End If
             End If
         Catch ex As Exception
+            If Not errorsreport AndAlso squareregion IsNot Nothing AndAlso Not squareregion.ObjectId.IsNull AndAlso Not squareregion.IsErased Then squareregion.Erase(True)
             If errorsreport Then MsgBox(ex.Message + vbLf + ex.StackTrace, MsgBoxStyle.Critical)
         End Try
         Return New List(Of Polyline)
