@@ -43,6 +43,7 @@ Partial Class GeneralClass
             OBJ7 = Region.CreateFromCurves(OBJ3)
             OBJ8 = Region.CreateFromCurves(OBJ4)
         Catch ex As System.Exception
+            DisposeSplitObjects(PLS, PLT, OBJ5, OBJ6, OBJ7, OBJ8)
             If secondarg Then
                 Cells.Add(New CellClass(Contour, ci))
             Else
@@ -60,6 +61,7 @@ Partial Class GeneralClass
             oReg3 = OBJ7(0)
             oReg4 = OBJ8(0)
         Catch ex As System.Exception
+            DisposeSplitObjects(PLS, PLT, OBJ5, OBJ6, OBJ7, OBJ8)
             If secondarg Then
                 Cells.Add(New CellClass(Contour, ci))
             Else
@@ -107,7 +109,18 @@ Partial Class GeneralClass
         If Cells.Count = 0 Then
             Cells.Add(New CellClass(Square, ci))
         End If
+        DisposeSplitObjects(PLS, PLT, OBJ5, OBJ6, OBJ7, OBJ8)
 
+    End Sub
+
+    Private Shared Sub DisposeSplitObjects(ByVal PLS As Polyline, ByVal PLT As Polyline, ByVal ParamArray cols() As DBObjectCollection)
+        PLS.Dispose()
+        PLT.Dispose()
+        For Each col As DBObjectCollection In cols
+            For Each o As DBObject In col
+                o.Dispose()
+            Next
+        Next
     End Sub
 
 
@@ -153,6 +166,7 @@ Partial Class GeneralClass
                 collection = GeneralClass.GetIntersectionPointsRayPLine(ray, Square, Intersect.OnBothOperands)
                 If collection.Count > 0 Then
                     Contour.AddVertexAt(0, New Point2d(collection(0).X, collection(0).Y), 0, 0, 0)
+                    Exit For
                 End If
             End If
         Next
@@ -214,6 +228,7 @@ a:
                             ' The elevation is rounded to the text precision before it is summed.
                             z = Format(Cart.SquareVolumeSurface.FindElevationAtXY(p.X, p.Y), setts.EGPointText.TextPrecions)
                         Catch ex As System.Exception
+                            z = 0
                         End Try
                     End If
                     avgZ += z

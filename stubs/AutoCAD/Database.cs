@@ -72,7 +72,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public DBObject DBObject { get; }
     }
 
-    public class DBObject
+    public class DBObject : IDisposable
     {
         internal long handle;
         internal bool writeOpen;
@@ -115,6 +115,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             writeOpen = false;
             if (notify) Database.RaiseModified(this);
         }
+        // a resident object is closed; one outside a database holds nothing to free
+        public void Dispose() { if (handle != 0) Close(); }
         public void UpgradeOpen()
         {
             if (handle != 0 && !writeOpen) { writeOpen = true; Database?.NoteWrite(this); }
