@@ -16,8 +16,8 @@ Partial Friend Class GeneralClass
         Dim areaSubtractCurves As New DBObjectCollection
         Dim areaSearchCurves As New DBObjectCollection
         Dim areaSubtractCurves2 As New DBObjectCollection
-        Dim areaRegion As New Region
-        Dim areaRegion2 As New Region
+        Dim areaRegion As Region = Nothing
+        Dim areaRegion2 As Region = Nothing
 
         areaCurves.Add(_boundary)
         areaSubtractCurves.Add(_cell)
@@ -39,6 +39,13 @@ Partial Friend Class GeneralClass
             ' Any exception, including indexing an empty result when no region forms, falls back
             ' to the alternative check.
             Return IsPLineInsideBoundary4(_boundary, _cell, _btr, _trans)
+        Finally
+            For Each obj As DBObject In areaSearchCurves
+                obj.Dispose()
+            Next
+            For Each obj As DBObject In areaSubtractCurves2
+                obj.Dispose()
+            Next
         End Try
 
         Return False
