@@ -51,6 +51,7 @@ Partial Class GeneralClass
                         _newcontour.AddVertexAt(_newcontour.NumberOfVertices, _point, 0, 0, 0)
                     End If
                 Next
+                _newcontour.Closed = _contour.Closed
                 If _newcontour.NumberOfVertices > 2 Then
                     _newcontours.Add(_newcontour)
                 End If
@@ -183,7 +184,9 @@ Partial Class GeneralClass
         For Each _alignment As Autodesk.Civil.DatabaseServices.Alignment In _cart.Splitters.Alignments
             Dim _polyline As Polyline
             _polyline = New Polyline
-            _pline = plinedublicate(_trans.GetObject(_alignment.GetPolyline, OpenMode.ForWrite))
+            _polyline = _trans.GetObject(_alignment.GetPolyline, OpenMode.ForWrite)
+            _pline = plinedublicate(_polyline)
+            _polyline.Erase(True)
             _id = _btr.AppendEntity(_pline)
             _pline = _trans.GetObject(_id, OpenMode.ForWrite)
             _site.ParcelSegments.AddFromEntity(_pline.AcadObject, False)

@@ -389,6 +389,20 @@ Public Class CreateTests
         Assert.All(fill, Sub(x) Assert.Equal({1.5, 0.0}, {x.PatternScale, x.PatternAngle}))
     End Sub
 
+    ''' <summary>FG dips under EG around (30,30) only, so the zero line is the closed square (20,20)-(40,40):
+    ''' triangulation splits the 20 m cells along all four of its sides.</summary>
+    <Fact>
+    Public Sub AClosedZeroLineSplitsTheCellsAlongAllItsSides()
+        Dim h As New HostDriver("SURFACE EG" & vbLf & "0,0,10 60,0,10 60,60,10 0,60,10" & vbLf & "END" & vbLf &
+            "SURFACE FG" & vbLf & "0,0,11 60,0,11 60,60,11 0,60,11 30,30,9.5" & vbLf & "END" & vbLf & StartTests.Boundary)
+        Dim bnd = h.Session.Database.AllObjects.OfType(Of Polyline)().Single(Function(p) p.Layer = "B")
+        h.CreateCartogram({bnd.Handle.ToString(), "10,10", "0"}, Sub(d) d.TB_SquareSize.Text = "20")
+        Dim cells = h.Listing.Split(ChrW(10)).Where(Function(l) l.Contains(" closed layer CARTOGRAM_MESH color BYBLOCK")).ToList()
+        For Each quarter In {"(20,20) (30,20) (30,30) (20,30)", "(30,20) (40,20) (40,30) (30,30)", "(30,30) (40,30) (40,40) (30,40)", "(20,30) (30,30) (30,40) (20,40)"}
+            Assert.Contains(cells, Function(c) quarter.Split(" "c).All(Function(v) c.Contains(v)) AndAlso c.Split("("c).Length = 5)
+        Next
+    End Sub
+
     ''' <summary>Two polylines that cross once give that one crossing.</summary>
     <Fact>
     Public Sub OneCrossingOfTwoPolylinesIsKept()

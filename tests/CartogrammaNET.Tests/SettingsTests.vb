@@ -246,6 +246,8 @@ Public Class SettingsTests
         Assert.Contains(Cells(h), Function(c) c.Contains("(30,10) (30,30) (35,30) (35,10)"))
         Assert.Single(SplitterTags(h, al))
         Assert.Empty(SplitterTags(h, fl))
+        ' the polyline made from the alignment for the split is not left in the drawing
+        Assert.DoesNotContain(Entities(h), Function(e) TypeOf e Is Polyline AndAlso Not e.IsErased AndAlso e.Layer <> "B" AndAlso Not e.Layer.StartsWith("CARTOGRAM"))
     End Sub
 
     <Theory>
