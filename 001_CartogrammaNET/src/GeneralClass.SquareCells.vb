@@ -126,7 +126,9 @@ laccdoc:        For Each _assite In _aeccdoc.Sites
         For Each _alig In _cart.Splitters.Alignments
 
             _pline = New Polyline
-            _pline = plinedublicate(_trans.GetObject(_alig.GetPolyline, OpenMode.ForWrite))
+            Dim _polyline As Polyline = _trans.GetObject(_alig.GetPolyline, OpenMode.ForWrite)
+            _pline = plinedublicate(_polyline)
+            _polyline.Erase(True)
 
             _oid = _btr.AppendEntity(_pline)
             _pline = _trans.GetObject(_oid, OpenMode.ForWrite)
@@ -337,7 +339,7 @@ laccdoc2:       For styleindex = 0 To _aeccdoc.SurfaceStyles.Count - 1
 
                 ' A contour whose ends meet within 0.001 was closed, so the first kept vertex is
                 ' repeated to close the result.
-                If TwoPoints3dDistance(_contourcursor.StartPoint, _contourcursor.EndPoint) <= 0.001 Then
+                If TwoPoints3dDistance(_contourcursor.StartPoint, _contourcursor.EndPoint) <= 0.001 AndAlso _contournew.NumberOfVertices > 0 Then
                     _contournew.AddVertexAt(_contournew.NumberOfVertices, _contournew.GetPoint2dAt(0), 0, 0, 0)
                 End If
 
