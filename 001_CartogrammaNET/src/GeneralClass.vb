@@ -355,7 +355,7 @@ Partial Friend Class GeneralClass
 
     Friend Shared Function IsPointInsidePLine(ByVal _pline As Polyline, ByVal _point As Point3d) As Boolean
 
-        Dim _rgn As New Region
+        Dim _rgn As Region = Nothing
         Dim _pls As New DBObjectCollection
         Dim _sPtLocation As BoundaryRepresentation.PointContainment = BoundaryRepresentation.PointContainment.Outside
 
@@ -367,12 +367,17 @@ Partial Friend Class GeneralClass
             _rgn = CType(Region.CreateFromCurves(_pls)(0), Region)
             ' GetPointContainment returns the entity holding the point, and only a Face counts as
             ' inside. A point on an edge or vertex therefore returns False.
-            Dim _face As BoundaryRepresentation.Face = _
-                TryCast(New BoundaryRepresentation.Brep(_rgn).GetPointContainment(_point, _sPtLocation), _
-                        BoundaryRepresentation.Face)
-            If _face IsNot Nothing Then Return True
+            Using _brep As New BoundaryRepresentation.Brep(_rgn)
+                Using _ent As BoundaryRepresentation.BrepEntity = _brep.GetPointContainment(_point, _sPtLocation)
+                    Dim _face As BoundaryRepresentation.Face = _
+                        TryCast(_ent, BoundaryRepresentation.Face)
+                    If _face IsNot Nothing Then Return True
+                End Using
+            End Using
         Catch ex As System.Exception
             Return False
+        Finally
+            If _rgn IsNot Nothing Then _rgn.Dispose()
         End Try
 
         Return False

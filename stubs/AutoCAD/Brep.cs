@@ -123,11 +123,11 @@ namespace Autodesk.AutoCAD.BoundaryRepresentation
 {
     public enum PointContainment { Inside = 0, OnBoundary = 1, Outside = 2 }
 
-    public class BrepEntity { }
+    public class BrepEntity : IDisposable { public void Dispose() { } }
     public class Face : BrepEntity { }
     public class Edge : BrepEntity { }
 
-    public class Brep
+    public class Brep : IDisposable
     {
         private readonly NtsGeometry shape;
         public Brep(Entity entity)
@@ -140,5 +140,6 @@ namespace Autodesk.AutoCAD.BoundaryRepresentation
             containment = loc == Location.Interior ? PointContainment.Inside : loc == Location.Boundary ? PointContainment.OnBoundary : PointContainment.Outside;
             return loc == Location.Interior ? (BrepEntity)new Face() : loc == Location.Boundary ? new Edge() : null;
         }
+        public void Dispose() { }
     }
 }
