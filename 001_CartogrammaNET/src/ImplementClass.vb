@@ -190,6 +190,7 @@ Public Class ImplementClass
 
         ' Saved as PNG so transparency survives the conversion to a WPF image.
         Img.Save(StrmMng, Drawing.Imaging.ImageFormat.Png)
+        Img.Dispose()
         Dim Src As New System.Windows.Media.Imaging.BitmapImage
 
         With Src
@@ -290,6 +291,7 @@ Public Class ImplementClass
         If InternalProcess Then Exit Sub
 
         InternalProcess = True
+        Try
 
         ' A change made while another transaction is open is skipped rather than queued, so no
         ' rebuild happens for it.
@@ -503,6 +505,9 @@ Public Class ImplementClass
         Next
         InternalProcess = False
         StatusD.Close()
+        Finally
+            InternalProcess = False
+        End Try
     End Sub
 
 
