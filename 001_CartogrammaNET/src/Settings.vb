@@ -123,13 +123,16 @@ Public Class SettingsClass
 
     ''' <summary>
     ''' Loads settings.xml into this instance. If the file is absent, it is first written from the
-    ''' defaults and then read back.
+    ''' defaults and then read back; if it still cannot be found, the defaults are kept.
     ''' </summary>
     Public Sub ReadFromFile()
         SetDefaultSettings()
         If File.Exists(My.Application.Info.DirectoryPath & "\settings.xml") = False Then
             SetDefaultSettings()
             WriteIntoFile()
+            If File.Exists(My.Application.Info.DirectoryPath & "\settings.xml") = False Then
+                Exit Sub
+            End If
         End If
         Dim FS As New StreamReader(My.Application.Info.DirectoryPath & "\settings.xml")
         ' WS is built with New, not with SetDefaultSettings, so an element missing from the file
