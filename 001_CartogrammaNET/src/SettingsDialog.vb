@@ -16,6 +16,13 @@ Public Class SettingsDialog
         End Set
     End Property
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
+        For Each numBox As Windows.Forms.Control In New Windows.Forms.Control() {Me.TB_EGPointTextHeight, Me.TB_FGPointTextHeight, Me.TB_DeltaPointTextHeight, Me.TB_VolumePointTextHeight, Me.TB_MinPointsDist, Me.TB_MinVolVal, Me.TB_HatchFillScale, Me.TB_HatchFillAngle, Me.TB_HatchCutScale, Me.TB_HatchCutAngle, Me.tb_contlts}
+            If Not CheckDouble(numBox.Text) Then
+                MsgBox(CurrentLanguage.Messages.ValueNotDouble, MsgBoxStyle.Critical, CurrentLanguage.AppName)
+                numBox.Focus()
+                Exit Sub
+            End If
+        Next
         Settings.EGPointText.TextStyle = CType(Me.CB_EGPointTextStyle.SelectedItem, String)
         Settings.FGPointText.TextStyle = CType(Me.CB_FGPointTextStyle.SelectedItem, String)
         Settings.DeltaPointText.TextStyle = CType(Me.CB_DeltaPointTextStyle.SelectedItem, String)

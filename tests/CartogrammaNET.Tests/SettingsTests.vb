@@ -128,8 +128,9 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub SettingsChecksRejectANonNumberAndAContourLinetypeScaleNotAboveZero()
+    Public Sub SettingsChecksRejectANonNumberAlsoOnOkAndAContourLinetypeScaleNotAboveZero()
         Dim h As New HostDriver(StartTests.TwoSurfaces)
+        Dim okResult As Object = Nothing
         h.Run("C3D_NewCartogram_Create", {},
               Sub(f)
                   DirectCast(f, CartogrammaDialog).btn_settings.PerformClick()
@@ -145,9 +146,18 @@ Public Class SettingsTests
                   s.tb_contlts.Focus()
                   s.tb_contlts.Text = "0"
                   s.TB_MinVolVal.Focus()
+                  ' OK while a box that has not lost focus holds no number keeps the dialog open
+                  s.TB_MinVolVal.Text = "x"
+                  Try
+                      s.OK_Button.PerformClick()
+                      okResult = s.DialogResult
+                  Catch ex As Exception
+                      okResult = ex
+                  End Try
                   s.Cancel_Button.PerformClick()
               End Sub)
         Dim m = ConstantModule.CurrentLanguage.Messages
+        Assert.Equal(DialogResult.None, okResult)
         Assert.Contains(h.Windows, Function(w) w.Contains(m.ValueNotDouble))
         Assert.Contains(h.Windows, Function(w) w.Contains(m.ValueMustBePositive))
     End Sub
