@@ -29,21 +29,21 @@ Partial Class GeneralClass
         PLT.Closed = True
         PLS.SetBulgeAt(PLS.NumberOfVertices - 1, 1000)
         PLT.SetBulgeAt(PLT.NumberOfVertices - 1, 1000)
-        Dim OBJ1, OBJ2, OBJ3, OBJ4, OBJ5, OBJ6, OBJ7, OBJ8 As New DBObjectCollection
-        OBJ1.Add(Square)
-        OBJ2.Add(Square)
-        OBJ3.Add(PLS)
-        OBJ4.Add(PLT)
+        Dim squarecurves, squarecurves2, subtractcurves, curves, squareregions, squareregions2, subtractregions, intersectregions As New DBObjectCollection
+        squarecurves.Add(Square)
+        squarecurves2.Add(Square)
+        subtractcurves.Add(PLS)
+        curves.Add(PLT)
         Try
             ' Each square region is built from its own call. A boolean operation changes the
             ' region it is called on, so the subtract and the intersect each need a region of
             ' their own.
-            OBJ5 = Region.CreateFromCurves(OBJ1)
-            OBJ6 = Region.CreateFromCurves(OBJ1)
-            OBJ7 = Region.CreateFromCurves(OBJ3)
-            OBJ8 = Region.CreateFromCurves(OBJ4)
+            squareregions = Region.CreateFromCurves(squarecurves)
+            squareregions2 = Region.CreateFromCurves(squarecurves)
+            subtractregions = Region.CreateFromCurves(subtractcurves)
+            intersectregions = Region.CreateFromCurves(curves)
         Catch ex As System.Exception
-            DisposeSplitObjects(PLS, PLT, OBJ5, OBJ6, OBJ7, OBJ8)
+            DisposeSplitObjects(PLS, PLT, squareregions, squareregions2, subtractregions, intersectregions)
             If secondarg Then
                 Cells.Add(New CellClass(Contour, ci))
             Else
@@ -56,12 +56,12 @@ Partial Class GeneralClass
         Dim oReg3 As Region
         Dim oReg4 As Region
         Try
-            oReg1 = OBJ5(0)
-            oReg2 = OBJ5(0)
-            oReg3 = OBJ7(0)
-            oReg4 = OBJ8(0)
+            oReg1 = squareregions(0)
+            oReg2 = squareregions(0)
+            oReg3 = subtractregions(0)
+            oReg4 = intersectregions(0)
         Catch ex As System.Exception
-            DisposeSplitObjects(PLS, PLT, OBJ5, OBJ6, OBJ7, OBJ8)
+            DisposeSplitObjects(PLS, PLT, squareregions, squareregions2, subtractregions, intersectregions)
             If secondarg Then
                 Cells.Add(New CellClass(Contour, ci))
             Else
@@ -71,14 +71,14 @@ Partial Class GeneralClass
         End Try
 
         Dim PLsList As New List(Of Polyline)
-        OBJ4 = New DBObjectCollection
+        curves = New DBObjectCollection
         ' The square minus the contour shape leaves the part on one side of the contour. Zero area
         ' means nothing lies on that side.
         oReg1.BooleanOperation(BooleanOperationType.BoolSubtract, oReg3)
         If oReg1.Area > 0 Then
 
-            oReg1.Explode(OBJ4)
-            PLsList = GeneralClass.ConvertRegionToPolyline(OBJ4, btr, trans)
+            oReg1.Explode(curves)
+            PLsList = GeneralClass.ConvertRegionToPolyline(curves, btr, trans)
 
             For Each ppl As Polyline In PLsList
                 Cells.Add(New CellClass(ppl, ci))
@@ -86,10 +86,10 @@ Partial Class GeneralClass
         End If
 
         PLsList = New List(Of Polyline)
-        OBJ4 = New DBObjectCollection
+        curves = New DBObjectCollection
         ' A fresh square region is taken here, because the subtraction above changed the region
-        ' from OBJ5.
-        oReg2 = OBJ6(0)
+        ' from squareregions.
+        oReg2 = squareregions2(0)
         Dim p1 As Point3d = Contour.GetPoint3dAt(0)
         Dim p2 As Point3d = Contour.GetPoint3dAt(Contour.NumberOfVertices - 1)
 
@@ -97,8 +97,8 @@ Partial Class GeneralClass
         oReg2.BooleanOperation(BooleanOperationType.BoolIntersect, oReg4)
         If oReg2.Area > 0 Then
 
-            oReg2.Explode(OBJ4)
-            PLsList = GeneralClass.ConvertRegionToPolyline(OBJ4, btr, trans)
+            oReg2.Explode(curves)
+            PLsList = GeneralClass.ConvertRegionToPolyline(curves, btr, trans)
 
             For Each pp As Polyline In PLsList
                 Cells.Add(New CellClass(pp, ci))
@@ -109,7 +109,7 @@ Partial Class GeneralClass
         If Cells.Count = 0 Then
             Cells.Add(New CellClass(Square, ci))
         End If
-        DisposeSplitObjects(PLS, PLT, OBJ5, OBJ6, OBJ7, OBJ8)
+        DisposeSplitObjects(PLS, PLT, squareregions, squareregions2, subtractregions, intersectregions)
 
     End Sub
 
