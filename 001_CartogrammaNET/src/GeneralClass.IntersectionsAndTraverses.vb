@@ -89,10 +89,10 @@ Partial Friend Class GeneralClass
         Dim joinedPline As New Polyline
         Dim subPline1 As Polyline
         Dim subPline2 As Polyline
-        Dim llstcls As New List(Of Polyline)
+        Dim newcells As New List(Of Polyline)
         For i As Integer = 0 To Cart.Cells.Count - 1
             pline = New Polyline()
-            Dim llind As New SortedList
+            Dim crossingsbyindex As New SortedList
             currCell = Cart.Cells(i).Cell
             IntersectionPoints = GetIntersectionPointsPLinePLine(currCell, NullContour, 0)
             If IntersectionPoints.Count > 0 Then
@@ -110,16 +110,16 @@ Partial Friend Class GeneralClass
                         ' to the even one. If two crossings land on the same contour index,
                         ' SortedList.Add throws and the empty Catch keeps only the first of them.
                         Dim ind As Integer = CInt(GetPointIndex(NullContour, IntersectionPoints(j)))
-                        llind.Add(ind, NullContour.GetPoint3dAt(ind))
+                        crossingsbyindex.Add(ind, NullContour.GetPoint3dAt(ind))
                     Catch ex As Exception
                     End Try
                 Next j
-                ' The SortedList orders the crossings by their contour index, so ll(0) and
-                ' ll(last) are the first and last crossings along the contour. At least one Add
-                ' must have succeeded, or ll(0) throws.
-                Dim ll As IList = llind.GetValueList
-                curPoint1 = currCell.GetClosestPointTo(CType(ll(0), Autodesk.AutoCAD.Geometry.Point3d), False)
-                curPoint2 = currCell.GetClosestPointTo(CType(ll(ll.Count - 1), Autodesk.AutoCAD.Geometry.Point3d), False)
+                ' The SortedList orders the crossings by their contour index, so crossings(0) and
+                ' crossings(last) are the first and last crossings along the contour. At least one Add
+                ' must have succeeded, or crossings(0) throws.
+                Dim crossings As IList = crossingsbyindex.GetValueList
+                curPoint1 = currCell.GetClosestPointTo(CType(crossings(0), Autodesk.AutoCAD.Geometry.Point3d), False)
+                curPoint2 = currCell.GetClosestPointTo(CType(crossings(crossings.Count - 1), Autodesk.AutoCAD.Geometry.Point3d), False)
                 Ind1 = GetPointIndex(currCell, curPoint1)
                 Ind2 = GetPointIndex(currCell, curPoint2)
                 ' Subscript1 is always the smaller one, so the vertex loops below run forward.
@@ -158,9 +158,9 @@ Partial Friend Class GeneralClass
                         Count += 1
                     Next k
                 End If
-                For j As Integer = 0 To ll.Count - 2
-                    Ind1 = GetPointIndex(NullContour, CType(ll(j), Autodesk.AutoCAD.Geometry.Point3d))
-                    Ind2 = GetPointIndex(NullContour, CType(ll(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
+                For j As Integer = 0 To crossings.Count - 2
+                    Ind1 = GetPointIndex(NullContour, CType(crossings(j), Autodesk.AutoCAD.Geometry.Point3d))
+                    Ind2 = GetPointIndex(NullContour, CType(crossings(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
                     subPline1 = New Polyline
                     subPline2 = New Polyline
                     ' AddVertexAt(0, ...) prepends, so subPline2 holds this stretch of the contour
@@ -169,12 +169,12 @@ Partial Friend Class GeneralClass
                     For k As Double = Ind1 To Ind2
                         subPline2.AddVertexAt(0, NullContour.GetPoint2dAt(CInt(k)), 0, 0, 0)
                     Next k
-                    Ind1 = GetPointIndex(currCell, CType(ll(j), Autodesk.AutoCAD.Geometry.Point3d))
-                    Ind2 = GetPointIndex(currCell, CType(ll(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
+                    Ind1 = GetPointIndex(currCell, CType(crossings(j), Autodesk.AutoCAD.Geometry.Point3d))
+                    Ind2 = GetPointIndex(currCell, CType(crossings(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
                     ' Swap so that Ind1 <= Ind2 on the cell.
                     If Ind1 > Ind2 Then
-                        Ind1 = GetPointIndex(currCell, CType(ll(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
-                        Ind2 = GetPointIndex(currCell, CType(ll(j), Autodesk.AutoCAD.Geometry.Point3d))
+                        Ind1 = GetPointIndex(currCell, CType(crossings(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
+                        Ind2 = GetPointIndex(currCell, CType(crossings(j), Autodesk.AutoCAD.Geometry.Point3d))
                     End If
                     curPoint1 = currCell.GetPoint3dAt(CInt(Ind1))
                     curPoint2 = currCell.GetPoint3dAt(CInt(Ind2))
@@ -204,8 +204,8 @@ Partial Friend Class GeneralClass
                         Next k
                     End If
 
-                    Ind1 = GetPointIndex(NullContour, CType(ll(j), Autodesk.AutoCAD.Geometry.Point3d))
-                    Ind2 = GetPointIndex(NullContour, CType(ll(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
+                    Ind1 = GetPointIndex(NullContour, CType(crossings(j), Autodesk.AutoCAD.Geometry.Point3d))
+                    Ind2 = GetPointIndex(NullContour, CType(crossings(j + 1), Autodesk.AutoCAD.Geometry.Point3d))
                     ' The contour point midway between two consecutive crossings decides which
                     ' side this stretch lies on. For example, Ind1 = 4 and Ind2 = 7 give the point
                     ' at parameter 5.5. If it is inside the cell, the stretch closes the kept outline and also
@@ -228,7 +228,7 @@ Partial Friend Class GeneralClass
                         ' The contour stretch joined with the cell arc becomes a separate cell,
                         ' which is collected and added after the loop.
                         joinedPline.JoinEntity(subPline1)
-                        llstcls.Add(joinedPline)
+                        newcells.Add(joinedPline)
                     Else
                         pline.JoinEntity(subPline1)
                     End If
@@ -248,9 +248,9 @@ Partial Friend Class GeneralClass
         Next i
         ' New cells are added only after all existing cells have been processed, so they are not
         ' split again in this pass. A cell whose construction throws is skipped.
-        For i As Integer = 0 To llstcls.Count - 1
+        For i As Integer = 0 To newcells.Count - 1
             Try
-                Cart.Cells.Add(New CellClass(llstcls(i), -1))
+                Cart.Cells.Add(New CellClass(newcells(i), -1))
             Catch ex As Exception
             End Try
         Next i
