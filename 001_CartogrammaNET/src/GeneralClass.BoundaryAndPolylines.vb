@@ -179,11 +179,11 @@ Partial Friend Class GeneralClass
             lLoops.Add(lLoop)
         Next
         Dim indOuter As Integer = 0
-        Dim lrea As Double = lLoops(0).Area
+        Dim maxarea As Double = lLoops(0).Area
         For i = 1 To lLoops.Count - 1
             Dim crarea As Double = lLoops(i).Area
-            If crarea > lrea Then
-                lrea = crarea
+            If crarea > maxarea Then
+                maxarea = crarea
                 indOuter = i
             End If
         Next

@@ -52,7 +52,7 @@ Partial Class GeneralClass
             ' Any exception from either calculation leaves the cell at zero volume, and it is
             ' treated as such below.
             VolumeValue = 0
-            Dim FlagCard As Boolean = False
+            Dim Labelled As Boolean = False
             Dim HL As New hatchloopsclass
 
             Select Case Cart.CalcMeth
@@ -76,21 +76,21 @@ Partial Class GeneralClass
             If Settings.MinVolumeValue > 0 Then
                 If VolumeValue > 0 Then
                     If VolumeValue >= Settings.MinVolumeValue Then
-                        FlagCard = True
+                        Labelled = True
                     End If
                 Else
                     If VolumeValue <= Settings.MinVolumeValue * (-1) Then
-                        FlagCard = True
+                        Labelled = True
                     End If
                 End If
             Else
-                FlagCard = True
+                Labelled = True
             End If
 
 
             ' Unlabelled cells still enter the summary table with 0 for their column and still get
             ' a hatch loop. A volume of 0 counts as fill.
-            If FlagCard = False Then
+            If Labelled = False Then
                 Cart.AddIndexToTable(Cell.ColumnIndex, 0)
                 HL.Outer = Cell.Cell.Id
                 If VolumeValue >= 0 Then
@@ -112,7 +112,7 @@ Partial Class GeneralClass
             End If
 
 
-            If FlagCard = True Then
+            If Labelled = True Then
                 ' The table stores the same rounded value as the label, so column sums agree with
                 ' the displayed numbers.
                 Cart.AddIndexToTable(Cell.ColumnIndex, CDbl(Format(VolumeValue, Settings.VolumeText.TextPrecions)))

@@ -196,20 +196,20 @@ Partial Class GeneralClass
 
                 ' This is 2*sagitta/chord, which is the arc's bulge. For a semicircle with chord 2
                 ' and sagitta 1 it gives 1/(2*0.5) = 1.
-                Dim b4times2 As Double = TwoPoints3dDistance(p1, cp) / (TwoPoints3dDistance(p1Old, p4) * 0.5)
+                Dim bulge As Double = TwoPoints3dDistance(p1, cp) / (TwoPoints3dDistance(p1Old, p4) * 0.5)
 
                 Dim ln As New Line(p1Old, p4)
                 Dim ln2 As New Line(p1Old, cp)
                 ' Arcs flatter than this are kept as straight two-vertex segments.
-                If b4times2 > 0.0001 Then
+                If bulge > 0.0001 Then
                     ' The sign of the turn from the chord to the start-to-midpoint direction gives
                     ' the arc's direction, and so the sign of the bulge.
                     Dim roteAngle As Double = ln.Angle - ln2.Angle
                     If roteAngle > 0 Then
 
-                        tempPline.SetBulgeAt(0, b4times2)
+                        tempPline.SetBulgeAt(0, bulge)
                     ElseIf roteAngle < 0 Then
-                        tempPline.SetBulgeAt(0, b4times2 * -1)
+                        tempPline.SetBulgeAt(0, bulge * -1)
                     End If
                 End If
             ElseIf ObjType = "Autodesk.AutoCAD.DatabaseServices.Line" Then

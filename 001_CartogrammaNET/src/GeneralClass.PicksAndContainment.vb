@@ -128,10 +128,10 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
             UserPLineResult = _ed.GetEntity(UserPLineOptions)
             If UserPLineResult.Status = PromptStatus.OK Then
                 Try
-                    Dim valtozo = CType(_trans.GetObject(UserPLineResult.ObjectId, OpenMode.ForWrite), Entity).GetType.ToString.ToLower
+                    Dim entitytype = CType(_trans.GetObject(UserPLineResult.ObjectId, OpenMode.ForWrite), Entity).GetType.ToString.ToLower
                     Dim _pline As Polyline
 
-                    If valtozo = "autodesk.autocad.databaseservices.polyline3d" Then
+                    If entitytype = "autodesk.autocad.databaseservices.polyline3d" Then
                         Dim p3d As Polyline3d = _trans.GetObject(UserPLineResult.ObjectId, OpenMode.ForWrite)
                         _pline = New Polyline
 
@@ -240,11 +240,11 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
         For Each pt As Point3d In ptcoll
             ' Only intersections lying on the outline within 0.0001 are counted.
             If TwoPoints3dDistance(pt, Boundary.GetClosestPointTo(pt, True)) < 0.0001 Then
-                Dim bvcsp As Boolean = False
+                Dim onvertex As Boolean = False
 
                 For i = 0 To Boundary.NumberOfVertices - 1
                     If TwoPoints3dDistance(pt, Boundary.GetPoint3dAt(i)) < 0.0001 Then
-                        bvcsp = True
+                        onvertex = True
                         Dim pt1, pt2 As Point3d
                         'Ha PT egyezett egy csúccsal
                         Select Case i
@@ -267,7 +267,7 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
                         Exit For
                     End If
                 Next
-                If Not bvcsp Then
+                If Not onvertex Then
                     ptcoll3.Add(pt)
                 End If
 

@@ -227,7 +227,7 @@ Public Class ImplementClass
 
         Dim acadApp As Autodesk.AutoCAD.Interop.AcadApplication = Nothing
         Dim acadDoc As Autodesk.AutoCAD.Interop.AcadDocument = Nothing
-        Dim TemmXRDoc As XRDocumentClass
+        Dim NewXRDoc As XRDocumentClass
 
         Try
             acadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
@@ -240,14 +240,14 @@ Public Class ImplementClass
             Exit Sub
         End Try
 
-        TemmXRDoc = New XRDocumentClass
+        NewXRDoc = New XRDocumentClass
         ' A record with the active document's window handle and name is added only when no active
         ' record is reported. Interop failures are swallowed so InitEvents still runs.
         If XRDocuments.ActiveXRDocument Is Nothing Then 'need empty doc
             Try
-                TemmXRDoc.HWND = acadDoc.HWND32
-                TemmXRDoc.Name = acadDoc.Name
-                XRDocuments.XRDocuments.Add(TemmXRDoc)
+                NewXRDoc.HWND = acadDoc.HWND32
+                NewXRDoc.Name = acadDoc.Name
+                XRDocuments.XRDocuments.Add(NewXRDoc)
             Catch ex As System.Exception
             End Try
         End If
@@ -260,7 +260,7 @@ Public Class ImplementClass
 
         Dim acadApp As Autodesk.AutoCAD.Interop.AcadApplication = Nothing
         Dim acadDoc As Autodesk.AutoCAD.Interop.AcadDocument = Nothing
-        Dim TemmXRDoc As New XRDocumentClass
+        Dim NewXRDoc As New XRDocumentClass
 
         Try
             acadApp = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
@@ -274,9 +274,9 @@ Public Class ImplementClass
         ' record is reported. Interop failures are swallowed so InitEvents still runs.
         If XRDocuments.ActiveXRDocument Is Nothing Then 'need empty doc
             Try
-                TemmXRDoc.HWND = acadDoc.HWND32
-                TemmXRDoc.Name = acadDoc.Name
-                XRDocuments.XRDocuments.Add(TemmXRDoc)
+                NewXRDoc.HWND = acadDoc.HWND32
+                NewXRDoc.Name = acadDoc.Name
+                XRDocuments.XRDocuments.Add(NewXRDoc)
             Catch ex As System.Exception
             End Try
         End If
