@@ -60,13 +60,8 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d Add(Vector3d v) => new Point3d(X + v.X, Y + v.Y, Z + v.Z);
         public Point3d Subtract(Vector3d v) => new Point3d(X - v.X, Y - v.Y, Z - v.Z);
         public Point3d TransformBy(Matrix3d m) => m.Apply(this);
-        // the point in the plane's own axes, which follow the arbitrary-axis rule of an entity's normal
-        public Point2d Convert2d(Plane plane)
-        {
-            Vector3d n = plane.Normal, w = Math.Abs(n.X) < 1.0 / 64 && Math.Abs(n.Y) < 1.0 / 64 ? Vector3d.YAxis : Vector3d.ZAxis;
-            Vector3d ax = Vector3d.Cross(w, n).GetNormal(), ay = Vector3d.Cross(n, ax), d = plane.Origin.GetVectorTo(this);
-            return new Point2d(d.DotProduct(ax), d.DotProduct(ay));
-        }
+        // the point in the plane's axes (planes with a Z normal)
+        public Point2d Convert2d(Plane plane) => new Point2d(X - plane.Origin.X, Y - plane.Origin.Y);
         public bool IsEqualTo(Point3d p) => IsEqualTo(p, Tolerance.Global);
         public bool IsEqualTo(Point3d p, Tolerance t) => DistanceTo(p) <= t.EqualPoint;
         public double[] ToArray() => new[] { X, Y, Z };
@@ -92,7 +87,6 @@ namespace Autodesk.AutoCAD.Geometry
         public double Length => Math.Sqrt(X * X + Y * Y + Z * Z);
         public Vector3d GetNormal() { double l = Length; return l == 0 ? this : new Vector3d(X / l, Y / l, Z / l); }
         public double DotProduct(Vector3d v) => X * v.X + Y * v.Y + Z * v.Z;
-        internal static Vector3d Cross(Vector3d a, Vector3d b) => new Vector3d(a.Y * b.Z - a.Z * b.Y, a.Z * b.X - a.X * b.Z, a.X * b.Y - a.Y * b.X);
         public Vector3d MultiplyBy(double f) => new Vector3d(X * f, Y * f, Z * f);
         public Vector3d TransformBy(Matrix3d m) => m.Apply(this);
         // angle of the vector in the plane, from the X axis (planes with a Z normal)
@@ -194,8 +188,7 @@ namespace Autodesk.AutoCAD.Geometry
 
     public class Plane
     {
-        public Plane(Point3d origin, Vector3d normal) { Origin = origin; Normal = normal.GetNormal(); }
+        public Plane(Point3d origin, Vector3d normal) { Origin = origin; }
         internal Point3d Origin { get; }
-        internal Vector3d Normal { get; }
     }
 }

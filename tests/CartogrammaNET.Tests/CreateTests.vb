@@ -344,18 +344,7 @@ Public Class CreateTests
         Try
             Dim h As New HostDriver(Planes)
             Dim bnd = h.Session.Database.AllObjects.OfType(Of Polyline)().Single(Function(p) p.Layer = "B")
-            h.Run("C3D_NewCartogram_Create", {bnd.Handle.ToString(), "12,10", "30.5"},
-                  Sub(f)
-                      Dim d = DirectCast(f, CartogrammaDialog)
-                      d.CB_SurfaceEG.SelectedItem = "EG"
-                      d.CB_SurfaceFG.SelectedItem = "FG"
-                      d.Button_SelectBoundary.PerformClick()
-                      d.Button_PickStartPoint.PerformClick()
-                      d.Button_GetDirection.PerformClick()
-                      d.TB_SquareSize.Text = "12,5"
-                      d.OK_Button.PerformClick()
-                      If d.DialogResult <> DialogResult.OK Then d.Cancel_Button.PerformClick()
-                  End Sub)
+            h.CreateCartogram({bnd.Handle.ToString(), "12,10", "30.5"}, Sub(d) d.TB_SquareSize.Text = "12,5")
             Assert.Single(h.Windows)
             Dim squares = h.Session.Database.AllObjects.OfType(Of Polyline)().Where(Function(p) p.Layer = "CARTOGRAM_MESH" AndAlso p.Closed AndAlso Math.Abs(p.Area - 156.25) < 0.001).ToList()
             Assert.NotEmpty(squares)
@@ -397,7 +386,7 @@ Public Class CreateTests
             "SURFACE FG" & vbLf & "0,0,11 60,0,11 60,60,11 0,60,11 30,30,9.5" & vbLf & "END" & vbLf & StartTests.Boundary)
         Dim bnd = h.Session.Database.AllObjects.OfType(Of Polyline)().Single(Function(p) p.Layer = "B")
         h.CreateCartogram({bnd.Handle.ToString(), "10,10", "0"}, Sub(d) d.TB_SquareSize.Text = "20")
-        Dim cells = h.Listing.Split(ChrW(10)).Where(Function(l) l.Contains(" closed layer CARTOGRAM_MESH color BYBLOCK")).ToList()
+        Dim cells = SettingsTests.Cells(h)
         For Each quarter In {"(20,20) (30,20) (30,30) (20,30)", "(30,20) (40,20) (40,30) (30,30)", "(30,30) (40,30) (40,40) (30,40)", "(20,30) (30,30) (30,40) (20,40)"}
             Assert.Contains(cells, Function(c) quarter.Split(" "c).All(Function(v) c.Contains(v)) AndAlso c.Split("("c).Length = 5)
         Next

@@ -55,6 +55,8 @@ Public Class HostDriver
                 d.Button_GetDirection.PerformClick()
                 If setup IsNot Nothing Then setup(d)
                 d.OK_Button.PerformClick()
+                ' a check that fails leaves the dialog open: it is cancelled, so the run ends
+                If d.DialogResult <> DialogResult.OK Then d.Cancel_Button.PerformClick()
             End Sub}
         steps.AddRange(more)
         Run("C3D_NewCartogram_Create", lines, steps.ToArray())

@@ -53,7 +53,7 @@ Public Class SettingsTests
         End Using
     End Function
 
-    Private Shared Function Cells(h As HostDriver) As List(Of String)
+    Friend Shared Function Cells(h As HostDriver) As List(Of String)
         Return h.Listing.Split(ChrW(10)).Where(Function(l) l.Contains("Polyline") AndAlso l.Contains(" closed layer CARTOGRAM_MESH color BYBLOCK")).ToList()
     End Function
 
