@@ -84,8 +84,15 @@ Class BoundaryPLineJigClass
             poly.RemoveVertexAt(poly.NumberOfVertices - 1)
         End If
     End Sub
-    Public Sub Append()
-    End Sub
+    ''' <summary>
+    ''' Closes the drawn outline and appends it to _btr in _trans.
+    ''' </summary>
+    Public Function Append(_btr As BlockTableRecord, _trans As Transaction) As Polyline
+        Dim poly As Polyline = TryCast(Entity, Polyline)
+        poly.Closed = True
+        GeneralClass.AppendEntity(poly, _btr, _trans, 7, 0)
+        Return poly
+    End Function
 End Class
 
 ''' <summary>

@@ -109,10 +109,13 @@ Public Class CartogrammaDialog
         Dim s As Autodesk.AutoCAD.EditorInput.PromptStatus
 
         Do
-            ' None ends the input and leads to Append. Any other status besides OK leaves without
-            ' appending.
+            ' Each drag moves the last vertex, so a new one is added for the next point. None ends
+            ' the input, drops that unpicked vertex and leads to Append. Any other status besides
+            ' OK leaves without appending.
+            J.AddDummyVertex()
             s = ed.Drag(J).Status
             If s = Autodesk.AutoCAD.EditorInput.PromptStatus.None Then
+                J.RemoveLastVertex()
                 Exit Do
 
             ElseIf s <> Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
@@ -122,7 +125,12 @@ Public Class CartogrammaDialog
 
         Loop
 
-        J.Append()
+        ' The drawn outline is stored like a picked one.
+        Dim Boundary = J.Append(BTR, Transaction)
+        Label_BoundaryNotSelected.Text = CurrentLanguage.Messages.Selected
+        Cartogramm.Boundary = Boundary
+        Cartogramm.BoundaryOriginal = Boundary
+        Cartogramm.BoundaryID = Boundary.Id
         Show()
 
     End Sub

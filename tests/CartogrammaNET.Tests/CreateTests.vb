@@ -335,6 +335,23 @@ Public Class CreateTests
         Assert.DoesNotContain(h.Session.Database.AllObjects, Function(o) TypeOf o Is Hatch OrElse TypeOf o Is Table)
     End Sub
 
+    ''' <summary>An outline drawn with the draw-boundary button (four points, then Enter) is the boundary: it stays in the
+    ''' drawing, closed and linked, and the cells fill it. (The dialog keeps the button hidden: it is shown here.)</summary>
+    <Fact>
+    Public Sub ADrawnOutlineIsTheBoundary()
+        Dim h As New HostDriver(Planes)
+        h.CreateCartogram({"", "10,10", "0", "10,10", "50,10", "50,50", "10,50", "", ""},
+                          Sub(d)
+                              d.Button_DrawBoundary.Visible = True
+                              d.Button_DrawBoundary.PerformClick()
+                          End Sub)
+        Dim id = EditTests.CartIds(h).Single()
+        Dim drawn = EditTests.Tagged(h, id, ConstantModule.XDataKeyBndrOriginal).Cast(Of Polyline)().Single()
+        Assert.True(drawn.Closed)
+        Assert.Equal({"(10,10)", "(50,10)", "(50,50)", "(10,50)"}, Enumerable.Range(0, drawn.NumberOfVertices).Select(Function(i) drawn.GetPoint2dAt(i).ToString()))
+        Assert.Equal(1600, EditTests.CellAreas(h, id).Sum(), 6)
+    End Sub
+
     ''' <summary>In a Russian culture OK takes a square size typed with a decimal comma and the picked direction of 30.5°,
     ''' which the dialog shows as "30,5".</summary>
     <Fact>
