@@ -347,7 +347,7 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
                     End If
                 Next
             End If
-            Return True
+            Return PtInside > 0
         End If
 
     End Function
@@ -451,9 +451,8 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
             Dim reg2a As Region = dboc4(0)
             ' This subtracts the cell region from the boundary region, changing reg1a in place.
             reg1a.BooleanOperation(Autodesk.AutoCAD.DatabaseServices.BooleanOperationType.BoolSubtract, reg2a)
-            ' The result is True when more than 0.001 of boundary area is left uncovered by the
-            ' cell.
-            If reg1a.Area > 0.001 Then
+            ' The result is True when the cell covers more than 0.001 of the boundary's area.
+            If reg1a.Area < _boundary.Area - 0.001 Then
                 Return True
             End If
 

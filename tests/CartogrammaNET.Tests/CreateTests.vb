@@ -409,6 +409,22 @@ Public Class CreateTests
         Next
     End Sub
 
+    ''' <summary>A cell wholly outside the boundary is not inside by the vertex test nor by the region test; one inside is.</summary>
+    <Fact>
+    Public Sub ACellOutsideTheBoundaryIsNotInside()
+        Dim square = Function(x As Double, size As Double)
+                         Dim p As New Polyline
+                         For Each v In {New Point2d(x, 0), New Point2d(x + size, 0), New Point2d(x + size, size), New Point2d(x, size)}
+                             p.AddVertexAt(p.NumberOfVertices, v, 0, 0, 0)
+                         Next
+                         p.Closed = True
+                         Return p
+                     End Function
+        Dim bnd = square(0, 20), outside = square(30, 10), inside = square(5, 10)
+        Assert.Equal({False, True}, {GeneralClass.IsPLineInsideBoundary(bnd, outside, Nothing, Nothing), GeneralClass.IsPLineInsideBoundary(bnd, inside, Nothing, Nothing)})
+        Assert.Equal({False, True}, {GeneralClass.isPlineInsideBoundary5(bnd, outside, Nothing, Nothing), GeneralClass.isPlineInsideBoundary5(bnd, inside, Nothing, Nothing)})
+    End Sub
+
     ''' <summary>Two polylines that cross once give that one crossing.</summary>
     <Fact>
     Public Sub OneCrossingOfTwoPolylinesIsKept()
