@@ -89,6 +89,7 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
 
             'Adijuk hozzá a bound-ot:
             IdColl.Add(Cart.BoundaryID)
+            objVolFract.BoundariesDefinition.AddBoundaries(IdColl, 0.1, Autodesk.Civil.SurfaceBoundaryType.Outer, True)
             Return objVolFract
         Catch ex As Exception
             MsgBox(ex.Message)

@@ -173,7 +173,7 @@ namespace Autodesk.AECC.Interop.Land
         {
             var id = Com.Managed(entity).ObjectId;
             owner.Change(s => s.BoundariesDefinition.AddBoundaries(new ObjectIdCollection(new[] { id }), midOrdinateDistance,
-                (SurfaceBoundaryType)(int)type, nonDestructive));
+                (Autodesk.Civil.SurfaceBoundaryType)(int)type, nonDestructive));
         }
     }
 

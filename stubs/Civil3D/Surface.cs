@@ -9,9 +9,13 @@ using Autodesk.AutoCAD.Geometry;
 using NetTopologySuite.Geometries;
 using AcEntity = Autodesk.AutoCAD.DatabaseServices.Entity;
 
-namespace Autodesk.Civil.DatabaseServices
+namespace Autodesk.Civil
 {
     public enum SurfaceBoundaryType { Outer = 0, Hide = 1, Show = 2, DataClip = 3 }
+}
+
+namespace Autodesk.Civil.DatabaseServices
+{
 
     public struct SurfaceVolumeInfo
     {
