@@ -314,7 +314,7 @@ AAssign:
             Dim tv As TypedValue
 
             Dim curDb As Database = ent.Database
-            If Not ent.IsReadEnabled Then ent.UpgradeOpen()
+            If Not ent.IsWriteEnabled Then ent.UpgradeOpen()
 
 
             Dim edic As ObjectId = ent.ExtensionDictionary
@@ -357,7 +357,7 @@ AAssign:
         If Not cart.WithOutBoundary Then
             'open DBDictionary to write data
             Dim ent As Entity = cart.BoundaryOriginal
-            If Not ent.IsReadEnabled Then ent.UpgradeOpen()
+            If Not ent.IsWriteEnabled Then ent.UpgradeOpen()
             ' An extension dictionary that is null or erased is recreated, because GetObject below
             ' needs a live one.
             If ent.ExtensionDictionary.IsNull = True Then ent.CreateExtensionDictionary()
@@ -929,7 +929,7 @@ AAssign:
         ' entity gets an extension dictionary if it lacks one.
         For Each pl As Polyline In Cart.Splitters.Polylines
             Try
-                If Not pl.IsReadEnabled Then pl.UpgradeOpen()
+                If Not pl.IsWriteEnabled Then pl.UpgradeOpen()
                 Dim EDic As ObjectId = pl.ExtensionDictionary
                 If EDic.IsNull Then pl.CreateExtensionDictionary()
                 EDic = pl.ExtensionDictionary
@@ -963,7 +963,7 @@ AAssign:
         Next
         For Each line As Autodesk.AutoCAD.DatabaseServices.Line In Cart.Splitters.Lines
             Try
-                If Not line.IsReadEnabled Then line.UpgradeOpen()
+                If Not line.IsWriteEnabled Then line.UpgradeOpen()
                 Dim EDic As ObjectId = line.ExtensionDictionary
                 If EDic.IsNull Then line.CreateExtensionDictionary()
                 EDic = line.ExtensionDictionary
@@ -995,7 +995,7 @@ AAssign:
         Next
         For Each ALIGN As Alignment In Cart.Splitters.Alignments
             Try
-                If Not ALIGN.IsReadEnabled Then ALIGN.UpgradeOpen()
+                If Not ALIGN.IsWriteEnabled Then ALIGN.UpgradeOpen()
                 Dim EDic As ObjectId = ALIGN.ExtensionDictionary
                 If EDic.IsNull Then ALIGN.CreateExtensionDictionary()
                 EDic = ALIGN.ExtensionDictionary
@@ -1027,7 +1027,7 @@ AAssign:
         Next
         For Each featureLine As FeatureLine In Cart.Splitters.FeatureLines
             Try
-                If Not featureLine.IsReadEnabled Then featureLine.UpgradeOpen()
+                If Not featureLine.IsWriteEnabled Then featureLine.UpgradeOpen()
                 Dim EDic As ObjectId = featureLine.ExtensionDictionary
                 If EDic.IsNull Then featureLine.CreateExtensionDictionary()
                 EDic = featureLine.ExtensionDictionary
