@@ -30,16 +30,19 @@ Public Class StatusDialog
     ''' step.
     ''' </summary>
     Friend Sub SetMax1(ByVal _maxvalue As Integer)
+        If GR1 IsNot Nothing Then GR1.Dispose()
         GR1 = Panel1.CreateGraphics()
         Max1 = _maxvalue
     End Sub
 
     Friend Sub SetMax2(ByVal _maxvalue As Integer)
+        If GR2 IsNot Nothing Then GR2.Dispose()
         GR2 = Panel2.CreateGraphics()
         Max2 = _maxvalue
     End Sub
 
     Friend Sub SetMax3(ByVal _maxvalue As Integer)
+        If GR3 IsNot Nothing Then GR3.Dispose()
         GR3 = Panel3.CreateGraphics()
         Max3 = _maxvalue
     End Sub
@@ -51,6 +54,7 @@ Public Class StatusDialog
         ' The Double result is rounded into an Integer width, e.g. 334 * 50 / 100 = 167 pixels; a
         ' maximum of zero makes that conversion overflow.
         _barwidth = Panel1.Width * Value1 / Max1
+        If GR1 IsNot Nothing Then GR1.Dispose()
         GR1 = Panel1.CreateGraphics()
         ' The fill is drawn straight onto the panel and not kept, so a repaint of the panel clears
         ' it until the next call.
@@ -63,6 +67,7 @@ Public Class StatusDialog
 
         Value2 += _addvalue
         _barwidth = Panel2.Width * Value2 / Max2
+        If GR2 IsNot Nothing Then GR2.Dispose()
         GR2 = Panel2.CreateGraphics()
         GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel2.Height)))
     End Sub
@@ -72,6 +77,7 @@ Public Class StatusDialog
 
         Value3 += _addvalue
         _barwidth = Panel3.Width * Value3 / Max3
+        If GR3 IsNot Nothing Then GR3.Dispose()
         GR3 = Panel3.CreateGraphics()
         GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel3.Height)))
     End Sub
@@ -81,6 +87,7 @@ Public Class StatusDialog
 
         Value1 += 1
         _barwidth = Panel1.Width * Value1 / Max1
+        If GR1 IsNot Nothing Then GR1.Dispose()
         GR1 = Panel1.CreateGraphics()
         GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel1.Height)))
     End Sub
@@ -90,6 +97,7 @@ Public Class StatusDialog
 
         Value2 += 1
         _barwidth = Panel2.Width * Value2 / Max2
+        If GR2 IsNot Nothing Then GR2.Dispose()
         GR2 = Panel2.CreateGraphics()
         GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel2.Height)))
     End Sub
@@ -99,6 +107,7 @@ Public Class StatusDialog
 
         Value3 += 1
         _barwidth = Panel3.Width * Value3 / Max3
+        If GR3 IsNot Nothing Then GR3.Dispose()
         GR3 = Panel3.CreateGraphics()
         ' Only 1 selects red; any other value, including the default, paints blue over the whole
         ' bar.
@@ -120,6 +129,7 @@ Public Class StatusDialog
 
         Value1 += _loopcost / _loopmax
         _barwidth = Panel1.Width * Value1 / Max1
+        If GR1 IsNot Nothing Then GR1.Dispose()
         GR1 = Panel1.CreateGraphics()
         GR1.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel1.Height)))
         _loopvalue += 1
@@ -130,6 +140,7 @@ Public Class StatusDialog
 
         Value2 += _loopcost / _loopmax
         _barwidth = Panel2.Width * Value2 / Max2
+        If GR2 IsNot Nothing Then GR2.Dispose()
         GR2 = Panel2.CreateGraphics()
         GR2.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel2.Height)))
         _loopvalue += 1
@@ -140,6 +151,7 @@ Public Class StatusDialog
 
         Value3 += _loopcost / _loopmax
         _barwidth = Panel3.Width * Value3 / Max3
+        If GR3 IsNot Nothing Then GR3.Dispose()
         GR3 = Panel3.CreateGraphics()
         GR3.FillRectangle(Brushes.DodgerBlue, New Rectangle(New Point(0, 0), New Size(_barwidth, Panel3.Height)))
         _loopvalue += 1
