@@ -372,8 +372,8 @@ Public Class MainClass
                                     Exit Sub
                             End Select
 
-                            ' The dialog and the deletion run only when the record read back has
-                            ' an ID.
+                            ' The dialog, the deletion and the rebuild run only when the record
+                            ' read back has an ID.
                             If R.ID <> "" Then
 
                                 Dim CartDialog As New CartogrammaDialog()
@@ -454,6 +454,9 @@ Public Class MainClass
                                     Exit Sub
                                 End If
 
+                            Else
+                                ' No record has this ID: there is no map to edit.
+                                Exit Sub
                             End If
                         Else
                             cEd.WriteMessage(vbLf & CurrentLanguage.Messages.SelectedEntNotCart)
@@ -689,6 +692,8 @@ Public Class MainClass
 
                                 'Clear boundary XData
                                 ClearXDataBoundary(R.ID, TR)
+                            Else
+                                Exit Sub
                             End If
 
                         Else

@@ -135,6 +135,23 @@ Public Class EditTests
         Assert.Contains("A1     Polyline", h.Listing)
     End Sub
 
+    ''' <summary>Edit and Update of an entity whose cartogram has no record left change nothing and do not fail.</summary>
+    <Fact>
+    Public Sub EditAndUpdateOfAnEntityWithoutARecordChangeNothing()
+        Dim h As New HostDriver(Drawing)
+        Create(h, "A1", "10,10", "0", "20")
+        Dim id = CartIds(h)(0), label = Tagged(h, id).OfType(Of DBText).First().Handle.ToString()
+        Using tr = h.Session.Database.TransactionManager.StartTransaction()
+            XDataClass.DeleteCartIDFromNOD(tr, id, Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument)
+            tr.Commit()
+        End Using
+        Dim listing = h.Listing
+        h.Run("C3D_NewCartogram_Edit", {label})
+        h.Run("C3D_NewCartogram_Update", {label})
+        Assert.Equal(listing, h.Listing)
+        Assert.DoesNotContain("Unhandled exception", h.Output.ToString())
+    End Sub
+
     <Fact>
     Public Sub NonCartogramPicksAndCancelsChangeNothing()
         Dim h = TwoCartograms()
@@ -151,6 +168,7 @@ Public Class EditTests
                   DirectCast(f, CartogrammaDialog).TB_SquareSize.Text = "10"
                   DirectCast(f, CartogrammaDialog).Cancel_Button.PerformClick()
               End Sub)
+        IO.File.WriteAllText("/tmp/dbg.txt", h.Output.ToString() & vbLf & String.Join(vbLf, h.Windows))
         Assert.Equal(listing, h.Listing)
     End Sub
 
