@@ -26,18 +26,23 @@ namespace QUATALIA.Tests
 
         // Runs QUATALIA with the alignment panel set (report type 0/1/2, columns added from the property list, step,
         // output) and OK; returns the data rows the stand-in Excel printed or the drawing table holds.
-        static List<string[]> Report(HostDriver h, string align, int kind, string[] props, bool excel, string step = "20")
+        static List<string[]> Report(HostDriver h, string align, int kind, string[] props, bool excel, string step = "20", bool pick = false)
         {
             var console = Console.Out; var sw = new StringWriter();
             Exception error = null;
             Console.SetOut(sw);
             try
             {
-                h.Run("QUATALIA", new[] { "10,20" }, f =>
+                var handle = h.Session.Database.AllObjects.OfType<Autodesk.Civil.DatabaseServices.Alignment>().Single(a => a.Name == align).Handle.ToString();
+                h.Run("QUATALIA", pick ? new[] { handle, "10,20" } : new[] { "10,20" }, f =>
                 {
                     var p = Panel(f);
-                    Get<ComboBox>(p, "cb_sites").SelectedItem = "Site 1";
-                    Get<ComboBox>(p, "cb_alignments").SelectedItem = align;
+                    if (pick) Call(p, "button_pickalignment_Click", null, null);   // picked in the drawing: its site and name are selected
+                    else
+                    {
+                        Get<ComboBox>(p, "cb_sites").SelectedItem = "Site 1";
+                        Get<ComboBox>(p, "cb_alignments").SelectedItem = align;
+                    }
                     Get<ComboBox>(p, "cb_reporttype").SelectedIndex = kind;
                     var dgv = Get<DataGridView>(p, "dgv_table");
                     foreach (var prop in props)
@@ -157,6 +162,8 @@ namespace QUATALIA.Tests
         {
             var rows = Report(new HostDriver(Drawing), "Spiral", 0, new[] { "Тип элемента" }, true);
             Assert.Equal(new[] { "прямая", "переходная", "кривая", "переходная", "прямая" }, rows.Select(r => r[0]));
+            // picked in the drawing, though not its site's first alignment
+            Assert.Equal(rows, Report(new HostDriver(Drawing), "Spiral", 0, new[] { "Тип элемента" }, true, pick: true));
         }
 
         [Fact]

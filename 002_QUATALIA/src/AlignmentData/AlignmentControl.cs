@@ -661,13 +661,14 @@ namespace QUATALIA.AlignmentData
 			this.Hide();
 			if (GeneralClass.PickAlignment(out align, ed))
 			{
+				Alignment _align = align; // the site combo's handler puts the site's first alignment into align
 				if (!align.IsSiteless)
 				{
 					st = (Site)align.SiteId.GetObject(OpenMode.ForRead);
 					cb_sites.SelectedItem = st.Name;
-					cb_alignments.SelectedItem = align.Name;
 				}
 				else { cb_sites.SelectedIndex = 0; }
+				cb_alignments.SelectedItem = _align.Name;
 			}
 			this.Show();
 		}
