@@ -105,7 +105,9 @@ namespace QUATALIA.Tests
                     (1000 + 0.6 * s).ToString("0.00"), (2000 + 0.8 * s).ToString("0.00") };
             }).ToList();
             var h = new HostDriver("tests/QUATALIA.Tests/profile.txt");
-            AssertReport(Report(h, 1, true, p => Get<TextBox>(p, "tb_interval").Text = "20", cols), cols, rows);
+            string start = null;
+            AssertReport(Report(h, 1, true, p => { start = Get<TextBox>(p, "tb_startstation").Text; Get<TextBox>(p, "tb_interval").Text = "20"; }, cols), cols, rows);
+            Assert.Equal(Sta(S0), start);                                                // the automatic range starts where the profile does
             AssertReport(Report(h, 1, false, p => Get<TextBox>(p, "tb_interval").Text = "20", cols), cols, rows);
         }
 

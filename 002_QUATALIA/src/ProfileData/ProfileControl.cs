@@ -295,10 +295,10 @@ namespace QUATALIA.ProfileData {
             tb_startstation.Clear();
             tb_endstation.Clear();
             if (selectedalignment != null && selectedprofile != null) {
-                // The start is the smaller of the two starting stations and the end is the smaller
-                // of the two ending stations. For example, alignment 0–1000 and profile 50–900
-                // give 0 and 900.
-                if (selectedalignment.StartingStation < selectedprofile.StartingStation) {
+                // The range is where both run: the start is the larger of the two starting
+                // stations and the end is the smaller of the two ending stations. For example,
+                // alignment 0–1000 and profile 50–900 give 50 and 900.
+                if (selectedalignment.StartingStation > selectedprofile.StartingStation) {
                     startstation = selectedalignment.StartingStation;
                 }
                 else {
