@@ -16,7 +16,6 @@ namespace Autodesk.Civil
 
 namespace Autodesk.Civil.DatabaseServices
 {
-
     public struct SurfaceVolumeInfo
     {
         internal SurfaceVolumeInfo(double cut, double fill) { Cut = cut; Fill = fill; }

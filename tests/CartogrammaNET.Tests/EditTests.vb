@@ -168,7 +168,6 @@ Public Class EditTests
                   DirectCast(f, CartogrammaDialog).TB_SquareSize.Text = "10"
                   DirectCast(f, CartogrammaDialog).Cancel_Button.PerformClick()
               End Sub)
-        IO.File.WriteAllText("/tmp/dbg.txt", h.Output.ToString() & vbLf & String.Join(vbLf, h.Windows))
         Assert.Equal(listing, h.Listing)
     End Sub
 

@@ -33,8 +33,9 @@ namespace QUATALIA.Tests
             Console.SetOut(sw);
             try
             {
-                var handle = h.Session.Database.AllObjects.OfType<Autodesk.Civil.DatabaseServices.Alignment>().Single(a => a.Name == align).Handle.ToString();
-                h.Run("QUATALIA", pick ? new[] { handle, "10,20" } : new[] { "10,20" }, f =>
+                var answers = pick ? new[] { h.Session.Database.AllObjects.OfType<Autodesk.Civil.DatabaseServices.Alignment>().Single(a => a.Name == align).Handle.ToString(), "10,20" }
+                    : new[] { "10,20" };
+                h.Run("QUATALIA", answers, f =>
                 {
                     var p = Panel(f);
                     if (pick) Call(p, "button_pickalignment_Click", null, null);   // picked in the drawing: its site and name are selected
