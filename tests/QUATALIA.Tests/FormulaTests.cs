@@ -115,12 +115,16 @@ namespace QUATALIA.Tests
                     Call(d, "button_delete_Click", null, null);
                     Create(d, 1, 0);
                     Create(d, 1, 1);
+                    Create(d, 0, 2);
+                    Create(d, 1, 0);
                     Get<Button>(d, "btn_ok").PerformClick();
                 },
                     Compose("Ф1", "АБС([Длина]*2+1)/3"),
                     Compose("Лишняя", "[Длина]"),
                     Compose("Ф2", "МАКС([Начальная отметка]-100,[Конечная отметка]-100)*2+1"),
-                    Compose("Ф3", "МИН([Отметка],103)-[Пикет]/50"));
+                    Compose("Ф3", "МИН([Отметка],103)-[Пикет]/50"),
+                    Compose("Ф4", "[Угол поворота]*2"),
+                    Compose("Ф5", "[Уклон]*100"));
                 Assert.True(File.Exists(Xml));
                 Restart();
 
@@ -129,10 +133,15 @@ namespace QUATALIA.Tests
                 Assert.DoesNotContain("Лишняя", offered);
                 Assert.Equal(Rows(Lengths.Select(l => new[] { F(l), F((l * 2 + 1) / 3) })), Rows(rows));
 
-                rows = Report(1, 0, out offered, "Начальная отметка@0.0000", "Конечная отметка@0.0000", "Ф2@0.0000");
-                Assert.Equal(new[] { "Ф2" }, offered.Intersect(new[] { "Ф1", "Ф2", "Ф3" }));
+                // the start and end PIs have no deflection; the arc turns 90 degrees left
+                rows = Report(0, 2, out offered, "Ф4@0.0000");
+                Assert.Equal(new[] { double.NaN, Math.PI, double.NaN }.Select(F), rows.Select(r => r[0]));
+
+                rows = Report(1, 0, out offered, "Начальная отметка@0.0000", "Конечная отметка@0.0000", "Ф2@0.0000", "Ф5@0.0000");
+                Assert.Equal(new[] { "Ф2", "Ф5" }, offered.Intersect(new[] { "Ф1", "Ф2", "Ф3", "Ф5" }));
                 var ends = new[] { (0.0, Bvc), (Bvc, Evc), (Evc, 350.0) };
-                Assert.Equal(Rows(ends.Select(e => new[] { F(Z(e.Item1)), F(Z(e.Item2)), F(Math.Max(Z(e.Item1) - 100, Z(e.Item2) - 100) * 2 + 1) })),
+                var grades = new[] { G1 * 100, double.NaN, G2 * 100 };                   // a tangent's grade; the parabola has none
+                Assert.Equal(Rows(ends.Select((e, i) => new[] { F(Z(e.Item1)), F(Z(e.Item2)), F(Math.Max(Z(e.Item1) - 100, Z(e.Item2) - 100) * 2 + 1), F(grades[i]) })),
                     Rows(rows));
 
                 rows = Report(1, 1, out offered, "Отметка@0.0000", "Ф3@0.0000");

@@ -2205,12 +2205,22 @@ namespace QUATALIA.AlignmentData
                 }
             }
             /// <summary>
-            /// Reads _pi.Arc without checking PIType, so it needs a PI that has an arc. The result
-            /// is in radians.
+            /// The same deflection as the table's, in radians: NaN for the start and end PIs, the
+            /// wrapped change of direction for two lines.
             /// </summary>
             internal static double Delta( AlignmentPIClass _pi, bool _abs = false )
             {
                 var delta = 0.0 ;
+                if( _pi.PIType == AlignmentPIEnum.AlignmentStartEnd )
+                {
+                    return double.NaN ;
+                }
+                if( _pi.PIType == AlignmentPIEnum.Lines )
+                {
+                    delta = _pi.Line2.Direction - _pi.Line1.Direction ;
+                    delta = delta - 2 * Math.PI * Math.Ceiling( ( delta - Math.PI ) / ( 2 * Math.PI ) ) ;
+                    return _abs ? Math.Abs( delta ) : delta ;
+                }
                 delta = _pi.Arc.Delta ;
                 if( _pi.Spiral1 != null )
                 {

@@ -632,7 +632,7 @@ namespace QUATALIA.ProfileData
 
             /// <summary>
             /// A tangent gives its grade and a circular entity the curve's GradeIn. Every other type
-            /// gives "" (NaN in the double overload, which has no tangent case).
+            /// gives "" (NaN in the double overload).
             /// </summary>
             internal static string Grade(ProfileEntity _ent, string _precision)
             {
@@ -652,6 +652,8 @@ namespace QUATALIA.ProfileData
             {
                 switch (_ent.EntityType)
                 {
+                    case ProfileEntityType.Tangent:
+                        return ((ProfileTangent)_ent).Grade;
                     case ProfileEntityType.Circular:
                         ProfileCircular _arc = (ProfileCircular)_ent;
                         return _arc.GradeIn;
