@@ -167,6 +167,31 @@ namespace QUATALIA.Tests
             Assert.Equal(rows, Report(new HostDriver(Drawing), "Spiral", 0, new[] { "Тип элемента" }, true, pick: true));
         }
 
+        // No alignment stands without a site here, so the site-less entry the alignment and profile panels open with gives
+        // none: a station typed in the manual range stays as typed.
+        [Fact]
+        public void AStationTypedWhileNoAlignmentIsSelectedStaysAsTyped()
+        {
+            var typed = new List<string>();
+            new HostDriver(Drawing).Run("QUATALIA", new string[0], f =>
+            {
+                foreach (var panel in new[] { "linklabel_alignment_LinkClicked", "linklabel_profile_LinkClicked" })
+                {
+                    Call(f, panel, null, null);
+                    var p = Panel(f);
+                    Get<RadioButton>(p, "rb_stationmanual").Checked = true;
+                    foreach (var tb in new[] { "tb_startstation", "tb_endstation" })
+                    {
+                        Get<TextBox>(p, tb).Text = "20";
+                        try { Call(p, tb + "_Leave", null, null); } catch (Exception e) { typed.Add(e.InnerException.Message); }
+                        typed.Add(Get<TextBox>(p, tb).Text);
+                    }
+                }
+                f.Close();
+            });
+            Assert.Equal(new[] { "20", "20", "20", "20" }, typed);
+        }
+
         [Fact]
         public void OkIsRefusedWithoutColumnsAndWithAStepOfZero()
         {

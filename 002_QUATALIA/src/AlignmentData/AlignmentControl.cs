@@ -711,7 +711,7 @@ namespace QUATALIA.AlignmentData
 
 		private void tb_startstation_Leave(object sender, EventArgs e)
 		{
-			if (Double.TryParse(tb_startstation.Text.Replace("+", ""), out startstation))
+			if (align != null && Double.TryParse(tb_startstation.Text.Replace("+", ""), out startstation))
 			{
 				tb_startstation.Text = align.GetStationStringWithEquations(startstation);
 			}
@@ -724,7 +724,7 @@ namespace QUATALIA.AlignmentData
 
 		private void tb_endstation_Leave(object sender, EventArgs e)
 		{
-			if (Double.TryParse(tb_endstation.Text.Replace("+", ""), out endstation))
+			if (align != null && Double.TryParse(tb_endstation.Text.Replace("+", ""), out endstation))
 			{
 				tb_endstation.Text = align.GetStationStringWithEquations(endstation);
 			}

@@ -623,7 +623,7 @@ namespace QUATALIA.ProfileData {
         /// </summary>
         private void tb_startstation_Leave(object sender, EventArgs e) {
             double _station;
-            if (double.TryParse(tb_startstation.Text.Replace("+",""), out _station)) {
+            if (selectedalignment != null && double.TryParse(tb_startstation.Text.Replace("+",""), out _station)) {
                 if (_station >= startstation) {
                     startstation = _station;
                     tb_startstation.Text = selectedalignment.GetStationStringWithEquations(startstation);
@@ -639,7 +639,7 @@ namespace QUATALIA.ProfileData {
         /// </summary>
         private void tb_endstation_Leave(object sender, EventArgs e) {
             double _station;
-            if (double.TryParse(tb_endstation.Text.Replace("+", ""), out _station)) {
+            if (selectedalignment != null && double.TryParse(tb_endstation.Text.Replace("+", ""), out _station)) {
                 if (_station <= endstation) {
                     endstation = _station;
                     tb_endstation.Text = selectedalignment.GetStationStringWithEquations(endstation);
