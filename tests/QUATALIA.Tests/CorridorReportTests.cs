@@ -41,7 +41,8 @@ namespace QUATALIA.Tests
         // the Excel sheet's printed grid or the drawing table's cells, title row first.
         static List<string[]> Report(HostDriver h, bool excel, Action<Control> more, params string[] columns)
         {
-            return h.Report(excel, f =>
+            Exception error = null;
+            var seen = h.Report(excel, f =>
             {
                 Call(f, "linklabel_corridor_LinkClicked", null, null);
                 var p = Panel(f);
@@ -61,9 +62,11 @@ namespace QUATALIA.Tests
                 more?.Invoke(p);
                 Get<RadioButton>(p, excel ? "rb_outexcel" : "rb_outacad").Checked = true;
                 Get<TextBox>(f, "tb_reportname").Text = "Коридор";
-                Get<Button>(f, "btn_ok").PerformClick();
+                try { Get<Button>(f, "btn_ok").PerformClick(); } catch (Exception e) { error = e; }
                 f.Close();
             });
+            if (error != null) throw error;
+            return seen;
         }
 
         // Title, header names, then the rows.
@@ -97,17 +100,24 @@ namespace QUATALIA.Tests
         }
 
         // A column's property changed in the table to a code property leaves its precision cell empty (no precision
-        // applies to a code); the report still gives the code at each station.
+        // applies to a code); the report still gives the code at each station, also under a culture with a decimal comma.
         [Fact]
         public void ACodeColumnWithoutAPrecisionGivesTheCode()
         {
             var h = new HostDriver("tests/QUATALIA.Tests/corridor.txt");
-            var seen = Report(h, false, p =>
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("ru-RU");
+            List<string[]> seen;
+            try
             {
-                var g = Get<DataGridView>(p, "dgv_table");
-                g.Rows[3].Cells[1].Value = "Код фигуры";
-                Call(p, "dgv_table_CellEndEdit", null, new DataGridViewCellEventArgs(1, 3));
-            }, "Пикет", "Площадь фигуры@Pave");
+                seen = Report(h, false, p =>
+                {
+                    var g = Get<DataGridView>(p, "dgv_table");
+                    g.Rows[3].Cells[1].Value = "Код фигуры";
+                    Call(p, "dgv_table_CellEndEdit", null, new DataGridViewCellEventArgs(1, 3));
+                }, "Пикет", "Площадь фигуры@Pave");
+            }
+            finally { CultureInfo.CurrentCulture = culture; }
             var stations = Regions.SelectMany(RegionStations).Distinct().OrderBy(s => s).ToList();
             Assert.Equal(stations.Select(s => Sta(s) + " Pave"), seen.Skip(2).Select(r => r[0] + " " + r[1]));
         }

@@ -151,10 +151,11 @@ namespace QUATALIA.CorridorData
             // the same order as the stations array, so the indices also point into stations.
             startstation = cb_startstation.SelectedIndex;
             endstation = cb_endstation.SelectedIndex;
-            // The station strings use the alignment's station format. For example, "1+250.00"
-            // becomes "1250.00" once the "+" is dropped, which converts to 1250.0.
-            startstation_d = Convert.ToDouble(cb_startstation.SelectedItem.ToString().Replace("+", ""));
-            endstation_d = Convert.ToDouble(cb_endstation.SelectedItem.ToString().Replace("+", ""));
+            // The station strings use the alignment's station format, with a decimal point in any
+            // culture. For example, "1+250.00" becomes "1250.00" once the "+" is dropped, which
+            // converts to 1250.0.
+            startstation_d = Convert.ToDouble(cb_startstation.SelectedItem.ToString().Replace("+", ""), System.Globalization.CultureInfo.InvariantCulture);
+            endstation_d = Convert.ToDouble(cb_endstation.SelectedItem.ToString().Replace("+", ""), System.Globalization.CultureInfo.InvariantCulture);
             if (rb_outexcel.Checked)
             {
                 output = OutputTypeEnum.ToExcel;
