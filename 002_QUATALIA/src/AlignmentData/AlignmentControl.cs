@@ -882,7 +882,8 @@ namespace QUATALIA.AlignmentData
 
 		private void dgv_table_RowsRemoved(object sender, DataGridViewRowsRemovedEventArgs e)
 		{
-			if (dgv_table.ColumnCount == 1)
+			// The rows go with the last column, which may already be gone.
+			if (dgv_table.ColumnCount <= 1)
 			{
 				cb_sites.Enabled = true;
 				cb_alignments.Enabled = true;

@@ -815,7 +815,8 @@ namespace QUATALIA.CorridorData
 
         private void dgv_table_RowsRemoved(object sender, DataGridViewRowsRemovedEventArgs e)
         {
-            if (dgv_table.ColumnCount == 1)
+            // The rows go with the last column, which may already be gone.
+            if (dgv_table.ColumnCount <= 1)
             {
                 cb_corridors.Enabled = true;
                 cb_baselines.Enabled = true;

@@ -744,12 +744,12 @@ namespace QUATALIA.ProfileData {
             }
         }
         /// <summary>
-        /// Re-enables the selectors that RowsAdded locked, but only when rows are removed while the
-        /// column count is 1.
+        /// Re-enables the selectors that RowsAdded locked, when rows are removed with the last
+        /// column: the column count is then 1 or already 0.
         /// </summary>
         private void dgv_table_RowsRemoved(object sender, DataGridViewRowsRemovedEventArgs e)
         {
-            if (dgv_table.ColumnCount == 1)
+            if (dgv_table.ColumnCount <= 1)
             {
                 cb_site.Enabled = true;
                 cb_alignment.Enabled = true;
