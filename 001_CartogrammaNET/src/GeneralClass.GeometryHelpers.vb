@@ -93,12 +93,13 @@ Partial Class GeneralClass
                 Dim parameter As Double = _pline.GetParameterAtPoint(cp)
 
                 Dim ptnew As New Point2d(_point.X, _point.Y)
-                Dim ln As New Line(_pline.GetPoint3dAt(Truncate(Floor(parameter))), _pline.GetPoint3dAt(Truncate(Floor(parameter)) + 1))
+                ' On a closed polyline the closing segment ends at vertex 0.
+                Dim ln As New Line(_pline.GetPoint3dAt(Truncate(Floor(parameter))), _pline.GetPoint3dAt((Truncate(Floor(parameter)) + 1) Mod _pline.NumberOfVertices))
                 Dim cp_ As Point3d = _pline.GetClosestPointTo(New Point3d((ln.StartPoint.X + ln.EndPoint.X) / 2, (ln.StartPoint.Y + ln.EndPoint.Y) / 2, 0), False)
                 Dim ln2 As New Line(New Point3d((ln.StartPoint.X + ln.EndPoint.X) / 2, (ln.StartPoint.Y + ln.EndPoint.Y) / 2, 0), cp_)
 
                 Dim ln4 As New Line(_pline.GetPoint3dAt(Truncate(Floor(parameter))), cp)
-                Dim ln5 As New Line(cp, _pline.GetPoint3dAt(Truncate(Floor(parameter)) + 1))
+                Dim ln5 As New Line(cp, _pline.GetPoint3dAt((Truncate(Floor(parameter)) + 1) Mod _pline.NumberOfVertices))
                 Dim cp_2 As Point3d = _pline.GetClosestPointTo(New Point3d((ln4.StartPoint.X + ln4.EndPoint.X) / 2, (ln4.StartPoint.Y + ln4.EndPoint.Y) / 2, 0), False)
                 Dim ln6 As New Line(New Point3d((ln4.StartPoint.X + ln4.EndPoint.X) / 2, (ln4.StartPoint.Y + ln4.EndPoint.Y) / 2, 0), cp_2)
                 Dim cp_3 As Point3d = _pline.GetClosestPointTo(New Point3d((ln5.StartPoint.X + ln5.EndPoint.X) / 2, (ln5.StartPoint.Y + ln5.EndPoint.Y) / 2, 0), False)
@@ -191,7 +192,9 @@ Partial Class GeneralClass
                 Dim p1Old As Point3d = Arc.StartPoint
                 Dim p4 As Point3d = Arc.EndPoint
                 Dim p1 As Point3d = New Point3d((p1Old.X + p4.X) / 2, (p1Old.Y + p4.Y) / 2, 0)
-                Dim cp As Point3d = Arc.GetClosestPointTo(p1, False)
+                ' The arc's midpoint: the point closest to the chord's midpoint is an end of an arc
+                ' larger than a semicircle.
+                Dim cp As Point3d = Arc.GetPointAtParameter((Arc.StartParam + Arc.EndParam) / 2)
                 Dim parameter As Double = Arc.GetParameterAtPoint(cp)
 
                 ' This is 2*sagitta/chord, which is the arc's bulge. For a semicircle with chord 2
@@ -203,8 +206,9 @@ Partial Class GeneralClass
                 ' Arcs flatter than this are kept as straight two-vertex segments.
                 If bulge > 0.0001 Then
                     ' The sign of the turn from the chord to the start-to-midpoint direction gives
-                    ' the arc's direction, and so the sign of the bulge.
-                    Dim roteAngle As Double = ln.Angle - ln2.Angle
+                    ' the arc's direction, and so the sign of the bulge. The sine keeps that sign
+                    ' when the two directions lie on either side of angle zero.
+                    Dim roteAngle As Double = Sin(ln.Angle - ln2.Angle)
                     If roteAngle > 0 Then
 
                         tempPline.SetBulgeAt(0, bulge)

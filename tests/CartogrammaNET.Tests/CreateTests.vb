@@ -425,6 +425,29 @@ Public Class CreateTests
         Assert.Equal({False, True}, {GeneralClass.isPlineInsideBoundary5(bnd, outside, Nothing, Nothing), GeneralClass.isPlineInsideBoundary5(bnd, inside, Nothing, Nothing)})
     End Sub
 
+    ''' <summary>A boundary point on the closing side of a closed outline becomes its vertex there.</summary>
+    <Fact>
+    Public Sub APointOnTheClosingSideBecomesAVertex()
+        Dim p As New Polyline
+        For Each v In {New Point2d(0, 0), New Point2d(20, 0), New Point2d(20, 20), New Point2d(0, 20)}
+            p.AddVertexAt(p.NumberOfVertices, v, 0, 0, 0)
+        Next
+        p.Closed = True
+        GeneralClass.InsertPointIntoPline(p, New Point3d(0, 10, 0))
+        Assert.Equal({5, 0, 10}, {p.NumberOfVertices, p.GetPoint2dAt(4).X, p.GetPoint2dAt(4).Y})
+    End Sub
+
+    ''' <summary>A region's edge arc becomes a segment of the same bulge: a quarter arc whose chord runs at angle
+    ''' 0.1 while the arc's midpoint lies below angle zero from its start, and a three-quarter arc.</summary>
+    <Fact>
+    Public Sub AnEdgeArcKeepsItsBulge()
+        Dim arcs As New DBObjectCollection From {
+            New Arc With {.Center = New Point3d(0, 0, 0), .Radius = 1, .StartAngle = 5 * Math.PI / 4 + 0.1, .EndAngle = 7 * Math.PI / 4 + 0.1},
+            New Arc With {.Center = New Point3d(10, 0, 0), .Radius = 1, .StartAngle = 0, .EndAngle = 3 * Math.PI / 2}}
+        Dim plines = GeneralClass.ConvertRegionToPolyline(arcs, Nothing, Nothing)
+        Assert.Equal({Math.Round(Math.Tan(Math.PI / 8), 6), Math.Round(Math.Tan(3 * Math.PI / 8), 6)}, plines.Select(Function(x) Math.Round(x.GetBulgeAt(0), 6)))
+    End Sub
+
     ''' <summary>Two polylines that cross once give that one crossing.</summary>
     <Fact>
     Public Sub OneCrossingOfTwoPolylinesIsKept()
