@@ -576,8 +576,8 @@ AAssign:
 
     End Function
     ''' <summary>
-    ''' Runs the search when either boundary key exists, but it reads the XDataKeyBndrOriginal
-    ''' entry.
+    ''' Runs the search when either boundary key exists, in the XDataKeyBndrOriginal entry or,
+    ''' without it, the XDataKeyBndr entry. A record without data holds nothing.
     ''' </summary>
     Friend Shared Function IsEntityHasBNDRORGXData(ByRef ent As Entity, ByVal XDataValue As String, ByRef trans As Transaction) As Boolean
         If ent.ExtensionDictionary.IsErased = True Then Return False
@@ -589,8 +589,10 @@ AAssign:
         If entEDic.Contains(XDataKeyBndrOriginal) Or entEDic.Contains(XDataKeyBndr) Then
 
             Dim Xrid As ObjectId
-            Xrid = entEDic.GetAt(XDataKeyBndrOriginal)
-            Dim RBEN As ResultBufferEnumerator = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord).Data.GetEnumerator
+            Xrid = entEDic.GetAt(If(entEDic.Contains(XDataKeyBndrOriginal), XDataKeyBndrOriginal, XDataKeyBndr))
+            Dim RB As ResultBuffer = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord).Data
+            If RB Is Nothing Then Return False
+            Dim RBEN As ResultBufferEnumerator = RB.GetEnumerator
             Do While RBEN.MoveNext
                 If RBEN.Current.Value = XDataValue Then
                     Return True
@@ -602,7 +604,8 @@ AAssign:
 
     End Function
     ''' <summary>
-    ''' True when XDataValue appears in the entity's splitter Xrecord.
+    ''' True when XDataValue appears in the entity's splitter Xrecord. A record emptied by
+    ''' UpdateSplitterXData has no data and holds nothing.
     ''' </summary>
     Friend Shared Function IsEntityHasSPLITTER(ByRef ent As Entity, ByVal XDataValue As String, ByRef trans As Transaction) As Boolean
         If ent.ExtensionDictionary.IsErased = True Then Return False
@@ -614,7 +617,9 @@ AAssign:
 
             Dim Xrid As ObjectId
             Xrid = entEDic.GetAt(XDataKeySplitter)
-            Dim RBEN As ResultBufferEnumerator = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord).Data.GetEnumerator
+            Dim RB As ResultBuffer = CType(trans.GetObject(Xrid, OpenMode.ForWrite), Xrecord).Data
+            If RB Is Nothing Then Return False
+            Dim RBEN As ResultBufferEnumerator = RB.GetEnumerator
             Do While RBEN.MoveNext
                 If RBEN.Current.Value = XDataValue Then
                     Return True

@@ -128,9 +128,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class Xrecord : DBObject
     {
         private ResultBuffer data;
+        // A record that holds no values gives Nothing, as the host's does.
         public ResultBuffer Data
         {
-            get => data == null ? null : new ResultBuffer(data.AsArray());
+            get => data == null || data.AsArray().Length == 0 ? null : new ResultBuffer(data.AsArray());
             set => data = value == null ? null : new ResultBuffer(value.AsArray());
         }
         public override string Describe() => data == null ? "" : string.Join(" ", data.Select(v => v.ToString()));

@@ -217,6 +217,42 @@ Public Class SettingsTests
         Assert.Equal({id}, SplitterTags(h, line))
     End Sub
 
+    ''' <summary>Of two splitter lines, the first is deleted in an edit: its emptied tag does not hide the second from
+    ''' the next edit, which still splits along it.</summary>
+    <Fact>
+    Public Sub ASplitterDeletedInAnEditLeavesTheOtherSplitting()
+        Dim h As New HostDriver(StartTests.TwoSurfaces & "LINE 0,20,0 60,20,0" & vbLf & "LINE 0,40,0 60,40,0" & vbLf)
+        Dim lines = Entities(h).OfType(Of Line).Select(Function(l) l.Handle.ToString()).ToArray()
+        Create(h, lines, Sub(d) d.btn_splitterlines.PerformClick(),
+               Sub(f)
+                   Dim s = DirectCast(f, SplitterLinesDialog)
+                   s.Button_Add.PerformClick()
+                   s.Button_Add.PerformClick()
+                   s.OK_Button.PerformClick()
+               End Sub)
+        Assert.Equal(8, Cells(h).Count)
+        Dim edit = Sub(more As Action(Of CartogrammaDialog), splitters As Action(Of Form))
+                       h.Run("C3D_NewCartogram_Edit", {VolumeTexts(h)(0).Handle.ToString() & " 20,40"},
+                             Sub(f)
+                                 more(DirectCast(f, CartogrammaDialog))
+                                 DirectCast(f, CartogrammaDialog).OK_Button.PerformClick()
+                             End Sub, splitters)
+                   End Sub
+        edit(Sub(d) d.btn_splitterlines.PerformClick(),
+             Sub(f)
+                 Dim s = DirectCast(f, SplitterLinesDialog)
+                 s.LV_Splitters.Items(0).Selected = True
+                 s.Button_Delete.PerformClick()
+                 s.OK_Button.PerformClick()
+             End Sub)
+        Dim kept = -1
+        edit(Sub(d) kept = d.Cartogramm.Splitters.Lines.Count, Nothing)
+        Assert.Equal(1, kept)
+        Assert.Equal(6, Cells(h).Count)
+        Assert.Contains(Cells(h), Function(c) c.Contains("(30,30) (10,30) (10,40) (30,40)"))
+        Assert.Empty(SplitterTags(h, lines(0)))
+    End Sub
+
     <Fact>
     Public Sub SplitterDialogListsAFeatureLineAndAnAlignmentRejectsASecondPickDeletesTheSelectedRowAndSplitsAlongTheRest()
         Dim h As New HostDriver(StartTests.TwoSurfaces &
