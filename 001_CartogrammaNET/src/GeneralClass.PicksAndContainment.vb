@@ -149,6 +149,13 @@ loop1:      For i = 0 To CIVDOC.SurfaceStyles.Count - 1
                         ' The converted copy is appended to the drawing, so it is listed in
                         ' EntsToDeleteNET.
                         EntsToDeleteNET.Add(_pline)
+                    ElseIf entitytype = "autodesk.autocad.databaseservices.polyline2d" Then
+                        ' A 2D polyline is converted with its bulges, into a copy appended and
+                        ' listed the same way.
+                        _pline = New Polyline
+                        _pline.ConvertFrom(_trans.GetObject(UserPLineResult.ObjectId, OpenMode.ForWrite), False)
+                        AppendEntity(_pline, _btr, _trans, 7, 0)
+                        EntsToDeleteNET.Add(_pline)
                     Else
                         _pline = _trans.GetObject(UserPLineResult.ObjectId, OpenMode.ForWrite)
                     End If

@@ -297,6 +297,21 @@ namespace Autodesk.AutoCAD.DatabaseServices
             SetSegs(s, c);
             if (s.Count > 0) Elevation = s[0].A.Z;
         }
+        // To and from a 2D polyline: vertices, bulges and closing; each keeps its own id.
+        public void ConvertFrom(Entity entity, bool transferId)
+        {
+            CheckWrite();
+            var p = entity as Polyline ?? ((Polyline2d)entity).Shape;
+            verts.Clear();
+            verts.AddRange(p.verts.Select(v => new V { P = v.P, Bulge = v.Bulge }));
+            closed = p.closed;
+        }
+        public Polyline2d ConvertTo(bool transferId)
+        {
+            var p = new Polyline2d();
+            p.Shape.ConvertFrom(this, transferId);
+            return p;
+        }
         public void JoinEntity(Entity entity)
         {
             CheckWrite();
@@ -324,7 +339,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class Polyline2d : Curve
     {
-        internal override List<Seg> Segs => new List<Seg>();
+        // The vertices, bulges and closing of a 2D polyline, kept as a lightweight polyline's.
+        internal readonly Polyline Shape = new Polyline();
+        internal override List<Seg> Segs => Shape.Segs;
+        internal override bool IsClosedShape => Shape.Closed || base.IsClosedShape;
+        public override void TransformBy(Matrix3d m) => Shape.TransformBy(m);
+        public override string Describe()
+        {
+            string d = Shape.Describe();
+            return d.Substring(0, d.LastIndexOf(" layer ")) + Props();
+        }
     }
 
     public class PolylineVertex3d : Entity

@@ -9,6 +9,7 @@
 //   TEXTSTYLE name [font=file] [height=0]     LINE x,y,z x,y,z        CIRCLE x,y,z radius      POINT x,y,z
 //   TEXT x,y,z height "text" [rotation=deg] [style=name] [width=factor] [justify=MiddleCenter align=x,y,z]
 //   PLINE [closed] [elevation=z]              (body: x,y [bulge])       2D polyline
+//   PLINE2D [closed]                          (body: x,y [bulge])       2D polyline of the older kind
 //   PLINE3D [closed]                          (body: x,y,z; SURFACE and FEATURELINE bodies too, one or more a line)
 //   HATCH [pattern=SOLID] [scale=1] [angle=0] (body: LOOP [External,Polyline,..], then x,y [bulge] lines of that loop)
 //   TABLE x,y,z rows cols [rotation=deg] [rowheight=h,h,..] [colwidth=w,w,..] [merge=r0,c0,r1,c1/..]   (body: row col "text" [rotation=deg] [style=] [height=] [align=MiddleCenter])
@@ -83,7 +84,7 @@ namespace Host
 
         static bool HasBody(string k)
         {
-            return k == "PLINE" || k == "PLINE3D" || k == "HATCH" || k == "TABLE" || k == "SURFACE" || k == "FEATURELINE"
+            return k == "PLINE" || k == "PLINE2D" || k == "PLINE3D" || k == "HATCH" || k == "TABLE" || k == "SURFACE" || k == "FEATURELINE"
                 || k == "ALIGNMENT" || k == "PROFILE" || k == "ASSEMBLY" || k == "CORRIDOR";
         }
 
@@ -304,6 +305,15 @@ namespace Host
                             pl.Closed = r.Args.Contains("closed");
                             pl.Elevation = r.D("elevation", 0);
                             Add(owner, pl, r);
+                            break;
+                        }
+                    case "PLINE2D":
+                        {
+                            var pl = new Polyline();
+                            int n = 0;
+                            foreach (var v in r.Body) pl.AddVertexAt(n++, P2(v.Kind), v.Args.Count > 0 ? Num(v.Args[0]) : 0, 0, 0);
+                            pl.Closed = r.Args.Contains("closed");
+                            Add(owner, pl.ConvertTo(false), r);
                             break;
                         }
                     case "PLINE3D":

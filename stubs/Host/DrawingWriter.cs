@@ -131,6 +131,18 @@ namespace Host
                     }
                     return sb.Append("\nEND").ToString();
                 }
+                if (e is Polyline2d)
+                {
+                    var p = new Polyline();
+                    p.ConvertFrom(e, false);
+                    sb.Append("PLINE2D" + (p.Closed ? " closed" : "") + Opts(e));
+                    for (int i = 0; i < p.NumberOfVertices; i++)
+                    {
+                        sb.Append("\n  " + F(p.GetPoint2dAt(i)));
+                        if (p.GetBulgeAt(i) != 0) sb.Append(" " + F(p.GetBulgeAt(i)));
+                    }
+                    return sb.Append("\nEND").ToString();
+                }
                 if (e is Polyline3d)
                 {
                     var p = (Polyline3d)e;

@@ -425,6 +425,15 @@ Public Class CreateTests
         Assert.Equal({False, True}, {GeneralClass.isPlineInsideBoundary5(bnd, outside, Nothing, Nothing), GeneralClass.isPlineInsideBoundary5(bnd, inside, Nothing, Nothing)})
     End Sub
 
+    ''' <summary>A 2D polyline of the older kind picked as the boundary is converted into a copy that bounds the cells.</summary>
+    <Fact>
+    Public Sub AnOlder2dPolylineIsTakenAsTheBoundary()
+        Dim h As New HostDriver(StartTests.TwoSurfaces.Replace("PLINE closed", "PLINE2D closed"))
+        Dim bnd = h.Session.Database.AllObjects.OfType(Of Polyline2d)().Single()
+        h.CreateCartogram({bnd.Handle.ToString(), "10,10", "0"}, Sub(d) d.TB_SquareSize.Text = "20")
+        Assert.Equal(4, SettingsTests.Cells(h).Count)
+    End Sub
+
     ''' <summary>A boundary point on the closing side of a closed outline becomes its vertex there.</summary>
     <Fact>
     Public Sub APointOnTheClosingSideBecomesAVertex()
