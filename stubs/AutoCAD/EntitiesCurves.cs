@@ -342,8 +342,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         // The vertices, bulges and closing of a 2D polyline, kept as a lightweight polyline's.
         internal readonly Polyline Shape = new Polyline();
         internal override List<Seg> Segs => Shape.Segs;
-        internal override bool IsClosedShape => Shape.Closed || base.IsClosedShape;
-        public override void TransformBy(Matrix3d m) => Shape.TransformBy(m);
         public override string Describe()
         {
             string d = Shape.Describe();

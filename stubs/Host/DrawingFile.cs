@@ -298,22 +298,14 @@ namespace Host
                             break;
                         }
                     case "PLINE":
-                        {
-                            var pl = new Polyline();
-                            int n = 0;
-                            foreach (var v in r.Body) pl.AddVertexAt(n++, P2(v.Kind), v.Args.Count > 0 ? Num(v.Args[0]) : 0, 0, 0);
-                            pl.Closed = r.Args.Contains("closed");
-                            pl.Elevation = r.D("elevation", 0);
-                            Add(owner, pl, r);
-                            break;
-                        }
                     case "PLINE2D":
                         {
                             var pl = new Polyline();
                             int n = 0;
                             foreach (var v in r.Body) pl.AddVertexAt(n++, P2(v.Kind), v.Args.Count > 0 ? Num(v.Args[0]) : 0, 0, 0);
                             pl.Closed = r.Args.Contains("closed");
-                            Add(owner, pl.ConvertTo(false), r);
+                            pl.Elevation = r.D("elevation", 0);
+                            Add(owner, r.Kind == "PLINE2D" ? (Entity)pl.ConvertTo(false) : pl, r);
                             break;
                         }
                     case "PLINE3D":

@@ -120,22 +120,11 @@ namespace Host
                     var t = (DBText)e;
                     return "TEXT " + F(t.Position) + " " + F(t.Height) + " " + Q(t.TextString) + TextOpts(t) + Opts(e);
                 }
-                if (e is Polyline)
+                if (e is Polyline || e is Polyline2d)
                 {
-                    var p = (Polyline)e;
-                    sb.Append("PLINE" + (p.Closed ? " closed" : "") + (p.Elevation != 0 ? " elevation=" + F(p.Elevation) : "") + Opts(e));
-                    for (int i = 0; i < p.NumberOfVertices; i++)
-                    {
-                        sb.Append("\n  " + F(p.GetPoint2dAt(i)));
-                        if (p.GetBulgeAt(i) != 0) sb.Append(" " + F(p.GetBulgeAt(i)));
-                    }
-                    return sb.Append("\nEND").ToString();
-                }
-                if (e is Polyline2d)
-                {
-                    var p = new Polyline();
-                    p.ConvertFrom(e, false);
-                    sb.Append("PLINE2D" + (p.Closed ? " closed" : "") + Opts(e));
+                    var p = e as Polyline;
+                    if (p == null) { p = new Polyline(); p.ConvertFrom(e, false); }
+                    sb.Append((e is Polyline2d ? "PLINE2D" : "PLINE") + (p.Closed ? " closed" : "") + (p.Elevation != 0 ? " elevation=" + F(p.Elevation) : "") + Opts(e));
                     for (int i = 0; i < p.NumberOfVertices; i++)
                     {
                         sb.Append("\n  " + F(p.GetPoint2dAt(i)));
